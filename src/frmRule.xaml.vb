@@ -1,0 +1,6 @@
+''' <summary>
+''' No code here; the screen holds only an empty LayoutRoot grid.
+''' </summary>
+Public Class frmRule
+
+End Class

@@ -1,0 +1,3 @@
+Partial Public Class m6DGaugeRadial
+
+End Class

@@ -1,0 +1,51 @@
+Imports System.IO
+Imports System.Windows
+Imports System.Windows.Controls
+Imports System.Windows.Media.Imaging
+
+Partial Public Class m6GridImageFile
+    Inherits UserControl
+
+#Region "s'ha de definir un tipus de Fitxer a la propietat File"
+
+    Public Shared ReadOnly FileProperty As DependencyProperty = DependencyProperty.RegisterAttached("File", GetType(System.String), GetType(m6GridImageFile), New FrameworkPropertyMetadata(AddressOf FileChangedCallback))
+    Public Shared Sub SetFile(element As DependencyObject, value As System.String)
+        element.SetValue(FileProperty, value)
+    End Sub
+    Public Shared Function GetFile(element As DependencyObject) As System.String
+        Return CType(element.GetValue(FileProperty), System.String)
+    End Function
+
+#End Region
+
+    ''' <summary>
+    ''' An empty or null name clears the picture. Only a value starting with "http:" in any letter
+    ''' case is loaded without a check; any other value must name an existing file, or the picture
+    ''' is cleared.
+    ''' </summary>
+    Private Shared Sub FileChangedCallback(sender As DependencyObject, e As DependencyPropertyChangedEventArgs)
+        Dim obj As m6GridImageFile = CType(sender, m6GridImageFile)
+        Dim nom As String = CType(e.NewValue, String)
+        If String.IsNullOrEmpty(nom) Then
+            obj.pic.Source = Nothing
+            Exit Sub
+        End If
+        ' The string must be an absolute URI here, or this constructor throws before the file
+        ' check runs.
+        Dim uri As New System.Uri(nom)
+        Dim img As BitmapImage = New BitmapImage
+        If Not (nom.ToLower.StartsWith("http:") OrElse System.IO.File.Exists(nom)) Then
+            obj.pic.Source = Nothing
+            Exit Sub
+        End If
+        With img
+            ' UriSource must be set between BeginInit and EndInit; a BitmapImage does not accept
+            ' property changes after EndInit.
+            .BeginInit()
+            .UriSource = uri
+            .EndInit()
+        End With
+        obj.pic.Source = img
+    End Sub
+
+End Class
