@@ -6,8 +6,6 @@ Imports System.Windows.Threading
 Partial Friend Class cFrmMantenimiento
     Inherits cFrm
 
-    Private Property _frm As frmMantenimiento
-
 #Region "Mètodes internos"
 
     Friend Overrides Sub DesactivarFrm()

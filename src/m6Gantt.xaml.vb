@@ -960,24 +960,6 @@ Public Class m6Gantt
     Private Function GetPosX(ByVal d As Date) As Single
         Return DateDiff(DateInterval.Minute, DateAdd(_EscalaV, -1, FechaInicio), d, FirstDayOfWeek.Monday, FirstWeekOfYear.Jan1) * _DX
     End Function
-    Friend WithEvents pan0 As System.Windows.Controls.Grid
-    Friend WithEvents btnR As Dralefen.Button1
-    Friend WithEvents cmb As System.Windows.Controls.ComboBox
-    Friend WithEvents btnEncuadrar As Dralefen.Button1
-    Friend WithEvents btnZoomMas As Dralefen.Button1
-    Friend WithEvents btnZoomMenos As Dralefen.Button1
-    Friend WithEvents btnResumen As Dralefen.Button1
-    Friend WithEvents dp1 As Dralefen.m6Text
-    Friend WithEvents dp2 As Dralefen.m6Text
-    Friend WithEvents btnTT As System.Windows.Controls.Border
-    Friend WithEvents pan1 As System.Windows.Controls.Grid
-    Friend WithEvents svV As System.Windows.Controls.ScrollViewer
-    Friend WithEvents panE As System.Windows.Controls.Canvas
-    Friend WithEvents svH As System.Windows.Controls.ScrollViewer
-    Friend WithEvents pan As System.Windows.Controls.Canvas
-    Friend WithEvents puToolTip As System.Windows.Controls.Primitives.Popup
-    Friend WithEvents txtToolTip As System.Windows.Controls.TextBlock
-    Friend WithEvents splV As System.Windows.Controls.GridSplitter
     Private _Resumen As Boolean = False
     Private _Encuadrar As Boolean = False
     Private _ZoomF As Single

@@ -533,7 +533,6 @@ Partial Public Class m6Grid2
     Public AccionesScrolled As New Collection
     Public AccionesScroll As New Collection
 
-    Private _Tm As New System.Windows.Threading.DispatcherTimer
     Private _Mostrar As Boolean = False
     Private _Scroll As Boolean = False
     Private _LTxt As Boolean = False

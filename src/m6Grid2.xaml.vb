@@ -64,7 +64,7 @@ Partial Public Class m6Grid2
 
 #Region "Mostrar"
 
-    Private WithEvents _Tm As DispatcherTimer
+    Private WithEvents _Tm As New DispatcherTimer
     Private _TextShow As m6Text
 
 #End Region
@@ -169,26 +169,6 @@ Partial Public Class m6Grid2
 
 #Region "Controles"
 
-    Friend WithEvents bdr As System.Windows.Controls.Border
-    Friend WithEvents btnLista As Dralefen.Button1
-    Friend WithEvents txt As System.Windows.Controls.TextBlock
-    Friend WithEvents btnLink As Dralefen.Button1
-    Friend WithEvents btnRefresh As Dralefen.Button1
-    Friend WithEvents btnAdjust As Dralefen.Button1
-    Friend WithEvents btnMD As Dralefen.Button1
-    Friend WithEvents btnFields As Dralefen.Button1
-    Friend WithEvents btnPrint As Dralefen.Button1
-    Friend WithEvents btnExcel As Dralefen.Button1
-    Friend WithEvents chkSumC As System.Windows.Controls.CheckBox
-    Friend WithEvents chkSel As System.Windows.Controls.CheckBox
-    Friend WithEvents chkGroups As System.Windows.Controls.CheckBox
-    Friend WithEvents btnUpDown As Dralefen.Button1
-    Friend WithEvents spSearch As System.Windows.Controls.StackPanel
-    Friend WithEvents btSearch As System.Windows.Controls.Button
-    Friend WithEvents tbSearch As System.Windows.Controls.TextBox
-    Friend WithEvents btnTT As System.Windows.Controls.Border
-    Friend WithEvents dtg As DevExpress.Xpf.Grid.GridControl
-    Friend WithEvents view As DevExpress.Xpf.Grid.TableView
     Friend WithEvents cmOpciones As System.Windows.Controls.ContextMenu
     Friend WithEvents cmOpciones_CopiaCelda As System.Windows.Controls.MenuItem
     Friend WithEvents gl As Dralefen.GridList
