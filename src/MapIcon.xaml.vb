@@ -98,9 +98,9 @@ Public Class MapIcon
             End If
         End Set
     End Property
-    Public ReadOnly Property ImageSize As Drawing.Size
+    Public ReadOnly Property ImageSize As System.Drawing.Size
         Get
-            Return New Drawing.Size(_Tamaño, _Tamaño)
+            Return New System.Drawing.Size(_Tamaño, _Tamaño)
         End Get
     End Property
     Public Property Nombre As String
@@ -317,17 +317,17 @@ Public Class MapIcon
             With bmp
                 For NX = 0 To .Width - 1
                     For NY = 0 To .Height - 1
-                        Dim Color As Drawing.Color = .GetPixel(NX, NY)
+                        Dim Color As System.Drawing.Color = .GetPixel(NX, NY)
                         If Not (Color.A = 0 And Color.R = 0 And Color.G = 0 And Color.B = 0) Then
                             Select Case _Color
                                 Case eColores.kAmbar
-                                    .SetPixel(NX, NY, Drawing.Color.FromArgb(Color.A, Color.R Or Drawing.Color.Orange.R, Color.G Or Drawing.Color.Orange.G, Color.B Or Drawing.Color.Orange.B))
+                                    .SetPixel(NX, NY, System.Drawing.Color.FromArgb(Color.A, Color.R Or System.Drawing.Color.Orange.R, Color.G Or System.Drawing.Color.Orange.G, Color.B Or System.Drawing.Color.Orange.B))
                                 Case eColores.kAzul
-                                    .SetPixel(NX, NY, Drawing.Color.FromArgb(Color.A, Color.R Or Drawing.Color.Blue.R, Color.G Or Drawing.Color.Blue.G, Color.B Or Drawing.Color.Blue.B))
+                                    .SetPixel(NX, NY, System.Drawing.Color.FromArgb(Color.A, Color.R Or System.Drawing.Color.Blue.R, Color.G Or System.Drawing.Color.Blue.G, Color.B Or System.Drawing.Color.Blue.B))
                                 Case eColores.KRojo
-                                    .SetPixel(NX, NY, Drawing.Color.FromArgb(Color.A, Color.R Or Drawing.Color.Red.R, Color.G Or Drawing.Color.Red.G, Color.B Or Drawing.Color.Red.B))
+                                    .SetPixel(NX, NY, System.Drawing.Color.FromArgb(Color.A, Color.R Or System.Drawing.Color.Red.R, Color.G Or System.Drawing.Color.Red.G, Color.B Or System.Drawing.Color.Red.B))
                                 Case eColores.kVerde
-                                    .SetPixel(NX, NY, Drawing.Color.FromArgb(Color.A, Color.R Or Drawing.Color.Green.R, Color.G Or Drawing.Color.Green.G, Color.B Or Drawing.Color.Green.B))
+                                    .SetPixel(NX, NY, System.Drawing.Color.FromArgb(Color.A, Color.R Or System.Drawing.Color.Green.R, Color.G Or System.Drawing.Color.Green.G, Color.B Or System.Drawing.Color.Green.B))
                             End Select
                         End If
                     Next NY
@@ -337,11 +337,11 @@ Public Class MapIcon
         End If
     End Sub
 
-    Public Function Location(ByVal nWidth As Double, ByVal nHeight As Double) As Drawing.Point
+    Public Function Location(ByVal nWidth As Double, ByVal nHeight As Double) As System.Drawing.Point
         If _Fix Then
-            Return New Drawing.Point(_X - _Tamaño / 2, _Y - _Tamaño / 2)
+            Return New System.Drawing.Point(_X - _Tamaño / 2, _Y - _Tamaño / 2)
         Else
-            Return New Drawing.Point((_FX * nWidth) - _Tamaño / 2, (_FY * nHeight) - _Tamaño / 2)
+            Return New System.Drawing.Point((_FX * nWidth) - _Tamaño / 2, (_FY * nHeight) - _Tamaño / 2)
         End If
     End Function
 

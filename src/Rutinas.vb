@@ -233,7 +233,7 @@ Module Rutinas
     End Function
 
     Private Function ColorFromHex(ByVal hex As String) As Windows.Media.Color
-        Dim c = ColorConverter.ConvertFromString(hex)
+        Dim c = System.Windows.Media.ColorConverter.ConvertFromString(hex)
         If c Is Nothing Then
             Return Nothing
         Else

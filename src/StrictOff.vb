@@ -277,9 +277,9 @@ Module StrictOff
         ' attachments are ignored here.
         If Cloud Then
             WCFOpen()
-            WCF.EnviarMensajeM6(_M6Global.m6Token, _M6Global.m6BDDLogin, _M6Global.m6Server, _M6Global.m6Failover,
+            Rutinas.WCF.EnviarMensajeM6(_M6Global.m6Token, _M6Global.m6BDDLogin, _M6Global.m6Server, _M6Global.m6Failover,
                                     _M6Global.m6BDD, sUsuario, _M6Global.m6User, sTexto)
-            WCF.Close()
+            Rutinas.WCF.Close()
             Exit Sub
         End If
 
@@ -368,9 +368,9 @@ Module StrictOff
         If String.IsNullOrEmpty(sUsuario) Then Exit Sub
         If Cloud Then
             WCFOpen()
-            WCF.CrearTareaM6(_M6Global.m6Token, _M6Global.m6BDDLogin, _M6Global.m6Server, _M6Global.m6Failover,
+            Rutinas.WCF.CrearTareaM6(_M6Global.m6Token, _M6Global.m6BDDLogin, _M6Global.m6Server, _M6Global.m6Failover,
                                _M6Global.m6BDD, sUsuario, sTexto, dStart, nAlarm)
-            WCF.Close()
+            Rutinas.WCF.Close()
             Exit Sub
         End If
         Datos.Datos.CrearTareaM6(_M6Global.m6Token, _M6Global.m6BDDLogin, _M6Global.m6Server, _M6Global.m6Failover,

@@ -91,14 +91,14 @@ Public Class WndObligatorioNoVisible
     ''' Check.
     ''' </summary>
     Private Sub view_CellValueChanging(sender As Object, e As CellValueChangedEventArgs) Handles view.CellValueChanging
-        Dim Ctl As WCF.FormControlsCheck = e.Row
+        Dim Ctl As Datos.Datos.FormControlsCheck = e.Row
         '!!!! doble negación ( la primera para ser dos, la segunda para grabarlo en db, ver tabla vId_Forms_Controls)
         Ctl.Check = Not Ctl.Check
         Ctl.Edit = Not Ctl.Edit
     End Sub
 
     Private Sub btn_Click(sender As Object, e As RoutedEventArgs) Handles btn.Click
-        Dim Con As List(Of WCF.FormControlsCheck) = dtg.ItemsSource
+        Dim Con As List(Of Datos.Datos.FormControlsCheck) = dtg.ItemsSource
         ' ItemsSource is Nothing until an option is checked, so nothing is saved then, yet the
         ' dialog still closes with True.
         If Not IsNothing(Con) Then
@@ -122,7 +122,7 @@ Public Class WndObligatorioNoVisible
     ''' option before the new option's Checked handler replaces ItemsSource.
     ''' </summary>
     Private Sub rbNV_Unchecked(sender As Object, e As RoutedEventArgs) Handles rbNV.Unchecked
-        Dim Con As List(Of WCF.FormControlsCheck) = dtg.ItemsSource
+        Dim Con As List(Of Datos.Datos.FormControlsCheck) = dtg.ItemsSource
         If Not IsNothing(Con) Then
             _Inicial.ActNoVisible(Con)
         End If
@@ -136,7 +136,7 @@ Public Class WndObligatorioNoVisible
     ''' Same as rbNV_Unchecked, for the mandatory list.
     ''' </summary>
     Private Sub rbO_Unchecked(sender As Object, e As RoutedEventArgs) Handles rbO.Unchecked
-        Dim Con As List(Of WCF.FormControlsCheck) = dtg.ItemsSource
+        Dim Con As List(Of Datos.Datos.FormControlsCheck) = dtg.ItemsSource
         If Not IsNothing(Con) Then
             _Inicial.ActObligatorio(Con)
         End If

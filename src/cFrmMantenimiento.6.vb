@@ -80,9 +80,9 @@ Partial Friend Class cFrmMantenimiento
             ' Reset before the check procedure so an answer from an earlier run is not reused. If
             ' it stays None, no question was asked and saving continues. Otherwise only Yes
             ' continues, and m6Acción stays "OK".
-            _m6Box = DialogResult.None
+            _m6Box = System.Windows.Forms.DialogResult.None
             Me.ActualitzarControls(sSP, Nothing, False)
-            If _m6Box <> DialogResult.None Then
+            If _m6Box <> System.Windows.Forms.DialogResult.None Then
                 bOk = (_m6Box = MsgBoxResult.Yes)
             End If
         End If
@@ -137,9 +137,9 @@ Partial Friend Class cFrmMantenimiento
         Dim iRtn As Integer = -1
         _m6.Conexión.VariableSet("m6Acción", "OK", False)
         If Not String.IsNullOrEmpty(sSP) Then
-            _m6Box = DialogResult.None
+            _m6Box = System.Windows.Forms.DialogResult.None
             Me.ActualitzarControls(sSP, Nothing, False)
-            If _m6Box <> DialogResult.None Then
+            If _m6Box <> System.Windows.Forms.DialogResult.None Then
                 bOk = (_m6Box = MsgBoxResult.Yes)
             End If
         End If

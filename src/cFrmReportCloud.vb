@@ -140,7 +140,7 @@ Friend Class cFrmReportCloud
                 Try
                     If (j.Contains("SMTP·True") = False And j.Contains("ExportDestination·1") = False Or SPPost <> "Nothing") Then
 
-                        Dim FileReceived As String = Rutinas.GetFileNameNow(Path.GetTempPath() & Path.GetFileName(myHttpWebResponse.Headers("Content-Disposition").Replace("attachment; filename=", String.Empty).Replace("\", String.Empty)))
+                        Dim FileReceived As String = Rutinas.GetFileNameNow(System.IO.Path.GetTempPath() & System.IO.Path.GetFileName(myHttpWebResponse.Headers("Content-Disposition").Replace("attachment; filename=", String.Empty).Replace("\", String.Empty)))
 
                         Using fs As New FileStream(FileReceived, FileMode.Create)
                             streamResponse.CopyTo(fs)

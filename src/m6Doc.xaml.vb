@@ -322,7 +322,7 @@ Public Class m6Doc
         For Each Fichero As String In oLista
             ' This extension list must stay in step with the dialog filters in btnLupa_Click and
             ' the list in btnPaste_Click.
-            If ".xls|.xlsx|.doc|.docx|.pdf|.txt|.ppt|.pptx|.vsd|.vsdx|.bmp|.emf|.gif|.jpg|.jpeg|.png|.tif|.wmf|.htm|.html|.msg|.msgx|.wmv|.avi|.zip|.rar|.csv|.xml|.odg|.ods|.odp|.odt".IndexOf(Path.GetExtension(Fichero).ToLower) <> -1 Then
+            If ".xls|.xlsx|.doc|.docx|.pdf|.txt|.ppt|.pptx|.vsd|.vsdx|.bmp|.emf|.gif|.jpg|.jpeg|.png|.tif|.wmf|.htm|.html|.msg|.msgx|.wmv|.avi|.zip|.rar|.csv|.xml|.odg|.ods|.odp|.odt".IndexOf(System.IO.Path.GetExtension(Fichero).ToLower) <> -1 Then
                 Dim gPermitir = True
                 ' Size is a limit in kB, and Size must parse as an integer. Empty or "0" means no
                 ' limit. With Size "500", a 600,000-byte file gives CInt(585.9) = 586 and is
@@ -449,7 +449,7 @@ Public Class m6Doc
             End If
 
             For Each Fichero As String In oLista
-                If ".xls|.xlsx|.doc|.docx|.odt|.pdf|.txt|.ppt|.pptx|.vsd|.vsdx|.bmp|.emf|.gif|.jpg|.jpeg|.png|.tif|.wmf|.htm|.html|.msg|.msgx|.wmv|.avi|.rar|.zip|.csv|.xml|.odg|.ods|.odp|.odt".IndexOf(Path.GetExtension(Fichero).ToLower) <> -1 Then
+                If ".xls|.xlsx|.doc|.docx|.odt|.pdf|.txt|.ppt|.pptx|.vsd|.vsdx|.bmp|.emf|.gif|.jpg|.jpeg|.png|.tif|.wmf|.htm|.html|.msg|.msgx|.wmv|.avi|.rar|.zip|.csv|.xml|.odg|.ods|.odp|.odt".IndexOf(System.IO.Path.GetExtension(Fichero).ToLower) <> -1 Then
                     Dim gPermitir = True
                     If Not String.IsNullOrEmpty(aParams(eParámetros.Size)) And aParams(eParámetros.Size) <> "0" Then
                         Dim oFile As New IO.FileInfo(Fichero)
@@ -491,7 +491,7 @@ Public Class m6Doc
     Public Sub Abrir(Optional lRO As Boolean = False)
         If Not String.IsNullOrEmpty(Documento) Then
             Dim Tmp As String = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\"
-            Dim sFile As String = Tmp & Path.GetFileName(Documento)
+            Dim sFile As String = Tmp & System.IO.Path.GetFileName(Documento)
 
             Dim oDir As New IO.DirectoryInfo(Tmp)
             If Not oDir.Exists Then
@@ -521,7 +521,7 @@ Public Class m6Doc
     ''' happens and no message is shown.
     ''' </summary>
     Private Sub AbrirDoc(lRO As Boolean)
-        Dim sFile As String = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\" & Path.GetFileName(Documento)
+        Dim sFile As String = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\" & System.IO.Path.GetFileName(Documento)
         Dim lDelete As Boolean = True
 
         If File.Exists(sFile) Then
@@ -598,7 +598,7 @@ Public Class m6Doc
     ''' copy is deleted afterwards whenever possible.
     ''' </summary>
     Public Sub Grabar()
-        Dim sFile As String = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\" & Path.GetFileName(Documento)
+        Dim sFile As String = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\" & System.IO.Path.GetFileName(Documento)
 
         RaiseEvent m6Doc_Close(Me)
 
@@ -610,7 +610,7 @@ Public Class m6Doc
 
                 _Imagen = New MemoryStream
                 _Imagen.Write(b, 0, b.Length)
-                Documento = Path.GetFileName(sFile)
+                Documento = System.IO.Path.GetFileName(sFile)
             Catch ex As Exception
             End Try
             _Documents.Clear()
@@ -639,7 +639,7 @@ Public Class m6Doc
 
             _Imagen = New MemoryStream
             _Imagen.Write(b, 0, b.Length)
-            Documento = Path.GetFileName(sFile)
+            Documento = System.IO.Path.GetFileName(sFile)
         End If
     End Sub
 
@@ -652,7 +652,7 @@ Public Class m6Doc
         If String.IsNullOrEmpty(sPath.Trim) Then sPath = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData)
 
         If Not String.IsNullOrEmpty(Documento) Then
-            Dim sFile As String = sPath & "\" & Path.GetFileName(Documento)
+            Dim sFile As String = sPath & "\" & System.IO.Path.GetFileName(Documento)
             Dim oDir As New DirectoryInfo(sPath)
             If Not oDir.Exists Then
                 oDir.Create()

@@ -43,7 +43,7 @@ Public Class m6DropElement
         End Get
         Set(value As Integer)
             If IsNothing(value) Then
-                bdColor.Background = Application.Current.Resources("DevBack3")
+                bdColor.Background = Application.Current.Resources("devback3")
             Else
                 bdColor.Background = New SolidColorBrush(Rutinas.ColorFromARGB(value))
             End If

@@ -55,7 +55,7 @@ Public Class m6Gadget
     ''' An index past the end of the split parameters reads as "", so a short Params string leaves
     ''' the missing fields empty instead of failing.
     ''' </summary>
-    Public ReadOnly Property aParams(ByVal Indice As eParámetros) As String
+    Default Public ReadOnly Property aParams(ByVal Indice As eParámetros) As String
         Get
             If _AParams.GetLength(0) > Indice Then
                 Return _AParams(Indice).Trim

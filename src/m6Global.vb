@@ -402,7 +402,7 @@ Friend Class m6Global
     ''' from the "m6Form" variable and the engine database from m6BDDMotor. There is no Try block,
     ''' so an exception leaves Esperar(True) without its matching False.
     ''' </summary>
-    Friend Sub ActNoVisible(l As List(Of WCF.FormControlsCheck))
+    Friend Sub ActNoVisible(l As List(Of Datos.Datos.FormControlsCheck))
         RaiseEvent Esperar(True)
         If Rutinas.Cloud Then
             Rutinas.WCFOpen()
@@ -420,7 +420,7 @@ Friend Class m6Global
     ''' <summary>
     ''' Same rules as ActNoVisible, for required fields.
     ''' </summary>
-    Friend Sub ActObligatorio(l As List(Of WCF.FormControlsCheck))
+    Friend Sub ActObligatorio(l As List(Of Datos.Datos.FormControlsCheck))
         RaiseEvent Esperar(True)
         If Rutinas.Cloud Then
             Rutinas.WCFOpen()

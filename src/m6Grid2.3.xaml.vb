@@ -407,20 +407,20 @@ Partial Public Class m6Grid2
 		If Not String.IsNullOrEmpty(_FileTxt) Then
 			Try
 				Dim nRow = view.FocusedRowHandle
-				Dim encText As Dralefen.Encoding = Dralefen.Encoding.Default
+				Dim encText As System.Text.Encoding = System.Text.Encoding.Default
 				' Codes 1 to 5 select ASCII, UTF7, UTF8, Unicode and UTF32. Any other value keeps
 				' Encoding.Default, and XML output always sets 3.
 				Select Case _Encode
 					Case 1
-						encText = Dralefen.Encoding.ASCII
+						encText = System.Text.Encoding.ASCII
 					Case 2
-						encText = Dralefen.Encoding.UTF7
+						encText = System.Text.Encoding.UTF7
 					Case 3
-						encText = Dralefen.Encoding.UTF8
+						encText = System.Text.Encoding.UTF8
 					Case 4
-						encText = Dralefen.Encoding.Unicode
+						encText = System.Text.Encoding.Unicode
 					Case 5
-						encText = Dralefen.Encoding.UTF32
+						encText = System.Text.Encoding.UTF32
 				End Select
 				Using sw As New IO.StreamWriter(_FileTxt, lAppend, encText)
 					With dtg

@@ -30,7 +30,7 @@ Public Class m6Picture
     Private _Tamaño As Integer
     Private _VarSet As Boolean = False
 
-    Public ReadOnly Property AParams(Indice As eParámetros) As String
+    Default Public ReadOnly Property AParams(Indice As eParámetros) As String
         Get
             ' Params with fewer fields than the index reads as "". New assigns Params before any
             ' read, so _AParams is set.

@@ -21,7 +21,7 @@ Public Class m6GridColor
     ''' </summary>
     Private Shared Sub ColorChangedCallback(ByVal sender As DependencyObject, ByVal e As DependencyPropertyChangedEventArgs)
         Dim c As m6GridColor = CType(sender, m6GridColor)
-        Dim data As Drawing.Color = Drawing.Color.FromArgb(CType(e.NewValue, Integer))
+        Dim data As System.Drawing.Color = System.Drawing.Color.FromArgb(CType(e.NewValue, Integer))
         c.bdr.Background = New SolidColorBrush(System.Windows.Media.Color.FromArgb(data.A, data.R, data.G, data.B))
     End Sub
 
