@@ -225,7 +225,7 @@ Partial Friend Class cFrmArbol
         Posicionar(sCodigo)
       Case Else
         If Mdi.tbh.IsButtonEnabled(s) Then
-          Select Case TreuVar(s)
+          Select Case TreuVar(s, 1)
             Case "Aplicación"
               Aplicación = TreuVar(s, 2)
               _m6.Conexión.M6Global.VariableSet("m6Aplicación", Aplicación)

@@ -316,7 +316,7 @@ Friend Class cFrmBrowser
                     If System.IO.File.Exists(_Ruta & _Hlp) Or _Ruta.StartsWith("http:") Then
                         Try
                             If Not IsNothing(accion.Imagen) Then
-                                System.Drawing.Image.FromStream(New System.IO.MemoryStream(accion.Imagen)).Save(_Ruta & _Hlp.Replace(".htm", "") & "_archivos\image001.png", Drawing.Imaging.ImageFormat.Png)
+                                System.Drawing.Image.FromStream(New System.IO.MemoryStream(accion.Imagen)).Save(_Ruta & _Hlp.Replace(".htm", "") & "_archivos\image001.png", System.Drawing.Imaging.ImageFormat.Png)
                             End If
                             Espera(_Ruta & _Hlp, , _Label)
                         Catch ex As Exception

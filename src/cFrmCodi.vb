@@ -34,7 +34,7 @@ Friend Class cFrmCodi
 
         Dim c As m6Text = sender
 
-        Dim NomSP As String = c.LeerParámetro(m6Text.eParámetros.LinkDBDesc)
+        Dim NomSP As String = c.AParams(m6Text.eParámetros.LinkDBDesc)
 
         With c
             If Not String.IsNullOrEmpty(.LinkDB) Then

@@ -40,7 +40,7 @@ Class cFrmConsulta
                 If TypeOf (o) Is UserControl Then
                     If TypeOf o Is m6Check Then
                         Dim chk As m6Check = CType(o, m6Check)
-                        Dim Valor As String = .Item(chk.LinkDB)
+                        Dim Valor As String = .Texto(chk.LinkDB)
                         ' A check stores 1 when its cell text is "true" in any letter case, else
                         ' 0.
                         If chk.VarSet Then lVarChanged = lVarChanged Or VariableSetGlobal(chk.LinkDB, IIf(Valor.ToLower = "true", 1, 0), False)
@@ -58,7 +58,7 @@ Class cFrmConsulta
                         End If
                     ElseIf TypeOf (o) Is m6Text Then
                         Dim mtxt As m6Text = CType(o, m6Text)
-                        Dim Valor As String = .Item(mtxt.LinkDB)
+                        Dim Valor As String = .Texto(mtxt.LinkDB)
                         ' The global variable is set twice, with flag True and then False. Only
                         ' the False call counts toward lVarChanged.
                         If mtxt.Código Then

@@ -352,7 +352,7 @@ Partial Friend Class cFrmData
             ' The content is fetched only when a document name exists but no content is loaded
             ' yet.
             If IsNothing(.Imagen) And Not String.IsNullOrEmpty(.Documento) Then
-                Dim b As Byte() = _m6.Conexión.ObtenerOutputImageSP(.Item(m6Doc.eParámetros.LinkDBSel))
+                Dim b As Byte() = _m6.Conexión.ObtenerOutputImageSP(.aParams(m6Doc.eParámetros.LinkDBSel))
                 If IsNothing(b) Then
                     .Imagen = Nothing
                 Else
@@ -456,7 +456,7 @@ Partial Friend Class cFrmData
                 If Not .DataRW.Mostrant Then .DataRW.EstatData = 1
             End If
             If Not String.IsNullOrEmpty(.LinkDB) Then
-                If .Item(m6Picture.eParámetros.Color) = "S" Then
+                If .AParams(m6Picture.eParámetros.Color) = "S" Then
                     _m6.Conexión.VariableSet(.LinkDB, .ColorImagen)
                     If .VarSet Then lGW = VariableSetGlobal(.LinkDB, .ColorImagen)
                 Else
@@ -499,8 +499,8 @@ Partial Friend Class cFrmData
     ''' </summary>
     Private Sub m6Text_Changed(sender As Object)
         Dim ot As m6Text = sender
-        Dim sLDBD As String = ot.Item(m6Text.eParámetros.LinkDBDesc)
-        Dim sFunció As String = ot.Item(m6Text.eParámetros.Función)
+        Dim sLDBD As String = ot.AParams(m6Text.eParámetros.LinkDBDesc)
+        Dim sFunció As String = ot.AParams(m6Text.eParámetros.Función)
         Dim lGW As Boolean = False
         Dim lFunció As Boolean = False
         With ot
@@ -1089,13 +1089,13 @@ Partial Friend Class cFrmData
                                             .Documento = sData.Split("·")(1)
                                             _m6.Conexión.VariableSet(.LinkDB, sData.Split("·")(0))
                                             If Not String.IsNullOrEmpty(.Documento) Then
-                                                Dim b As Byte() = _m6.Conexión.ObtenerOutputImageSP(.Item(m6Doc.eParámetros.LinkDBSel))
+                                                Dim b As Byte() = _m6.Conexión.ObtenerOutputImageSP(.aParams(m6Doc.eParámetros.LinkDBSel))
                                                 .Imagen = New MemoryStream(b)
                                             End If
                                             .Save(sData.Split("·")(2))
                                             lFocus = True
                                         Case "Update"
-                                            _m6.Conexión.ActualizarBDD(.Item(m6Doc.eParámetros.LinkDBUpd))
+                                            _m6.Conexión.ActualizarBDD(.aParams(m6Doc.eParámetros.LinkDBUpd))
                                             lFocus = True
                                         Case "SaveFile"
                                             .SaveFile(sData)
@@ -1105,7 +1105,7 @@ Partial Friend Class cFrmData
                                             lFocus = True
                                         Case "Abrir"
                                             If IsNothing(.Imagen) And Not String.IsNullOrEmpty(.Documento) Then
-                                                Dim b As Byte() = _m6.Conexión.ObtenerOutputImageSP(.Item(m6Doc.eParámetros.LinkDBSel))
+                                                Dim b As Byte() = _m6.Conexión.ObtenerOutputImageSP(.aParams(m6Doc.eParámetros.LinkDBSel))
                                                 .Imagen = New MemoryStream(b)
                                             End If
                                             .Abrir()
@@ -1113,7 +1113,7 @@ Partial Friend Class cFrmData
                                         Case "SHA1"
                                             Try
                                                 If IsNothing(.Imagen) And Not String.IsNullOrEmpty(.Documento) Then
-                                                    Dim b As Byte() = _m6.Conexión.ObtenerOutputImageSP(.Item(m6Doc.eParámetros.LinkDBSel))
+                                                    Dim b As Byte() = _m6.Conexión.ObtenerOutputImageSP(.aParams(m6Doc.eParámetros.LinkDBSel))
                                                     .Imagen = New MemoryStream(b)
                                                 End If
                                                 ' Any failure while loading or hashing leaves _SHA1
@@ -1126,7 +1126,7 @@ Partial Friend Class cFrmData
                                         Case "Firma"
                                             Try
                                                 If IsNothing(.Imagen) And Not String.IsNullOrEmpty(.Documento) Then
-                                                    Dim b As Byte() = _m6.Conexión.ObtenerOutputImageSP(.Item(m6Doc.eParámetros.LinkDBSel))
+                                                    Dim b As Byte() = _m6.Conexión.ObtenerOutputImageSP(.aParams(m6Doc.eParámetros.LinkDBSel))
                                                     .Imagen = New MemoryStream(b)
                                                 End If
                                                 ' The result is kept in _Firma for a later GetFirma
@@ -1453,7 +1453,7 @@ Partial Friend Class cFrmData
                                         mst = Nothing
                                     Else
                                         Dim doc As m6Doc = CType(_frm.m6DataRW._m6cns.First(Function(f) f.Name = sTipo), m6Doc)
-                                        Dim b As Byte() = _m6.Conexión.ObtenerOutputImageSP(doc.Item(m6Doc.eParámetros.LinkDBSel))
+                                        Dim b As Byte() = _m6.Conexión.ObtenerOutputImageSP(doc.aParams(m6Doc.eParámetros.LinkDBSel))
                                         mst = New System.IO.MemoryStream(b)
                                     End If
                                 Else
@@ -1608,12 +1608,12 @@ Partial Friend Class cFrmData
                         .M6Enabled = oc.Enabled
                         .LinkDB = oc.LinkDB
                         .Tamaño = oc.Tamano
-                        If String.IsNullOrEmpty(.Item(m6Text.eParámetros.LinkDBDesc)) Then
+                        If String.IsNullOrEmpty(.AParams(m6Text.eParámetros.LinkDBDesc)) Then
                             ' Tag holds the layout column and whether the control starts a new
                             ' line, for example "3·1".
                             .Tag = oc.Columna.ToString & "·" & CInt(oc.NewLine).ToString
                         Else
-                            If .Item(m6Text.eParámetros.TamañoDesc) = "0" Or String.IsNullOrEmpty(.Item(m6Text.eParámetros.TamañoDesc)) Then
+                            If .AParams(m6Text.eParámetros.TamañoDesc) = "0" Or String.IsNullOrEmpty(.AParams(m6Text.eParámetros.TamañoDesc)) Then
                                 .Tag = oc.Columna.ToString & "·" & (-1).ToString   '## m6Link amb descripció i amplada desc. 0.
                             Else
                                 .Tag = oc.Columna.ToString & "·" & CInt(oc.NewLine).ToString   '## M6Stiping

@@ -17,7 +17,7 @@ Partial Friend Class cFrmMantenimiento
 
         With CType(sender, m6EditGrid)
             For Each dc As m6DataColumn In .Columns
-                Dim sV As String = .Item(dc.Control.LinkDB)
+                Dim sV As String = .Texto(dc.Control.LinkDB)
                 ' In Visual Basic a string compared with Nothing also equals "", so empty column
                 ' values are skipped and leave the earlier variable unchanged.
                 If sV <> Nothing Then
@@ -254,7 +254,7 @@ Partial Friend Class cFrmMantenimiento
             Dim a As m6Acción = Nothing
             If Not IsNothing(.Table) Then
                 If .Table.Rows.Count > 0 Then
-                    Dim dR As DataRow = .Table(0)
+                    Dim dR As DataRow = .Table.Rows(0)
                     For i As Integer = 0 To .Table.Columns.Count - 1
                         ' Only columns from the third one onwards, and only from the first row,
                         ' become global variables. With four columns, only the third and fourth

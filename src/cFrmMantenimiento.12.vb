@@ -176,7 +176,7 @@ Partial Friend Class cFrmMantenimiento
                 ' Only documents not bound to a DataRW that changed since loading are written, and
                 ' nothing is written while the form is deleting.
                 If IsNothing(Cns.DataRW) AndAlso Cns.DataModificado AndAlso ef <> eEstatForm.Borrar Then
-                    For Each Doc In Cns.Documents
+                    For Each Doc As Document In Cns.Documents
                         If Not String.IsNullOrEmpty(Cns.LinkDB) Then
                             ' The document name goes under LinkDB with a trailing "$", the field
                             ' itself holds the "(Image)" marker, and the bytes are passed

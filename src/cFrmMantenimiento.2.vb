@@ -359,14 +359,14 @@ Partial Friend Class cFrmMantenimiento
                 ' the form's controls when the document is not in a grid, and among the grid's own
                 ' controls otherwise. The cast fails if that control is not an m6Text.
                 If IsNothing(Doc.DataRW) Then
-                    If _m6cns.Exists(Function(x) x.Name = Doc.LinkControl) Then
-                        With DirectCast(_m6cns.First(Function(x) x.Name = Doc.LinkControl), m6Text)
+                    If _m6cns.Exists(Function(x) x.Name = Doc.aParams(m6Doc.eParámetros.Control)) Then
+                        With DirectCast(_m6cns.First(Function(x) x.Name = Doc.aParams(m6Doc.eParámetros.Control)), m6Text)
                             .Texto = Doc.Documento
                         End With
                     End If
                 Else
-                    If Doc.DataRW._m6cns.Exists(Function(x) x.Name = Doc.LinkControl) Then
-                        With DirectCast(Doc.DataRW._m6cns.First(Function(x) x.Name = Doc.LinkControl), m6Text)
+                    If Doc.DataRW._m6cns.Exists(Function(x) x.Name = Doc.aParams(m6Doc.eParámetros.Control)) Then
+                        With DirectCast(Doc.DataRW._m6cns.First(Function(x) x.Name = Doc.aParams(m6Doc.eParámetros.Control)), m6Text)
                             .Texto = Doc.Documento
                         End With
                     End If

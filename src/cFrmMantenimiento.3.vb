@@ -15,7 +15,7 @@ Partial Friend Class cFrmMantenimiento
                                 ' A check value is stored as 1 when the cell text is "true" in any
                                 ' letter case, and as 0 for anything else, including an empty
                                 ' cell.
-                                Dim sValor As String = DirectCast(sender, m6Grid2).Item(.LinkDB)
+                                Dim sValor As String = DirectCast(sender, m6Grid2).Texto(.LinkDB)
                                 ' VB Or evaluates both sides, so every column's variable is still
                                 ' set after bFiltros is already True. bFiltros only records
                                 ' whether any call returned True.
@@ -28,7 +28,7 @@ Partial Friend Class cFrmMantenimiento
                                     ' the filter refresh. Otherwise only the "(Image)" marker is
                                     ' stored and the image goes through ImageSet, and neither call
                                     ' counts toward bFiltros.
-                                    If .Item(m6Picture.eParámetros.Color) = "S" Then
+                                    If .AParams(m6Picture.eParámetros.Color) = "S" Then
                                         bFiltros = bFiltros Or VariableSetGlobal(.LinkDB, .ColorImagen, False)
                                     Else
                                         VariableSetGlobal(.LinkDB, "(Image)", False)
@@ -38,7 +38,7 @@ Partial Friend Class cFrmMantenimiento
                             End With
                         ElseIf TypeOf Column Is m6Text Then
                             With DirectCast(Column, m6Text)
-                                Dim sValor As String = DirectCast(sender, m6Grid2).Item(.LinkDB)
+                                Dim sValor As String = DirectCast(sender, m6Grid2).Texto(.LinkDB)
                                 ' A code column is set on the connection and globally with True.
                                 ' The extra global set with False, which can raise the filter
                                 ' refresh, happens only inside a multiform.
@@ -82,13 +82,13 @@ Partial Friend Class cFrmMantenimiento
                     For Each Column As System.Windows.Controls.UserControl In .Columns
                         If TypeOf Column Is m6Check Then
                             With DirectCast(Column, m6Check)
-                                Dim sValor As String = DirectCast(sender, m6Grid2Card).Item(.LinkDB)
+                                Dim sValor As String = DirectCast(sender, m6Grid2Card).Texto(.LinkDB)
                                 If .VarSet Then bFiltros = bFiltros Or VariableSetGlobal(.LinkDB, IIf(sValor.ToLower = "true", 1, 0), False)
                             End With
                         ElseIf TypeOf Column Is m6Picture Then
                             With DirectCast(Column, m6Picture)
                                 If .VarSet Then
-                                    If .Item(m6Picture.eParámetros.Color) = "S" Then
+                                    If .AParams(m6Picture.eParámetros.Color) = "S" Then
                                         bFiltros = bFiltros Or VariableSetGlobal(.LinkDB, .ColorImagen, False)
                                     Else
                                         VariableSetGlobal(.LinkDB, "(Image)", False)
@@ -98,7 +98,7 @@ Partial Friend Class cFrmMantenimiento
                             End With
                         ElseIf TypeOf Column Is m6Text Then
                             With DirectCast(Column, m6Text)
-                                Dim sValor As String = DirectCast(sender, m6Grid2Card).Item(.LinkDB)
+                                Dim sValor As String = DirectCast(sender, m6Grid2Card).Texto(.LinkDB)
                                 If .Código Then
                                     _m6.Conexión.VariableSet(.LinkDB, sValor, False)
                                     VariableSetGlobal(.LinkDB, sValor, True)
@@ -136,7 +136,7 @@ Partial Friend Class cFrmMantenimiento
                             With DirectCast(Column, m6Text)
                                 ' sValor is used only for VarSet columns. Code columns take their
                                 ' value from sCódigo instead.
-                                Dim sValor As String = DirectCast(sender, m6TGrid).Item(.LinkDB)
+                                Dim sValor As String = DirectCast(sender, m6TGrid).Texto(.LinkDB)
                                 If .Código Then
                                     ' i counts only code columns. The first code column is passed
                                     ' position 1 of sCódigo split on "·", and the second is passed
@@ -189,7 +189,7 @@ Partial Friend Class cFrmMantenimiento
                 For Each ColumnC As System.Windows.Controls.UserControl In .Columns
                     If TypeOf ColumnC Is m6Check Then
                         With DirectCast(ColumnC, m6Check)
-                            Dim sValor As String = DirectCast(sender, m6Grid2).Item(.LinkDB)
+                            Dim sValor As String = DirectCast(sender, m6Grid2).Texto(.LinkDB)
                             ' Unlike the code-change path, a check value here is stored as the
                             ' cell text itself, not converted to 1 or 0.
                             If .VarSet Then VariableSetGlobal(.LinkDB, sValor, False)
@@ -197,7 +197,7 @@ Partial Friend Class cFrmMantenimiento
                     ElseIf TypeOf ColumnC Is m6Picture Then
                         With DirectCast(ColumnC, m6Picture)
                             If .VarSet Then
-                                If .Item(m6Picture.eParámetros.Color) = "S" Then
+                                If .AParams(m6Picture.eParámetros.Color) = "S" Then
                                     VariableSetGlobal(.LinkDB, .ColorImagen, False)
                                 Else
                                     VariableSetGlobal(.LinkDB, "(Image)", False)
@@ -207,7 +207,7 @@ Partial Friend Class cFrmMantenimiento
                         End With
                     ElseIf TypeOf ColumnC Is m6Text Then
                         With DirectCast(ColumnC, m6Text)
-                            Dim sValor As String = DirectCast(sender, m6Grid2).Item(.LinkDB)
+                            Dim sValor As String = DirectCast(sender, m6Grid2).Texto(.LinkDB)
                             If .Código Then
                                 _m6.Conexión.VariableSet(.LinkDB, sValor, False)
                                 VariableSetGlobal(.LinkDB, sValor, True)
@@ -250,13 +250,13 @@ Partial Friend Class cFrmMantenimiento
                 For Each ColumnC As System.Windows.Controls.UserControl In .Columns
                     If TypeOf ColumnC Is m6Check Then
                         With DirectCast(ColumnC, m6Check)
-                            Dim sValor As String = DirectCast(sender, m6Grid2Card).Item(.LinkDB)
+                            Dim sValor As String = DirectCast(sender, m6Grid2Card).Texto(.LinkDB)
                             If .VarSet Then VariableSetGlobal(.LinkDB, sValor, False)
                         End With
                     ElseIf TypeOf ColumnC Is m6Picture Then
                         With DirectCast(ColumnC, m6Picture)
                             If .VarSet Then
-                                If .Item(m6Picture.eParámetros.Color) = "S" Then
+                                If .AParams(m6Picture.eParámetros.Color) = "S" Then
                                     VariableSetGlobal(.LinkDB, .ColorImagen, False)
                                 Else
                                     VariableSetGlobal(.LinkDB, "(Image)", False)
@@ -266,7 +266,7 @@ Partial Friend Class cFrmMantenimiento
                         End With
                     ElseIf TypeOf ColumnC Is m6Text Then
                         With DirectCast(ColumnC, m6Text)
-                            Dim sValor As String = DirectCast(sender, m6Grid2Card).Item(.LinkDB)
+                            Dim sValor As String = DirectCast(sender, m6Grid2Card).Texto(.LinkDB)
                             If .Código Then
                                 _m6.Conexión.VariableSet(.LinkDB, sValor, False)
                                 VariableSetGlobal(.LinkDB, sValor, True)

@@ -297,7 +297,7 @@ Partial Friend Class cFrmMantenimiento
             Case "Apagar"
 
                 ' /p turns the machine off at once and /f closes running programs without asking.
-                Shell("shutdown /p /f", AppWinStyle.MinimizedFocus)
+                Microsoft.VisualBasic.Shell("shutdown /p /f", AppWinStyle.MinimizedFocus)
 
             Case "BoxOK", "BoxESC"
 

@@ -246,7 +246,7 @@ Partial Friend Class cFrmMantenimiento
                     Mdi.M6LNK = False
                     ' The item list is reloaded before Value is set, so the returned value can be
                     ' matched against the current items.
-                    .Elementos = _m6.Conexión.DeSPaTable(.Parámetro(m6CheckList.eParámetros.LinkDBSel), False)
+                    .Elementos = _m6.Conexión.DeSPaTable(.AParams(m6CheckList.eParámetros.LinkDBSel), False)
                     .Value = _m6.Conexión.M6Global.VariableGet(.LinkDB, True)
                     ' A failed login ends the method here, which skips the toolbar, focus and
                     ' refresh steps below.
@@ -346,7 +346,7 @@ Partial Friend Class cFrmMantenimiento
             With ctl
                 If Mdi.M6LNK Then
                     Mdi.M6LNK = False
-                    .Table = _m6.Conexión.DeSPaTable(ctl.Parámetro(m6Gantt.eParámetros.LinkDBSel), False)
+                    .Table = _m6.Conexión.DeSPaTable(ctl.aParams(m6Gantt.eParámetros.LinkDBSel), False)
                     If _m6.Conexión.M6Global.VariableGet("m6LoginResult", False) <> "0" Then
                         Acció("LogOutToken")
                         Exit Sub
@@ -358,7 +358,7 @@ Partial Friend Class cFrmMantenimiento
             VariableSetGlobal("m6ControlLink", ctl.LinkDB, False)
             With ctl
                 ' This table reloads on every return, whether or not M6LNK is set.
-                .Table = _m6.Conexión.DeSPaTable(.Parámetro(m6Schedulle.eParámetros.LinkDBSel), False)
+                .Table = _m6.Conexión.DeSPaTable(.aParams(m6Schedulle.eParámetros.LinkDBSel), False)
                 If _m6.Conexión.M6Global.VariableGet("m6LoginResult", False) <> "0" Then
                     Acció("LogOutToken")
                     Exit Sub

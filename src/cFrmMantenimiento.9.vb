@@ -77,13 +77,13 @@ Partial Friend Class cFrmMantenimiento
                         ' check. The Tag holds "Columna·n", where n is the negated Boolean
                         ' NewLine. True converts to -1 in VB, so True gives 1 and False gives 0.
                         ' Column 2 on a new line gives "2·1".
-                        If String.IsNullOrEmpty(.Item(m6Text.eParámetros.LinkDBDesc)) Then
+                        If String.IsNullOrEmpty(.AParams(m6Text.eParámetros.LinkDBDesc)) Then
                             .Tag = _Control.Columna.ToString + "·" + (-CType(_Control.NewLine, Integer)).ToString
                         Else
                             ' When a linked description field exists but has no size, the second
                             ' Tag field is forced to -1 whatever NewLine says. For example Columna
                             ' 2 gives "2·-1".
-                            If .Item(m6Text.eParámetros.TamañoDesc) = "0" Or String.IsNullOrEmpty(.Item(m6Text.eParámetros.TamañoDesc)) Then
+                            If .AParams(m6Text.eParámetros.TamañoDesc) = "0" Or String.IsNullOrEmpty(.AParams(m6Text.eParámetros.TamañoDesc)) Then
                                 .Tag = _Control.Columna.ToString + "·" + (-1).ToString
                             Else
                                 .Tag = _Control.Columna.ToString + "·" + (-CType(_Control.NewLine, Integer)).ToString
@@ -309,7 +309,7 @@ Partial Friend Class cFrmMantenimiento
                         .SubLinks = _Control.Defecto
                         ' Only an exact uppercase "S" shows the label. Item depends on Params
                         ' being set above.
-                        .ShowLabel = .Item(m6Button.eParámetros.ShowLabel) = "S"
+                        .ShowLabel = .aParams(m6Button.eParámetros.ShowLabel) = "S"
                         ' A missing image leaves Imagen as Nothing. Otherwise the stored bytes are
                         ' wrapped in a MemoryStream.
                         If IsNothing(_Control.Imagen) Then

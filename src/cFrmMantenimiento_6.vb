@@ -26,7 +26,7 @@ Partial Class cFrmMantenimiento : Inherits cFrm
                                 ' "S" means the picture holds a colour, so the colour value itself
                                 ' is stored. Otherwise the variable gets the "(Image)" marker and
                                 ' the bitmap is stored separately under the same name.
-                                If .Item(m6Picture.eParámetros.Color) = "S" Then
+                                If .AParams(m6Picture.eParámetros.Color) = "S" Then
                                     VariableSetGlobal(.LinkDB, .ColorImagen, False)
                                 Else
                                     VariableSetGlobal(.LinkDB, "(Image)", False)
@@ -81,7 +81,7 @@ Partial Class cFrmMantenimiento : Inherits cFrm
                     ElseIf TypeOf c Is m6Picture Then
                         With CType(c, m6Picture)
                             If .VarSet Then
-                                If .Item(m6Picture.eParámetros.Color) = "S" Then
+                                If .AParams(m6Picture.eParámetros.Color) = "S" Then
                                     VariableSetGlobal(.LinkDB, .ColorImagen, False)
                                 Else
                                     VariableSetGlobal(.LinkDB, "(Image)", False)
@@ -206,7 +206,7 @@ Partial Class cFrmMantenimiento : Inherits cFrm
                 ElseIf TypeOf c Is m6Picture Then
                     With CType(c, m6Picture)
                         If .VarSet Then
-                            If .Item(m6Picture.eParámetros.Color) = "S" Then
+                            If .AParams(m6Picture.eParámetros.Color) = "S" Then
                                 VariableSetGlobal(.LinkDB, .ColorImagen, False)
                             Else
                                 VariableSetGlobal(.LinkDB, "(Image)", False)
@@ -488,7 +488,7 @@ Partial Class cFrmMantenimiento : Inherits cFrm
             End If
 
             If Not String.IsNullOrEmpty(.LinkDB) Then
-                If .Item(m6Picture.eParámetros.Color) = "S" Then
+                If .AParams(m6Picture.eParámetros.Color) = "S" Then
                     _m6.Conexión.VariableSet(.LinkDB, .ColorImagen, False)
                     ' Only the colour branch can trigger Código_Changed; the image branch ignores
                     ' VariableSetGlobal's result.

@@ -278,7 +278,7 @@ Friend Class cFrmPatro
             For Each m6Control As UserControl In m6Grid.Columns
                 If TypeOf m6Control Is m6Check Then
                     Dim m6Check As m6Check = m6Control
-                    Dim sValor As String = m6Grid.Columna(m6Check.LinkDB)
+                    Dim sValor As String = m6Grid.Texto(m6Check.LinkDB)
                     If m6Check.VarSet Then
                         ' Grid check cells are compared with "true" ignoring case. Any other
                         ' value, including an empty one, publishes 0.
@@ -287,7 +287,7 @@ Friend Class cFrmPatro
                 ElseIf TypeOf m6Control Is m6Picture Then
                     Dim m6Picture As m6Picture = m6Control
                     If m6Picture.VarSet Then
-                        If m6Picture.Parámetros(m6Picture.eParámetros.Color) = "S" Then
+                        If m6Picture.AParams(m6Picture.eParámetros.Color) = "S" Then
                             Me.VariableSetGlobal(m6Picture.LinkDB, m6Picture.ColorImagen)
                         Else
                             Me.VariableSetGlobal(m6Picture.LinkDB, "(Image)")
@@ -296,7 +296,7 @@ Friend Class cFrmPatro
                     End If
                 ElseIf TypeOf m6Control Is m6Text Then
                     Dim m6Text As m6Text = m6Control
-                    Dim sValor As String = m6Grid.Columna(m6Text.LinkDB)
+                    Dim sValor As String = m6Grid.Texto(m6Text.LinkDB)
                     If m6Text.Código Then
                         _m6.Conexión.VariableSet(m6Text.LinkDB, sValor)
                         ' Code columns are published twice, once with the extra True argument and
@@ -341,14 +341,14 @@ Friend Class cFrmPatro
             For Each m6Control As UserControl In m6Grid.Columns
                 If TypeOf m6Control Is m6Check Then
                     Dim m6Check As m6Check = m6Control
-                    Dim sValor As String = m6Grid.Columna(m6Check.LinkDB)
+                    Dim sValor As String = m6Grid.Texto(m6Check.LinkDB)
                     If m6Check.VarSet Then
                         Me.VariableSetGlobal(m6Check.LinkDB, sValor)
                     End If
                 ElseIf TypeOf m6Control Is m6Picture Then
                     Dim m6Picture As m6Picture = m6Control
                     If m6Picture.VarSet Then
-                        If m6Picture.Parámetros(m6Picture.eParámetros.Color) = "S" Then
+                        If m6Picture.AParams(m6Picture.eParámetros.Color) = "S" Then
                             Me.VariableSetGlobal(m6Picture.LinkDB, m6Picture.ColorImagen)
                         Else
                             Me.VariableSetGlobal(m6Picture.LinkDB, "(Image)")
@@ -357,7 +357,7 @@ Friend Class cFrmPatro
                     End If
                 ElseIf TypeOf m6Control Is m6Text Then
                     Dim m6Text As m6Text = m6Control
-                    Dim sValor As String = m6Grid.Columna(m6Text.LinkDB)
+                    Dim sValor As String = m6Grid.Texto(m6Text.LinkDB)
                     If m6Text.Código Then
                         _m6.Conexión.VariableSet(m6Text.LinkDB, sValor)
                         Me.VariableSetGlobal(m6Text.LinkDB, sValor, True)
@@ -467,14 +467,14 @@ Friend Class cFrmPatro
             For Each m6Control As UserControl In m6Grid.Columns
                 If TypeOf m6Control Is m6Check Then
                     Dim m6Check As m6Check = m6Control
-                    Dim sValor As String = m6Grid.Columna(m6Check.LinkDB)
+                    Dim sValor As String = m6Grid.Texto(m6Check.LinkDB)
                     If m6Check.VarSet Then
                         Me.VariableSetGlobal(m6Check.LinkDB, sValor)
                     End If
                 ElseIf TypeOf m6Control Is m6Picture Then
                     Dim m6Picture As m6Picture = m6Control
                     If m6Picture.VarSet Then
-                        If m6Picture.Parámetros(m6Picture.eParámetros.Color) = "S" Then
+                        If m6Picture.AParams(m6Picture.eParámetros.Color) = "S" Then
                             Me.VariableSetGlobal(m6Picture.LinkDB, m6Picture.ColorImagen)
                         Else
                             Me.VariableSetGlobal(m6Picture.LinkDB, "(Image)")
@@ -483,7 +483,7 @@ Friend Class cFrmPatro
                     End If
                 ElseIf TypeOf m6Control Is m6Text Then
                     Dim m6Text As m6Text = m6Control
-                    Dim sValor As String = m6Grid.Columna(m6Text.LinkDB)
+                    Dim sValor As String = m6Grid.Texto(m6Text.LinkDB)
                     If m6Text.Código Then
                         _m6.Conexión.VariableSet(m6Text.LinkDB, sValor)
                         Me.VariableSetGlobal(m6Text.LinkDB, sValor, True)
@@ -508,14 +508,14 @@ Friend Class cFrmPatro
             For Each m6Control As UserControl In m6Grid.Columns
                 If TypeOf m6Control Is m6Check Then
                     Dim m6Check As m6Check = m6Control
-                    Dim sValor As String = m6Grid.Columna(m6Check.LinkDB)
+                    Dim sValor As String = m6Grid.Texto(m6Check.LinkDB)
                     If m6Check.VarSet Then
                         Me.VariableSetGlobal(m6Check.LinkDB, sValor)
                     End If
                 ElseIf TypeOf m6Control Is m6Picture Then
                     Dim m6Picture As m6Picture = m6Control
                     If m6Picture.VarSet Then
-                        If m6Picture.Parámetros(m6Picture.eParámetros.Color) = "S" Then
+                        If m6Picture.AParams(m6Picture.eParámetros.Color) = "S" Then
                             Me.VariableSetGlobal(m6Picture.LinkDB, m6Picture.ColorImagen)
                         Else
                             Me.VariableSetGlobal(m6Picture.LinkDB, "(Image)")
@@ -524,7 +524,7 @@ Friend Class cFrmPatro
                     End If
                 ElseIf TypeOf m6Control Is m6Text Then
                     Dim m6Text As m6Text = m6Control
-                    Dim sValor As String = m6Grid.Columna(m6Text.LinkDB)
+                    Dim sValor As String = m6Grid.Texto(m6Text.LinkDB)
                     If m6Text.Código Then
                         _m6.Conexión.VariableSet(m6Text.LinkDB, sValor)
                         Me.VariableSetGlobal(m6Text.LinkDB, sValor, True)

@@ -57,7 +57,7 @@ Partial Friend Class cFrmReport
         _m6.Conexión.M6 = False
 
         If DtTaulaMig.Rows.Count > 0 Then
-            Return DtTaulaMig(0)(0).ToString()
+            Return DtTaulaMig.Rows(0)(0).ToString()
         End If
         Return ""
 

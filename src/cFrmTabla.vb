@@ -32,7 +32,7 @@ Class cFrmTabla
 				If TypeOf (ce) Is m6Check Then
 					With CType(ce, m6Check)
 						Dim s As String
-						s = .Item(.LinkDB)
+						s = _frm.m6Grid(.LinkDB)
 						If .VarSet Then
 							' Only a case-insensitive "true" stores 1; any other value stores
 							' 0.
@@ -42,7 +42,7 @@ Class cFrmTabla
 				ElseIf TypeOf (ce) Is m6Picture Then
 					With CType(ce, m6Picture)
 						If .VarSet Then
-							If .Item(m6Picture.eParámetros.Color) = "S" Then
+							If .AParams(m6Picture.eParámetros.Color) = "S" Then
 								VariableSetGlobal(.LinkDB, CStr(.ColorImagen), False)
 							Else
 								VariableSetGlobal(.LinkDB, "(Image)", False)
@@ -53,7 +53,7 @@ Class cFrmTabla
 				ElseIf TypeOf (ce) Is m6Text Then
 					With CType(ce, m6Text)
 						Dim s As String
-						s = .Item(.LinkDB)
+						s = _frm.m6Grid(.LinkDB)
 						If .Código Then
 							_m6.Conexión.VariableSet(.LinkDB, s, False)
 							VariableSetGlobal(.LinkDB, s, True) 'La declara si no existeix abans !!!!

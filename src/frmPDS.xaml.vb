@@ -287,7 +287,7 @@ Public Class frmPDS
                 With CType(cnx, m6Picture)
                     ' File "S" gives "F", an external image whose field value is used as a path or
                     ' URL. Anything else gives "I", image data held in the column.
-                    If .LinkDB = sColumna Then _frmt = IIf(.Item(m6Picture.eParámetros.File) = "S", "F", "I") : Exit For
+                    If .LinkDB = sColumna Then _frmt = IIf(.AParams(m6Picture.eParámetros.File) = "S", "F", "I") : Exit For
                 End With
             ElseIf TypeOf cnx Is m6Link Then
                 If CType(cnx, m6Link).LinkDB = sColumna Then _frmt = "Center" : Exit For

@@ -287,7 +287,7 @@ Partial Public Class m6Grid2
                     Dim Picture = CType(Ctr, m6Picture)
                     ' A Color parameter of "S" shows the value as a colour swatch. Any other value
                     ' shows an image sized to Tamaño.
-                    If Picture.Item(m6Picture.eParámetros.Color) = "S" Then
+                    If Picture.AParams(m6Picture.eParámetros.Color) = "S" Then
                         Dim Col As New GridColumn
                         Dim Tmp As New DataTemplate
 

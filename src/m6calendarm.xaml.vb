@@ -19,7 +19,7 @@ Public Class m6CalendarM
     ''' <summary>
     ''' _SóloLectura starts True, so clicks do nothing until Editable is set.
     ''' </summary>
-    Dim _Año%, _Mes%, _CalendarDCurso As CalendarD = Nothing, _SóloLectura As Boolean = True
+    Dim _Año As Integer, _Mes As Integer, _CalendarDCurso As CalendarD = Nothing, _SóloLectura As Boolean = True
 
     Public Property Año() As Integer
         Get
