@@ -290,7 +290,7 @@ Partial Friend Class cFrmMantenimiento
     End Sub
 
     Private Sub m6Gantt_Actualizar(sender As Object, sAcción As String, sElementoID As String, sID As String, dInicio As Date, dFin As Date, sTexto As String, nColor As Integer)
-        With CType(sender, Datos.m6Gantt)
+        With CType(sender, m6Gantt)
             _m6.Conexión.VariableSet("m6Gantt_ElementoID", sElementoID, False)
             _m6.Conexión.VariableSet("m6Gantt_Inicio", dInicio, False)
             _m6.Conexión.VariableSet("m6Gantt_Fin", dFin, False)

@@ -8,7 +8,7 @@ Public Class frmReport
 
         '    ''declaro el reportViewer
         With rv
-            .BackColor = Drawing.Color.White
+            .BackColor = System.Drawing.Color.White
             .BorderStyle = System.Windows.Forms.BorderStyle.None
             ' Remote mode has the viewer process reports on a report server, not locally.
             .ProcessingMode = Microsoft.Reporting.WinForms.ProcessingMode.Remote

@@ -848,40 +848,40 @@ Public Class m6DataRW
                 With CType(uc, m6Text)
                     If .DataModificado Then
                         .DataModificado = False
-                        Me.m6Grid.UpdRow(uc)
+                        Me.m6Grid.UpdRow(CType(uc, m6Text))
                     End If
                 End With
             ElseIf TypeOf uc Is m6Picture Then
                 With CType(uc, m6Picture)
                     If .DataModificado Then
                         .DataModificado = False
-                        Me.m6Grid.UpdRow(uc)
+                        Me.m6Grid.UpdRow(CType(uc, m6Picture))
                     End If
                 End With
             ElseIf TypeOf uc Is m6Doc Then
                 With CType(uc, m6Doc)
                     If .DataModificado Then
                         .DataModificado = False
-                        Me.m6Grid.UpdRow(uc)
+                        Me.m6Grid.UpdRow(CType(uc, m6Doc))
                     End If
                 End With
             ElseIf TypeOf uc Is m6Gauge Then
                 With CType(uc, m6Gauge)
                     If .DataModificado Then
                         .DataModificado = False
-                        Me.m6Grid.UpdRow(uc)
+                        Me.m6Grid.UpdRow(CType(uc, m6Gauge))
                     End If
                 End With
             ElseIf TypeOf uc Is m6Check Then
                 With CType(uc, m6Check)
                     If .DataModificado Then
                         .DataModificado = False
-                        Me.m6Grid.UpdRow(uc)
+                        Me.m6Grid.UpdRow(CType(uc, m6Check))
                     End If
                 End With
             ElseIf TypeOf uc Is m6Link Then
                 With CType(uc, m6Link)
-                    Me.m6Grid.UpdRow(uc)
+                    Me.m6Grid.UpdRow(CType(uc, m6Link))
                 End With
             End If
         Next

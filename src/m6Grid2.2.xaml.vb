@@ -67,14 +67,14 @@ Partial Public Class m6Grid2
             ' This is the constructor's default. It stops after storing and splitting, so it
             ' leaves the view's drag, grouping and count settings as they are.
             If value = "m6Grid····················" Then Exit Property
-            view.AllowDragDrop = _AParams(eParámetros.AllowDragDrop) = "S"
+            view.AllowDragDrop = _AParams(eParámetros.DragDrop) = "S"
             ' "S" in this field hides the groups check and turns grouping off.
-            If _AParams(eParámetros.ShowGroupsCheck) = "S" Then
+            If _AParams(eParámetros.NoGroup) = "S" Then
                 chkGroups.Visibility = Visibility.Collapsed
                 view.AllowGrouping = False
                 view.ShowGroupPanel = False
             End If
-            If _AParams(eParámetros.Count_check) = "S" Then
+            If _AParams(eParámetros.NoTotal) = "S" Then
                 chkSumC.Visibility = Visibility.Collapsed
                 view.AllowCountTotalSummary = False
             End If
