@@ -292,7 +292,7 @@ Friend Class cFrmBrowser
                                         If Not IsNothing(ctr.Imagen) Then
                                             ' The stored image is written beside the page, as
                                             ' c_<ID>_archivos\image001.png.
-                                            System.Drawing.Image.FromStream(New System.IO.MemoryStream(ctr.Imagen)).Save(_Ruta & _Hlp.Replace(".htm", "") & "_archivos\image001.png", Drawing.Imaging.ImageFormat.Png)
+                                            System.Drawing.Image.FromStream(New System.IO.MemoryStream(ctr.Imagen)).Save(_Ruta & _Hlp.Replace(".htm", "") & "_archivos\image001.png", System.Drawing.Imaging.ImageFormat.Png)
                                         End If
                                         Espera(_Ruta & _Hlp, _Label)
                                     Catch ex As Exception
