@@ -80,9 +80,9 @@ Partial Friend Class cFrmMantenimiento
             ' Reset before the check procedure so an answer from an earlier run is not reused. If
             ' it stays None, no question was asked and saving continues. Otherwise only Yes
             ' continues, and m6Acción stays "OK".
-            _m6Box = DialogResult.None
+            _m6Box = System.Windows.Forms.DialogResult.None
             Me.ActualitzarControls(sSP, Nothing, False)
-            If _m6Box <> DialogResult.None Then
+            If _m6Box <> System.Windows.Forms.DialogResult.None Then
                 bOk = (_m6Box = MsgBoxResult.Yes)
             End If
         End If
@@ -137,9 +137,9 @@ Partial Friend Class cFrmMantenimiento
         Dim iRtn As Integer = -1
         _m6.Conexión.VariableSet("m6Acción", "OK", False)
         If Not String.IsNullOrEmpty(sSP) Then
-            _m6Box = DialogResult.None
+            _m6Box = System.Windows.Forms.DialogResult.None
             Me.ActualitzarControls(sSP, Nothing, False)
-            If _m6Box <> DialogResult.None Then
+            If _m6Box <> System.Windows.Forms.DialogResult.None Then
                 bOk = (_m6Box = MsgBoxResult.Yes)
             End If
         End If
@@ -246,7 +246,7 @@ Partial Friend Class cFrmMantenimiento
                     Mdi.M6LNK = False
                     ' The item list is reloaded before Value is set, so the returned value can be
                     ' matched against the current items.
-                    .Elementos = _m6.Conexión.DeSPaTable(.Parámetro(m6CheckList.eParámetros.LinkDBSel), False)
+                    .Elementos = _m6.Conexión.DeSPaTable(.AParams(m6CheckList.eParámetros.LinkDBSel), False)
                     .Value = _m6.Conexión.M6Global.VariableGet(.LinkDB, True)
                     ' A failed login ends the method here, which skips the toolbar, focus and
                     ' refresh steps below.
@@ -346,7 +346,7 @@ Partial Friend Class cFrmMantenimiento
             With ctl
                 If Mdi.M6LNK Then
                     Mdi.M6LNK = False
-                    .Table = _m6.Conexión.DeSPaTable(ctl.Parámetro(m6Gantt.eParámetros.LinkDBSel), False)
+                    .Table = _m6.Conexión.DeSPaTable(ctl.aParams(m6Gantt.eParámetros.LinkDBSel), False)
                     If _m6.Conexión.M6Global.VariableGet("m6LoginResult", False) <> "0" Then
                         Acció("LogOutToken")
                         Exit Sub
@@ -358,7 +358,7 @@ Partial Friend Class cFrmMantenimiento
             VariableSetGlobal("m6ControlLink", ctl.LinkDB, False)
             With ctl
                 ' This table reloads on every return, whether or not M6LNK is set.
-                .Table = _m6.Conexión.DeSPaTable(.Parámetro(m6Schedulle.eParámetros.LinkDBSel), False)
+                .Table = _m6.Conexión.DeSPaTable(.aParams(m6Schedulle.eParámetros.LinkDBSel), False)
                 If _m6.Conexión.M6Global.VariableGet("m6LoginResult", False) <> "0" Then
                     Acció("LogOutToken")
                     Exit Sub
