@@ -11,6 +11,11 @@ Namespace DevExpress.Data
     Public Enum UnboundColumnType
         [Boolean]
     End Enum
+
+    Public Enum ColumnSortOrder
+        None
+        Ascending
+    End Enum
 End Namespace
 
 Namespace DevExpress.Export
@@ -39,12 +44,5 @@ End Namespace
 Namespace DevExpress.XtraEditors.DXErrorProvider
     Public Enum ErrorType
         Critical
-    End Enum
-End Namespace
-
-Namespace DevExpress.Data
-    Public Enum ColumnSortOrder
-        None
-        Ascending
     End Enum
 End Namespace
