@@ -411,7 +411,7 @@ Namespace Datos
                 .Controles = LeerFormControles(sServer, sFailover, sBDD, nForm, nIdioma, sPerfil, sModelo),
                 .Opciones = LeerFormOpciones2(sServer, sFailover, sBDD, nForm, nIdioma, sPerfil, sModelo, sUser, sEmpresa),
                 .OpcionesUsuario = Leer(Of OpcionUsuario)(sServer, sFailover, sBDD, "SELECT * FROM m6Entorno WHERE Form=@Form AND Perfil=@Perfil AND Usuario=@Usuario ORDER BY Nombre", P("Form", nForm), P("Perfil", sPerfil), P("Usuario", sUser)),
-                .Panels = Leer(Of Panel)(sServer, sFailover, sBDD, "SELECT * FROM m6Panel WHERE Form=@Form ORDER BY Col, Row", P("Form", nForm)),
+                .Panels = Leer(Of Panel)(sServer, sFailover, sBDD, "SELECT * FROM m6Panel WHERE Form=@Form ORDER BY Col, [Row]", P("Form", nForm)),
                 .Dashboards = Leer(Of Dashboard)(sServer, sFailover, sBDD, "SELECT * FROM m6Dashboard WHERE Form=@Form ORDER BY Fila, Columna", P("Form", nForm)),
                 .MultiForms = Leer(Of MultiForm)(sServer, sFailover, sBDD, "SELECT * FROM m6MultiForm WHERE FormPadre=@Form ORDER BY Fila, Columna", P("Form", nForm)),
                 .WorkFlows = Leer(Of WorkFlow)(sServer, sFailover, sBDD, "SELECT * FROM m6WorkFlow WHERE Form=@Form ORDER BY Proceso", P("Form", nForm))
