@@ -15,7 +15,6 @@ Class MainWindow
     ''' Handle of the next screen. ShowFrm moves it on once a new screen is added.
     ''' </summary>
     Friend _MdiHandle As Integer = 1
-    Friend ADFSServer As String = ""
     Friend BtnMotor As Object = Nothing
     Friend Codi As String = ""
     Friend GridPrinter As m6Grid = Nothing
@@ -66,6 +65,12 @@ Class MainWindow
             mnOpciones.Visible(0, value.CanClose)
             Formularis()
         End Set
+    End Property
+
+    Friend ReadOnly Property ADFSServer As String
+        Get
+            Return _M6Global.ADFSServer()
+        End Get
     End Property
 
     Friend ReadOnly Property MenuShow As Boolean
@@ -124,19 +129,18 @@ Class MainWindow
             .Tipus = cTipus
             .Form = nForm
             .Handle = _MdiHandle
-            .HandleOrigen = IIf(IsNothing(_ActiveMdiChild), -1, _ActiveMdiChild?.Handle)
             .Mdi = Me
             .MenúTítulo = sTítulo
             .MenúTítuloPerfil = nTítuloPerfil
             If IsNothing(_ActiveMdiChild) Then
                 .VariablesReset(_M6Global.Variables)
             Else
+                .HandleOrigen = _ActiveMdiChild.Handle
                 .VariablesReset(_ActiveMdiChild.Variables)
             End If
         End With
         ShowFrm(f, True)
         If Not String.IsNullOrEmpty(sLink) Then f.Acció(sLink)
-        If Not lActivar AndAlso Not IsNothing(GetForm(f.HandleOrigen)) Then GetForm(f.HandleOrigen).Show(False)
     End Sub
 
     ''' <summary>
@@ -309,11 +313,10 @@ Class MainWindow
 
         Rutinas.UserLogin = sUserLogin
         Rutinas.Perfil = sPerfil
-        oGlobal.VariablesReset(_M6Global.Variables)
         TancarForms()
+        If _Login Then _M6Global.Logout()
         M6Global = oGlobal
         _Login = True
-        ADFSServer = _M6Global.ADFSServer()
 
         _M6Global.EjecutarLogIn()
         btnFavorito.IsEnabled = Not IsNothing(_M6Global.DatosPerfil) AndAlso _M6Global.DatosPerfil.Entornos.Where(Function(y) y.Nombre.StartsWith("Menú:")).Count > 0
@@ -448,11 +451,16 @@ Class MainWindow
         With f
             .Connexió = New m6ConexiónDB(_M6Global, False)
             .Tipus = "?"c
-            .Form = IIf(IsNothing(fOrigen), 0, fOrigen?.Form)
             .Handle = _MdiHandle
-            .HandleOrigen = IIf(IsNothing(fOrigen), -1, fOrigen?.Handle)
             .Mdi = Me
-            If Not IsNothing(fOrigen) Then .VariablesReset(fOrigen.Variables)
+            If IsNothing(fOrigen) Then
+                .Form = 0
+                .VariablesReset(_M6Global.Variables)
+            Else
+                .Form = fOrigen.Form
+                .HandleOrigen = fOrigen.Handle
+                .VariablesReset(fOrigen.Variables)
+            End If
         End With
         ShowFrm(f, True)
     End Sub
@@ -507,8 +515,8 @@ Class MainWindow
             .Tipus = " "c
             .Form = nForm
             .Handle = _MdiHandle
-            .HandleOrigen = IIf(IsNothing(_ActiveMdiChild), -1, _ActiveMdiChild?.Handle)
             .Mdi = Me
+            If Not IsNothing(_ActiveMdiChild) Then .HandleOrigen = _ActiveMdiChild.Handle
             .VariablesReset(_M6Global.Variables)
         End With
         ShowFrm(f, True)
