@@ -132,12 +132,10 @@ Class MainWindow
             .Mdi = Me
             .MenúTítulo = sTítulo
             .MenúTítuloPerfil = nTítuloPerfil
-            If IsNothing(_ActiveMdiChild) Then
-                .VariablesReset(_M6Global.Variables)
-            Else
-                .HandleOrigen = _ActiveMdiChild.Handle
-                .VariablesReset(_ActiveMdiChild.Variables)
-            End If
+            If Not IsNothing(_ActiveMdiChild) Then .HandleOrigen = _ActiveMdiChild.Handle
+            ' The session store holds the variables of the screen on show, including link
+            ' variables its caller has just applied.
+            .VariablesReset(_M6Global.Variables)
         End With
         ShowFrm(f, True)
         If Not String.IsNullOrEmpty(sLink) Then f.Acció(sLink)
@@ -455,12 +453,11 @@ Class MainWindow
             .Mdi = Me
             If IsNothing(fOrigen) Then
                 .Form = 0
-                .VariablesReset(_M6Global.Variables)
             Else
                 .Form = fOrigen.Form
                 .HandleOrigen = fOrigen.Handle
-                .VariablesReset(fOrigen.Variables)
             End If
+            .VariablesReset(_M6Global.Variables)
         End With
         ShowFrm(f, True)
     End Sub
