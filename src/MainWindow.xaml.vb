@@ -58,7 +58,7 @@ Class MainWindow
             If Not IsNothing(value.Connexió.DatosForm.Opciones) Then
                 For Each oOpción As Datos.Datos.Opcion In value.Connexió.DatosForm.Opciones
                     If oOpción.Form > 0 Then
-                        mnOpciones.AddItem(oOpción.Descripcion, oOpción.TipoForm & oOpción.Form.ToString, IIf(IsNothing(oOpción.Imagen), Nothing, New IO.MemoryStream(oOpción.Imagen)), oOpción.Defecto)
+                        mnOpciones.AddItem(oOpción.Descripcion, oOpción.TipoForm & oOpción.Form.ToString, If(IsNothing(oOpción.Imagen), Nothing, New IO.MemoryStream(oOpción.Imagen)), oOpción.Defecto)
                     End If
                 Next
             End If
@@ -91,8 +91,9 @@ Class MainWindow
         Logos()
         IsWindow(False)
 
+        Dim nTítulo As Integer = _M6Global.TítuloPrincipal()
         Dim nForm As Integer = _M6Global.FormPrincipal()
-        Opció(_M6Global.LeerForm(nForm).Tipo, nForm, True, "", 0, "", _M6Global.TítuloPrincipal())
+        Opció(_M6Global.LeerForm(nForm).Tipo, nForm, True, "", 0, "", nTítulo)
     End Sub
 
     Private Sub MainWindow_Closing(sender As Object, e As CancelEventArgs) Handles Me.Closing
@@ -322,8 +323,9 @@ Class MainWindow
         btnUsers.Visibility = btnVars.Visibility
         btnNoVisible.Visibility = btnVars.Visibility
 
+        Dim nTítulo As Integer = _M6Global.TítuloPrincipal()
         Dim nForm As Integer = _M6Global.FormPrincipal()
-        Opció(_M6Global.LeerForm(nForm).Tipo, nForm, True, "", 0, "", _M6Global.TítuloPrincipal())
+        Opció(_M6Global.LeerForm(nForm).Tipo, nForm, True, "", 0, "", nTítulo)
 
         _M6Global.MensajeM6Tarea()
         If _M6Global.MensajeM6Leer().Rows.Count > 0 Then
@@ -345,8 +347,9 @@ Class MainWindow
         btnUsers.Visibility = Visibility.Collapsed
         btnNoVisible.Visibility = Visibility.Collapsed
 
+        Dim nTítulo As Integer = _M6Global.TítuloPrincipal()
         Dim nForm As Integer = _M6Global.FormPrincipal()
-        Opció(_M6Global.LeerForm(nForm).Tipo, nForm, True, "", 0, "", _M6Global.TítuloPrincipal())
+        Opció(_M6Global.LeerForm(nForm).Tipo, nForm, True, "", 0, "", nTítulo)
     End Sub
 
     Private Sub TancarForms()
@@ -410,8 +413,8 @@ Class MainWindow
             oLogos = Datos.Datos.LeerLogos(Rutinas.ServerSQL, Rutinas.Failover, Rutinas.BDD, Rutinas.Aplicación)
         End If
         If Not IsNothing(oLogos) Then
-            imgLogo1.Source = IIf(IsNothing(oLogos.Logo1), Nothing, Rutinas.byteArrayToImage(oLogos.Logo1))
-            imgLogo2.Source = IIf(IsNothing(oLogos.Logo2), Nothing, Rutinas.byteArrayToImage(oLogos.Logo2))
+            imgLogo1.Source = If(IsNothing(oLogos.Logo1), Nothing, Rutinas.byteArrayToImage(oLogos.Logo1))
+            imgLogo2.Source = If(IsNothing(oLogos.Logo2), Nothing, Rutinas.byteArrayToImage(oLogos.Logo2))
         End If
     End Sub
 
