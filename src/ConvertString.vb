@@ -10,7 +10,7 @@ Public Class ConvertStringVisibility
     Implements IValueConverter
 
     Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.Convert
-        Return IIf(AStr(value) = AStr(parameter), Visibility.Visible, Visibility.Collapsed)
+        Return IIf(CStr(value) = CStr(parameter), Visibility.Visible, Visibility.Collapsed)
     End Function
 
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
@@ -25,7 +25,7 @@ Public Class ConvertStringFigure
     Implements IValueConverter
 
     Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.Convert
-        Select Case AStr(value)
+        Select Case CStr(value)
             Case "A"
                 Return Geometry.Parse("M0,6 L4,0 L8,6 Z")
             Case "D"
