@@ -55,6 +55,25 @@ Namespace Datos
             Public Property ISO() As String
         End Class
 
+        Public Class ColorM
+            Public Property R() As Byte
+            Public Property G() As Byte
+            Public Property B() As Byte
+        End Class
+
+        Public Class ColoresM
+            Public Property Back1() As ColorM
+            Public Property Back2() As ColorM
+            Public Property Back3() As ColorM
+            Public Property Back4() As ColorM
+            Public Property Fore1() As ColorM
+        End Class
+
+        Public Class Logos
+            Public Property Logo1() As Byte()
+            Public Property Logo2() As Byte()
+        End Class
+
         Public Class Mensaje
             Public Property Mensaje() As String
             Public Property Name() As String

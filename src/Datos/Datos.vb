@@ -317,6 +317,33 @@ Namespace Datos
         End Function
 #End Region
 
+#Region "Aspecto"
+        ''' <summary>
+        ''' The colours of the application: one row of m6Colores a colour (Back1..Back4, Fore1); a
+        ''' colour without a row stays Nothing.
+        ''' </summary>
+        Public Function LeerColores(sServer As String, sFailover As String, sBDD As String, sAplicacion As String) As ColoresM
+            Dim oColores As New ColoresM
+            Using oCn As New SqlConnection(CadenaConexion("", sServer, sFailover, sBDD)), oCmd As New SqlCommand("SELECT Color, R, G, B FROM m6Colores WHERE Aplicacion=@Aplicacion", oCn)
+                oCmd.Parameters.Add(P("Aplicacion", sAplicacion))
+                oCn.Open()
+                Using oDr As SqlDataReader = oCmd.ExecuteReader()
+                    While oDr.Read()
+                        Dim oPropiedad = GetType(ColoresM).GetProperty(oDr.GetString(0))
+                        If Not IsNothing(oPropiedad) Then oPropiedad.SetValue(oColores, New ColorM With {.R = oDr.GetByte(1), .G = oDr.GetByte(2), .B = oDr.GetByte(3)})
+                    End While
+                End Using
+            End Using
+            Return oColores
+        End Function
+        ''' <summary>
+        ''' The logos of the application, Nothing when it has none.
+        ''' </summary>
+        Public Function LeerLogos(sServer As String, sFailover As String, sBDD As String, sAplicacion As String) As Logos
+            Return Leer(Of Logos)(sServer, sFailover, sBDD, "SELECT Logo1, Logo2 FROM m6Logos WHERE Aplicacion=@Aplicacion", P("Aplicacion", sAplicacion)).FirstOrDefault()
+        End Function
+#End Region
+
 #Region "Perfil"
         ''' <summary>
         ''' Nothing when the profile does not exist. Opciones and Titulos are the options of the

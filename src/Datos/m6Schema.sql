@@ -16,6 +16,21 @@ CREATE TABLE m6Idioma (
     ISO nvarchar(10) NULL
 );
 
+CREATE TABLE m6Colores (
+    Aplicacion nvarchar(100) NOT NULL,
+    Color nvarchar(10) NOT NULL,
+    R tinyint NOT NULL,
+    G tinyint NOT NULL,
+    B tinyint NOT NULL,
+    PRIMARY KEY (Aplicacion, Color)
+);
+
+CREATE TABLE m6Logos (
+    Aplicacion nvarchar(100) NOT NULL PRIMARY KEY,
+    Logo1 varbinary(max) NULL,
+    Logo2 varbinary(max) NULL
+);
+
 CREATE TABLE m6Mensaje (
     Name nvarchar(100) NOT NULL DEFAULT '',
     Mensaje nvarchar(100) NOT NULL,
