@@ -35,11 +35,11 @@ Partial Friend Class cFrmMantenimiento
         'Netejem
         Doc = Nothing
         'rwButton de Documents
-        Mdi.tbh.ButtonEnabled("DOC") = False
+        Mdi.tbh.ButtonEnabled("DOC", False)
         ' Both DOC buttons are disabled first. They stay disabled for a record without an m6XmlDoc
         ' column and when there is no record at all. They are re-enabled only after the XML has
         ' been read into Doc.
-        Mdi.tbv.ButtonEnabled("DOC") = False
+        Mdi.tbv.ButtonEnabled("DOC", False)
 
         'Camp a focalitzar Quan tota carrega
         _CnPrimer = Nothing
@@ -57,8 +57,8 @@ Partial Friend Class cFrmMantenimiento
                 doc1.LoadXml(CStr(dRow("m6XmlDoc")))
                 Doc.ReadXml(New XmlNodeReader(doc1))
                 'rwButton de Documents
-                Mdi.tbh.ButtonEnabled("DOC") = Not IsNothing(Doc)
-                Mdi.tbv.ButtonEnabled("DOC") = Not IsNothing(Doc)
+                Mdi.tbh.ButtonEnabled("DOC", Not IsNothing(Doc))
+                Mdi.tbv.ButtonEnabled("DOC", Not IsNothing(Doc))
             End If
 
             ' Controls are visited in _m6cns order. For _CnPrimer and CnTmp the first qualifying

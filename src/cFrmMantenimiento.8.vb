@@ -377,7 +377,7 @@ Partial Friend Class cFrmMantenimiento
                         Case "m6Doc"
                             ' First throws when no m6Doc has this LinkDB, and the Catch below then
                             ' skips the control.
-                            Dim cDoc = CType(m6DataRW._m6cns.First(Function(f) TypeOf f Is m6Doc AndAlso CType(f, m6Doc)(m6Doc.eParámetros.LinkDB) = .LinkDB), m6Doc)
+                            Dim cDoc = CType(m6DataRW._m6cns.First(Function(f) TypeOf f Is m6Doc AndAlso CType(f, m6Doc).LinkDB = .LinkDB), m6Doc)
                             Dim ImageS As MemoryStream = Nothing
 
                             ' State 8 sends no document. Any state other than 4, 8 or 16 also
