@@ -142,7 +142,7 @@ Namespace DevExpress.Xpf.Charts
 
     Public Class AxisLabel
         Public Property TextPattern As String
-        Public Property Visible As Boolean = True
+        Public Property Visible As Boolean
     End Class
 
     Public Class ConstantLine
@@ -158,7 +158,7 @@ Namespace DevExpress.Xpf.Charts
     Public Class ContinuousDateTimeScaleOptions
         Inherits DateTimeScaleOptions
 
-        Public Property AutoGrid As Boolean = True
+        Public Property AutoGrid As Boolean
         Public Property GridAlignment As DateTimeGridAlignment
     End Class
 
@@ -251,10 +251,6 @@ Namespace DevExpress.Xpf.Charts
 
         Public Shared ReadOnly LabelPositionProperty As DependencyProperty =
             DependencyProperty.RegisterAttached("LabelPosition", GetType(Bar2DLabelPosition), GetType(BarSideBySideSeries2D))
-
-        Public Shared Function GetLabelPosition(label As SeriesLabel) As Bar2DLabelPosition
-            Return label.GetValue(LabelPositionProperty)
-        End Function
 
         Public Shared Sub SetLabelPosition(label As SeriesLabel, position As Bar2DLabelPosition)
             label.SetValue(LabelPositionProperty, position)

@@ -85,7 +85,7 @@ Namespace DevExpress.Xpf.Gauges
     End Class
 
     Public Class LinearScaleLabelOptions
-        Public Property Multiplier As Double = 1
+        Public Property Multiplier As Double
         Public Property Orientation As LinearScaleLabelOrientation
     End Class
 
@@ -126,7 +126,7 @@ Namespace DevExpress.Xpf.Gauges
             DependencyProperty.Register("EndThickness", GetType(Double), GetType(LinearRangeBarComponent))
 
         Public Property AnimationMode As AnimationMode
-        Public Property BrushOpacity As Double = 1
+        Public Property BrushOpacity As Double
         Public Property NeedResetValue As Boolean
         Public Property Offset As Double
 

@@ -24,8 +24,8 @@ Namespace DevExpress.Xpf.Map
     Public Class MapControl
         Inherits Control
 
-        Public Property EnableScrolling As Boolean = True
-        Public Property EnableZooming As Boolean = True
+        Public Property EnableScrolling As Boolean
+        Public Property EnableZooming As Boolean
         Public ReadOnly Property Layers As New Collection(Of VectorLayer)
         Public ReadOnly Property Legends As New Collection(Of ColorListLegend)
         Public Property SelectionMode As ElementSelectionMode

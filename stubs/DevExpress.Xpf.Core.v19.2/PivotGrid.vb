@@ -34,8 +34,8 @@ Namespace DevExpress.Xpf.PivotGrid
         Public Property OlapConnectionString As String
         Public Property OlapDataProvider As OlapDataProvider
         Public Property Selection As System.Drawing.Rectangle
-        Public Property ShowColumnGrandTotals As Boolean = True
-        Public Property ShowRowGrandTotals As Boolean = True
+        Public Property ShowColumnGrandTotals As Boolean
+        Public Property ShowRowGrandTotals As Boolean
 
         ''' <summary>No cube is read, so there is no chart data.</summary>
         Public ReadOnly Property ChartDataSource As Object
@@ -89,7 +89,7 @@ Namespace DevExpress.Xpf.PivotGrid
     Public Class PivotGridField
         Inherits DependencyObject
 
-        Public Property AllowFilter As Boolean = True
+        Public Property AllowFilter As Boolean
         Public Property Area As FieldArea
         Public Property CellFormat As String
         Public Property FieldName As String
@@ -140,13 +140,13 @@ Namespace DevExpress.Xpf.PivotGrid
     Public Class PivotGridXlsExportOptions
         Public Property ExportType As Object
         Public Property LayoutMode As Object
-        Public Property ShowGridLines As Boolean = True
+        Public Property ShowGridLines As Boolean
     End Class
 
     Public Class PivotGridXlsxExportOptions
         Public Property ExportType As Object
         Public Property LayoutMode As Object
-        Public Property ShowGridLines As Boolean = True
+        Public Property ShowGridLines As Boolean
     End Class
 
 End Namespace

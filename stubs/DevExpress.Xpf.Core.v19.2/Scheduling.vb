@@ -26,8 +26,8 @@ Namespace DevExpress.Xpf.Scheduling
 
         Public ReadOnly Property Views As New Collection(Of SchedulerViewBase)
         Public Property ActiveViewIndex As Integer
-        Public Property AllowAppointmentDelete As Boolean = True
-        Public Property AllowAppointmentResize As Boolean = True
+        Public Property AllowAppointmentDelete As Boolean
+        Public Property AllowAppointmentResize As Boolean
         Public ReadOnly Property AppointmentItems As New Collection(Of AppointmentItem)
         Public Property GroupType As DevExpress.XtraScheduler.SchedulerGroupType
         Public ReadOnly Property LabelItems As New Collection(Of AppointmentLabelItem)
@@ -90,7 +90,7 @@ Namespace DevExpress.Xpf.Scheduling
     Public Class TimelineView
         Inherits SchedulerViewBase
 
-        Public Property IntervalCount As Integer = 1
+        Public Property IntervalCount As Integer
         Public ReadOnly Property TimeScales As New TimeScaleCollection
     End Class
 
@@ -203,7 +203,7 @@ Namespace DevExpress.Xpf.Scheduling
     Public Class AppointmentItemDragDropEventArgs
         Inherits EventArgs
 
-        Public Property Allow As Boolean = True
+        Public Property Allow As Boolean
         Public ReadOnly Property ViewModels As New Collection(Of AppointmentDragResizeViewModel)
     End Class
 
