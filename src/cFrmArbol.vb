@@ -155,6 +155,22 @@ Partial Friend Class cFrmArbol
     e.Handled = True
   End Sub
 
+  ''' <summary>
+  ''' A drop on a node selects that node, which publishes its code and path, and puts the key
+  ''' of the dragged element (the first field of its tag) in m6DropId before the update runs.
+  ''' </summary>
+  Private Sub trw_Drop(sender As Object, e As DragEventArgs)
+    Dim oPict As New m6Picture
+    oPict = e.Data.GetData(oPict.GetType)
+    If IsNothing(oPict) Then Exit Sub
+    Dim iRow As Integer = _frm.view.CalcHitInfo(CType(e.OriginalSource, DependencyObject)).RowHandle
+    If iRow < 0 Then Exit Sub
+    e.Handled = True
+    _frm.trw.SelectedItem = _frm.trw.GetRow(iRow)
+    _m6.Conexión.M6Global.VariableSet("m6DropId", CStr(oPict.Tag).Split("·"c)(0))
+    Acció("M6UPD")
+  End Sub
+
   Private Sub trw_KeyDown(sender As Object, e As KeyEventArgs)
     Select Case e.Key
       Case Key.F5

@@ -121,6 +121,18 @@ Partial Public Class m6DMap
             Next item
         End If
     End Sub
+    ''' <summary>
+    ''' A selected region is reported by its name, read from the attribute that ToolTipPattern
+    ''' starts with, as Mostrar does. An empty selection reports "*".
+    ''' </summary>
+    Private Sub map_ItemClick(sender As Object, e As MapSelectionChangedEventArgs)
+        Dim sPoint As String = "*"
+        If e.Selection.Count > 0 Then
+            Dim item As MapItem = e.Selection(0)
+            sPoint = CType(item.Attributes(vector.ToolTipPattern.Split(":")(0).Trim().Replace("{", "").Replace("}", "")).Value, String)
+        End If
+        RaiseEvent m6DMap_Click(Me, sPoint)
+    End Sub
     Public Sub Show()
         mapFile.FileUri = New Uri($"/Controls/Mapas/{aParams(eParámetros.Tipo)}.shp", UriKind.RelativeOrAbsolute)
         With map
