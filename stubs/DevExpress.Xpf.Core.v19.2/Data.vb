@@ -15,6 +15,7 @@ Namespace DevExpress.Data
     Public Enum ColumnSortOrder
         None
         Ascending
+        Descending
     End Enum
 End Namespace
 

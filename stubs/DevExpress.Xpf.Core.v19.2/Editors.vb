@@ -132,6 +132,13 @@ Namespace DevExpress.Xpf.Editors
         Inherits LookUpEditBase
     End Class
 
+    Public Class BaseEditStyleSettings
+    End Class
+
+    Public Class CheckedComboBoxStyleSettings
+        Inherits BaseEditStyleSettings
+    End Class
+
     Public Class PopupColorEdit
         Inherits PopupBaseEdit
 

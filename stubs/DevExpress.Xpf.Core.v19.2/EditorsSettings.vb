@@ -39,6 +39,7 @@ Namespace DevExpress.Xpf.Editors.Settings
 
     Public Class ComboBoxEditSettings
         Inherits LookUpEditSettingsBase
+        Public Property StyleSettings As BaseEditStyleSettings
     End Class
 
     Public Class DateEditSettings

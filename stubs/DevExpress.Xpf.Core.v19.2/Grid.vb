@@ -72,6 +72,10 @@ Namespace DevExpress.Xpf.Grid
 
     Public Delegate Sub RowEventHandler(sender As Object, e As RowEventArgs)
 
+    Public Class TreeListViewHitInfo
+        Public Property RowHandle As Integer
+    End Class
+
     Public Class CellValue
         Public Property Value As Object
     End Class
@@ -430,6 +434,13 @@ Namespace DevExpress.Xpf.Grid
 
         Public Sub CollapseAllNodes()
         End Sub
+
+        ''' <summary>
+        ''' The stand-in lays out no rows, so no element is over a row.
+        ''' </summary>
+        Public Function CalcHitInfo(d As DependencyObject) As TreeListViewHitInfo
+            Return New TreeListViewHitInfo With {.RowHandle = Integer.MinValue}
+        End Function
 
         Public Sub ExpandAllNodes()
         End Sub

@@ -31,7 +31,7 @@ Namespace DevExpress.Xpf.Map
         Public Property SelectionMode As ElementSelectionMode
         Public Property ToolTipEnabled As Boolean
 
-        Public Event SelectionChanged As EventHandler
+        Public Event SelectionChanged As EventHandler(Of MapSelectionChangedEventArgs)
 
         Public Sub ZoomToFitLayerItems()
         End Sub
@@ -59,6 +59,11 @@ Namespace DevExpress.Xpf.Map
 
         Public Property Pattern As String
         Public Property VisibilityMode As VisibilityMode
+    End Class
+
+    Public Class MapSelectionChangedEventArgs
+        Inherits EventArgs
+        Public ReadOnly Property Selection As New List(Of MapItem)
     End Class
 
     Public Class MapItem
