@@ -73,6 +73,22 @@ Module Rutinas
         ''' No definit
         ''' </summary>
         NoDefinit = 2
+        ''' <summary>
+        ''' Fila seleccionada sense estat; com m6tGrid, que en aquest cas dóna 2
+        ''' </summary>
+        Actiu = 2
+        ''' <summary>
+        ''' Cap fila seleccionada; com m6tGrid, que en aquest cas dóna 0
+        ''' </summary>
+        Inactiu = 0
+        ''' <summary>
+        ''' Fila bloquejada: en borrar-la es treu de la taula
+        ''' </summary>
+        Bloquejat = 32
+        ''' <summary>
+        ''' Fila per desfer: en borrar-la torna a NoDefinit
+        ''' </summary>
+        Desfer = 64
     End Enum
 
     '************************* NORMALITZACION

@@ -80,7 +80,7 @@ Partial Friend Class cFrmData
         With oc
             Dim sW As String = _m6.Conexión.VariableGet("m6AcciónData")
             If sW <> "OK" And sW <> "CANCEL" Then
-                If Not .DataRW.Mostrant Then .DataRW.EstatData = m6DataRW.eEstatControl.m6Update
+                If Not .DataRW.Mostrant Then .DataRW.EstatData = eEstatData.Escriure
             End If
             If Not String.IsNullOrEmpty(.LinkDB) Then
                 If .Log Then GravarLog(.LinkDB, IIf(.Check, 1, 0), sW)
@@ -182,13 +182,13 @@ Partial Friend Class cFrmData
                             ' procedure for this row reads them.
                             EstablirVars(oDR, nEstat)
                             Select Case nEstat
-                                Case m6DataRW.eEstatControl.m6Insert
+                                Case eEstatData.Afegir
                                     Dim sCCO As String = _m6.Conexión.ObjetoDB("M6INS")
                                     If Not String.IsNullOrEmpty(sCCO) Then nCodi = _m6.Conexión.ActualizarBDD(sCCO)
-                                Case m6DataRW.eEstatControl.m6Delete
+                                Case eEstatData.Borrar
                                     Dim sCCO As String = _m6.Conexión.ObjetoDB("M6DEL")
                                     If Not String.IsNullOrEmpty(sCCO) Then nCodi = _m6.Conexión.ActualizarBDD(sCCO)
-                                Case m6DataRW.eEstatControl.m6Update
+                                Case eEstatData.Escriure
                                     Dim sCCO As String = _m6.Conexión.ObjetoDB("M6UPD")
                                     If Not String.IsNullOrEmpty(sCCO) Then nCodi = _m6.Conexión.ActualizarBDD(sCCO)
                             End Select
@@ -196,7 +196,7 @@ Partial Friend Class cFrmData
                             ' procedure returned 0 or more. A positive result is first pushed into
                             ' the key variables, so the document procedure stores it against the
                             ' new record.
-                            If nEstat <> m6DataRW.eEstatControl.m6Delete And nCodi >= 0 And _Docs Then
+                            If nEstat <> eEstatData.Borrar And nCodi >= 0 And _Docs Then
                                 For Each oc As Control In m6.Columns
                                     If TypeOf oc Is m6Doc Then
                                         Dim doc As m6Doc = oc
@@ -250,11 +250,11 @@ Partial Friend Class cFrmData
     Private Sub m6DataRW_EstatData(sender As Object, nEstatData As Integer)
         If Not IsNothing(_m6) Then
             Select Case nEstatData
-                Case m6DataRW.eEstatControl.m6Delete
+                Case eEstatData.Borrar
                     _m6.Conexión.VariableSet("m6AcciónData", "DELETE")
-                Case m6DataRW.eEstatControl.m6Insert
+                Case eEstatData.Afegir
                     _m6.Conexión.VariableSet("m6AcciónData", "INSERT")
-                Case m6DataRW.eEstatControl.m6Update
+                Case eEstatData.Escriure
                     _m6.Conexión.VariableSet("m6AcciónData", "UPDATE")
                 Case Else
                     _m6.Conexión.VariableSet("m6AcciónData", "")
@@ -293,11 +293,11 @@ Partial Friend Class cFrmData
     Private Sub m6DataRW_Scroll(sender As Object, sCódigo As String, nEstatData As Integer)
         With CType(sender, m6DataRW)
             Select Case nEstatData
-                Case m6DataRW.eEstatControl.m6Insert
+                Case eEstatData.Afegir
                     _m6.Conexión.VariableSet("m6AcciónData", "INSERT")
-                Case m6DataRW.eEstatControl.m6Update
+                Case eEstatData.Escriure
                     _m6.Conexión.VariableSet("m6AcciónData", "UPDATE")
-                Case m6DataRW.eEstatControl.m6Delete
+                Case eEstatData.Borrar
                     _m6.Conexión.VariableSet("m6AcciónData", "DELETE")
                 Case Else
                     _m6.Conexión.VariableSet("m6AcciónData", "")
@@ -328,7 +328,7 @@ Partial Friend Class cFrmData
         With CType(sender, m6Doc)
             Dim sW As String = _m6.Conexión.VariableGet("m6AcciónData")
             If sW <> "OK" And sW <> "CANCEL" Then
-                If Not .DataRW.Mostrant Then .DataRW.EstatData = m6DataRW.eEstatControl.m6Update
+                If Not .DataRW.Mostrant Then .DataRW.EstatData = eEstatData.Escriure
             End If
             If Not String.IsNullOrEmpty(.LinkDB) Then
                 _m6.Conexión.VariableSet(.LinkDB & "$", .Documento)
@@ -394,7 +394,7 @@ Partial Friend Class cFrmData
         With CType(sender, m6Gauge)
             Dim sW As String = _m6.Conexión.VariableGet("m6AcciónData")
             If sW <> "OK" And sW <> "CANCEL" Then
-                If Not .DataRW.Mostrant Then .DataRW.EstatData = m6DataRW.eEstatControl.m6Update
+                If Not .DataRW.Mostrant Then .DataRW.EstatData = eEstatData.Escriure
             End If
             If Not String.IsNullOrEmpty(.LinkDB) Then
                 _m6.Conexión.VariableSet(.LinkDB, .Value)
@@ -506,7 +506,7 @@ Partial Friend Class cFrmData
         With ot
             Dim sW As String = _m6.Conexión.VariableGet("m6AcciónData")
             If sW <> "OK" And sW <> "CANCEL" And sW <> "INSERT" Then
-                If Not .DataRW.Mostrant Then .DataRW.EstatData = m6DataRW.eEstatControl.m6Update
+                If Not .DataRW.Mostrant Then .DataRW.EstatData = eEstatData.Escriure
             End If
             If Not IsNothing(.DataRW) And Not String.IsNullOrEmpty(sFunció) Then
                 ' Whether the field function must run is decided before the variables change. The
@@ -808,11 +808,11 @@ Partial Friend Class cFrmData
                 If nEstat <> 2 Then
                     EstablirVars(oDR, nEstat)
                     Select Case nEstat
-                        Case m6DataRW.eEstatControl.m6Insert
+                        Case eEstatData.Afegir
                             Acció("M6INS")
-                        Case m6DataRW.eEstatControl.m6Delete
+                        Case eEstatData.Borrar
                             Acció("M6DEL")
-                        Case m6DataRW.eEstatControl.m6Update
+                        Case eEstatData.Escriure
                             Acció("M6UPD")
                     End Select
                 End If
@@ -1409,7 +1409,7 @@ Partial Friend Class cFrmData
                             Dim n As Integer
                             ' Deleted rows are read from their Original version, because the
                             ' current values of a deleted DataRow cannot be accessed.
-                            If nState = m6DataRW.eEstatControl.m6Delete Then
+                            If nState = eEstatData.Borrar Then
                                 If IsDBNull(dr(sConnex, DataRowVersion.Original)) Then n = 0 Else n = dr(sConnex, DataRowVersion.Original)
                             Else
                                 If IsDBNull(dr(sConnex)) Then n = 0 Else n = dr(sConnex)
@@ -1417,7 +1417,7 @@ Partial Friend Class cFrmData
                             _m6.Conexión.VariableSet(sConnex, n)
                         Else
                             Dim mst As System.IO.MemoryStream
-                            If nState = m6DataRW.eEstatControl.m6Delete Then
+                            If nState = eEstatData.Borrar Then
                                 If IsDBNull(dr(sConnex, DataRowVersion.Original)) Then
                                     mst = Nothing
                                 Else
@@ -1438,16 +1438,16 @@ Partial Friend Class cFrmData
                     Case "m6Doc"
                         Dim mst As System.IO.MemoryStream = Nothing
                         Select Case nState
-                            Case m6DataRW.eEstatControl.m6Delete
+                            Case eEstatData.Borrar
                                 mst = Nothing
-                            Case m6DataRW.eEstatControl.m6Insert
+                            Case eEstatData.Afegir
                                 If IsDBNull(dr(sConnex, DataRowVersion.Original)) Then
                                     mst = Nothing
                                 Else
                                     Dim b As Byte() = dr(sConnex, DataRowVersion.Original)
                                     mst = New System.IO.MemoryStream(b)
                                 End If
-                            Case m6DataRW.eEstatControl.m6Update
+                            Case eEstatData.Escriure
                                 If IsDBNull(dr(sConnex, DataRowVersion.Original)) Then
                                     If IsDBNull(dr(sConnex & "$", DataRowVersion.Original)) Then
                                         mst = Nothing
@@ -1471,7 +1471,7 @@ Partial Friend Class cFrmData
                         ' The value is read as a Byte, so a value outside 0 to 255 throws and the
                         ' variable keeps its old value. Any nonzero value becomes "1".
                         Dim ni As Byte
-                        If nState = m6DataRW.eEstatControl.m6Delete Then
+                        If nState = eEstatData.Borrar Then
                             If IsDBNull(dr(sConnex, DataRowVersion.Original)) Then ni = 0 Else ni = dr(sConnex, DataRowVersion.Original)
                         Else
                             If IsDBNull(dr(sConnex)) Then ni = 0 Else ni = dr(sConnex)
@@ -1479,7 +1479,7 @@ Partial Friend Class cFrmData
                         _m6.Conexión.VariableSet(sConnex, IIf(ni = 0, "0", "1"))
                     Case Else
                         Dim sW As String
-                        If nState = m6DataRW.eEstatControl.m6Delete Then
+                        If nState = eEstatData.Borrar Then
                             If IsDBNull(dr(sConnex, DataRowVersion.Original)) Then sW = "" Else sW = dr(sConnex, DataRowVersion.Original)
                         Else
                             If IsDBNull(dr(sConnex)) Then sW = "" Else sW = dr(sConnex)

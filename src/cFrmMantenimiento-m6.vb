@@ -354,7 +354,7 @@ Partial Friend Class cFrmMantenimiento
                 Dim sAcción As String = _m6.Conexión.VariableGet("m6AcciónData")
                 'Desde una calificación, cuando cambia en un TPV
                 If sAcción <> "OK" And sAcción <> "CANCEL" AndAlso Not .DataRW.Mostrant Then
-                    .DataRW.EstatData = eEstatData.DimeNumero
+                    .DataRW.EstatData = eEstatData.Escriure
                 End If
             End If
             If Not String.IsNullOrEmpty(.LinkDB) Then

@@ -182,7 +182,7 @@ Partial Class cFrmMantenimiento
                 ' The row is marked as modified only outside OK, CANCEL and INSERT, and not while
                 ' values are being shown.
                 If sAcciónData <> "OK" And sAcciónData <> "CANCEL" And sAcciónData <> "INSERT" Then
-                    If Not .DataRW.Mostrant Then .DataRW.EstatData = Elvitor.Datos.cDataRW.ADO2FORM.ADOcModificado
+                    If Not .DataRW.Mostrant Then .DataRW.EstatData = eEstatData.Escriure
                 End If
             End If
 

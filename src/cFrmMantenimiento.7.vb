@@ -21,7 +21,7 @@ Partial Friend Class cFrmMantenimiento
         ' Holds the text control that had focus when the outermost call ran an insert, update or
         ' delete procedure. It is the fallback focus target when no statement chose one. Being
         ' Static, it is kept across nested calls and cleared only when the outermost call ends.
-        Static CnFocus As m6Base = Nothing
+        Static CnFocus As IInputElement = Nothing
         ' Depth of calls active at once on this form. It is a Static local, so it survives between
         ' calls. Only the outermost call (depth 0) clears _CnFocusCT and captures CnFocus. Only
         ' when the depth returns to 0 is the deferred focus scheduled and the captured values

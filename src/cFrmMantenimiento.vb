@@ -284,7 +284,7 @@ Partial Friend Class cFrmMantenimiento
                 Select Case _m6.Conexión.VariableGet("m6AcciónData")
                     Case "OK", "CANCEL"
                     Case Else
-                        If Not .DataRW.Mostrant Then .DataRW.EstatData = eEstat.Modificat
+                        If Not .DataRW.Mostrant Then .DataRW.EstatData = eEstatData.Escriure
                 End Select
             End If
             If Not String.IsNullOrEmpty(cn.LinkDB) Then

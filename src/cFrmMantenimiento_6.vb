@@ -481,7 +481,7 @@ Partial Class cFrmMantenimiento : Inherits cFrm
                     Case "OK", "CANCEL"
                     Case Else
                         If Not (.DataRW.Mostrant) Then
-                            .DataRW.EstatData = Data.Modificant
+                            .DataRW.EstatData = eEstatData.Escriure
                             lIgualaData = True
                         End If
                 End Select
