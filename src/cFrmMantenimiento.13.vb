@@ -86,8 +86,8 @@ Partial Friend Class cFrmMantenimiento
 
             Select Case oc.Tipo
                 Case "m6Label"
-                    ' Closes the current panel: an empty last line is dropped, and a panel none of
-                    ' whose controls is visible stays hidden.
+                    ' Closes the current panel, and makes the label's panel the current one. The
+                    ' panel's visibility comes from the form's Panels.
                     TancarPanel(mPan, lPan)
                     lPan = False : lCol = False : lBR = False
                     For Each g As Grid In aCols
@@ -104,7 +104,6 @@ Partial Friend Class cFrmMantenimiento
                         .M6Enabled = oc.Enabled
                         .LinkDB = oc.LinkDB
                         .ToolTipC = oc.ToolTip
-                        .Visible = .Visible And oc.Visible
                         .IsIn = False
                         Accions(oc, "CONTRACTED", .AccionesContracted)
                         Accions(oc, "EXPANDED", .AccionesExpanded)
@@ -490,7 +489,6 @@ Partial Friend Class cFrmMantenimiento
                         Accions(oc, "CLICK", .AccionesClick)
                         Accions(oc, "CHANGED", .AccionesChanged)
                     End With
-                    If IsNothing(_m6EditGrid) Then _m6EditGrid = cn
                 Case "m6CrossGrid"
                     Dim cn As New m6CrossGrid
                     Colocar(cn, oc, sNom, True, mPan, nTab, lBR, lCol, lPan)
@@ -647,14 +645,15 @@ Partial Friend Class cFrmMantenimiento
         mPan.pan.Children.Add(p)
     End Sub
     ''' <summary>
-    ''' Drops the panel's empty last line, and hides a panel none of whose controls is visible.
+    ''' Drops the panel's empty last line. A panel left with lines none of whose controls is
+    ''' visible is hidden.
     ''' </summary>
     Private Shared Sub TancarPanel(ByVal mPan As Panel, ByVal lPan As Boolean)
         If mPan.pan.Children.Count > 0 Then
             Dim p As StackPanel = mPan.pan.Children(mPan.pan.Children.Count - 1)
             If p.Children.Count = 0 Then mPan.pan.Children.Remove(p)
         End If
-        mPan.Visible = mPan.Visible And (lPan Or mPan.IsHight0)
+        If mPan.pan.Children.Count > 0 Then mPan.Visible = mPan.Visible And lPan
     End Sub
     ''' <summary>
     ''' Adds the control's actions of event sEvento (CLICK, CHANGED and so on) to cAccions.
