@@ -209,7 +209,7 @@ Partial Friend Class cFrmMantenimiento
                         .LinkDB = oc.LinkDB
                         .M6Enabled = oc.Enabled
                         .SubLinks = oc.Defecto
-                        .ShowLabel = .Item(m6Button.eParámetros.ShowLabel) = "S"
+                        .ShowLabel = .aParams(m6Button.eParámetros.ShowLabel) = "S"
                         If IsNothing(oc.Imagen) Then
                             .Imagen = Nothing
                         Else
@@ -368,6 +368,7 @@ Partial Friend Class cFrmMantenimiento
                         AddHandler .m6Timer_Tick, AddressOf m6Timer_Tick
                         .Params = sParams
                         .LinkDB = oc.LinkDB
+                        Accions(oc, "TICK", .AccionesTick)
                     End With
                 Case "m6WebRequest"
                     Dim cn As New m6WebRequest
@@ -598,6 +599,31 @@ Partial Friend Class cFrmMantenimiento
         Next
         TancarPanel(mPan, lPan)
     End Sub
+    ''' <summary>
+    ''' The form may close only while no data form has pending rows and no edit grid is editing.
+    ''' Otherwise the NotClose message shows.
+    ''' </summary>
+    Friend Overrides Function CanCloseFrm() As Boolean
+        _Tancant = ComprovarDataR()
+        If Not _Tancant Then
+            Beep()
+            Activar()
+            MsgBox(_m6.Conexión.M6Global.LeerMensaje("NotClose"), MsgBoxStyle.Information, _m6.Conexión.M6Global.LeerMensaje("END"))
+        End If
+        Return _Tancant
+    End Function
+    ''' <summary>
+    ''' Closes as CanCloseFrm allows. The form's close procedure, if any, runs before the screen is
+    ''' dropped.
+    ''' </summary>
+    Friend Overrides Function Close() As Boolean
+        If CanCloseFrm() Then
+            If Not String.IsNullOrEmpty(_AccióCLS) Then _m6.Conexión.ActualizarBDD(_AccióCLS)
+            frm = Nothing
+            _frm = Nothing
+        End If
+        Return _Tancant
+    End Function
     ''' <summary>
     ''' Puts a control in the current panel: in its current line, or, for a block, in a star-height
     ''' row of its own in panH0, which also ends the line. Visible controls in a line get a 10 px
