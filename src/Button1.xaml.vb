@@ -99,6 +99,21 @@ Public Class Button1
       _Visible = value
     End Set
   End Property
+  ''' <summary>
+  ''' Set by the views (m6Grid2, m6Gantt, frmPDS): the icon family and name, the style and the text key
+  ''' the button was drawn with. They are held; the icon shown comes from Tipo.
+  ''' </summary>
+  Public Property Show_Actions As String
+  Public Property Show_Branch As String
+  Public Property Show_Cells As String
+  Public Property Show_Filter As String
+  Public Property Show_Office As String
+  Public Property Show_Text As String
+  Public Property Show_White As String
+  Public Property ShowLikeUp As Boolean
+  Public Property CornerRadius As CornerRadius
+  Public Property Separador As Boolean
+  Public Property TablaCampo As String
   Public Sub New()
     InitializeComponent()
   End Sub

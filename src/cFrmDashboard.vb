@@ -612,7 +612,7 @@ Friend Class cFrmDashboard
                     .IsTabStop = False
 
                     Dim gc As New TreeMapGroupGradientColorizer
-                    gc.Palette = New PastelKitPalette
+                    gc.Palette = New DevExpress.Xpf.Charts.PastelKitPalette
                     gc.GradientColor = Colors.White
                     ' Group colours fade from 30% to full strength towards white.
                     gc.Min = 0.3

@@ -171,7 +171,6 @@ Partial Public Class m6Grid2
 
     Friend WithEvents cmOpciones As System.Windows.Controls.ContextMenu
     Friend WithEvents cmOpciones_CopiaCelda As System.Windows.Controls.MenuItem
-    Friend WithEvents gl As Dralefen.GridList
 
 #End Region
 

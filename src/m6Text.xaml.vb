@@ -78,6 +78,11 @@ Public Class m6Text
     End Select
   End Sub
 
+  ''' <summary>
+  ''' Set by m6Gantt's date fields: arrows to step the date, and its format. They are held.
+  ''' </summary>
+  Public Property VisualizaFlechasCambioFechas As Boolean
+  Public Property FormatoFecha As String
   Public Property InB As Boolean
     Get
       Return _InB

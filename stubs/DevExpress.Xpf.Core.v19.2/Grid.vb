@@ -246,6 +246,9 @@ Namespace DevExpress.Xpf.Grid
         Public Sub SetCellValue(rowHandle As Integer, fieldName As String, value As Object)
         End Sub
 
+        Public Sub SetCellValue(rowHandle As Integer, column As GridColumn, value As Object)
+        End Sub
+
         Public Sub SetFocusedRowCellValue(fieldName As String, value As Object)
         End Sub
 
