@@ -145,7 +145,7 @@ Class MainWindow
     ''' <summary>
     ''' The screen class for each kind letter, as the Tipus setter of cFrm picks its view.
     ''' </summary>
-    Private Function NouFrm(ByVal cTipus As Char) As cFrm
+    Friend Function NouFrm(ByVal cTipus As Char) As cFrm
         Select Case cTipus
             Case " "c
                 Return New cFrmMenú

@@ -190,7 +190,7 @@ Friend Class cFrmMultiform
         End With
 
         For Each mf As Datos.Datos.MultiForm In cnx.DatosForm.MultiForms
-            Dim oFrm As cFrm = NouFrm(mf.TipoForm)
+            Dim oFrm As cFrm = Mdi.NouFrm(mf.TipoForm)
             Dim oSplit As New Splitter With {.Form = mf.Form, .Cols = Math.Max(1, mf.Columnas), .Rows = Math.Max(1, mf.Filas)}
 
             oFrm.Connexió = New m6ConexiónDB(Connexió.M6Global, False)
@@ -229,28 +229,6 @@ Friend Class cFrmMultiform
             oFrm.Show(True)
         Next
     End Sub
-    ''' <summary>
-    ''' The controller of each kind, as the Tipus setter picks its screen. The kinds without a
-    ''' controller of their own are maintenance forms.
-    ''' </summary>
-    Private Shared Function NouFrm(ByVal cTipus As Char) As cFrm
-        Select Case cTipus
-            Case "A"c
-                Return New cFrmArbol
-            Case "C"c
-                Return New cFrmConsulta
-            Case "D"c
-                Return New cFrmData
-            Case "H"c
-                Return New cFrmDashboard
-            Case "K"c
-                Return New cFrmKPIs
-            Case "T"c
-                Return New cFrmTabla
-            Case Else
-                Return New cFrmMantenimiento
-        End Select
-    End Function
     ''' <summary>
     ''' Reloads the children after a global variable of cnx changed, cnx itself excepted. A reload
     ''' started while another runs is dropped, so the children's own changes do not start a chain.
