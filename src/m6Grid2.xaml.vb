@@ -169,8 +169,6 @@ Partial Public Class m6Grid2
 
 #Region "Controles"
 
-    Friend WithEvents cmOpciones As System.Windows.Controls.ContextMenu
-    Friend WithEvents cmOpciones_CopiaCelda As System.Windows.Controls.MenuItem
 
 #End Region
 
