@@ -131,6 +131,7 @@ Partial Public Class m6DMap
             Dim item As MapItem = e.Selection(0)
             sPoint = CType(item.Attributes(vector.ToolTipPattern.Split(":")(0).Trim().Replace("{", "").Replace("}", "")).Value, String)
         End If
+        _Panel.Subtítulo = sPoint
         RaiseEvent m6DMap_Click(Me, sPoint)
     End Sub
     Public Sub Show()
