@@ -327,7 +327,7 @@ Partial Public Class m6Grid2
 			sFiltro = sFiltro.Replace("Contains(", "").Replace(", '", " like '%").Replace("')", "%'")
 		End If
 		If sFiltro.Contains("IsNullOrEmpty(") Then
-			sFiltro = sFiltro.Replace("IsNullOrEmpty", "isnull(").Replace(")", ",'')<>''")
+			sFiltro = sFiltro.Replace("IsNullOrEmpty(", "isnull(").Replace(")", ",'')=''")
 		End If
 
 		If Not String.IsNullOrEmpty(view.SearchString) Then
