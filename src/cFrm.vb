@@ -1050,7 +1050,7 @@ Friend MustInherit Class cFrm
     ''' <summary>
     ''' The connection's own value wins. The global store is asked only when that value is empty.
     ''' </summary>
-    Private Function VariableGet(ByVal sVariable As String) As String
+    Protected Function VariableGet(ByVal sVariable As String) As String
         Dim Valor As String
 
         Valor = _Connexió.VariableGet(sVariable)

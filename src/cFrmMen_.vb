@@ -18,6 +18,16 @@ Friend Class cFrmMenú
             _Favoritos = value
         End Set
     End Property
+    Private ReadOnly Property DatosForm As Datos.Datos.DatosForm
+        Get
+            Return Connexió.DatosForm
+        End Get
+    End Property
+    Private ReadOnly Property M6Global As m6Global
+        Get
+            Return Connexió.M6Global
+        End Get
+    End Property
     Private Sub ofrm_Mapa_Click(sender As Object, sPlano As String, sNombre As String, sComentario As String, msImage As Windows.Media.Imaging.BitmapFrame, lRefresh As Boolean, nProcesoWF As Integer) Handles _frm.Mapa_Click
         Dim lActiva As Boolean
 
@@ -29,16 +39,16 @@ Friend Class cFrmMenú
 
             ' The key is the form type character followed by the form number: "F12" opens type
             ' 'F', form 12.
-            Call Mdi.Opció(sNombre.ToCharArray()(0), CInt(sNombre.Substring(1)), lActiva, "", nProcesoWF, Connexió.DatosForm.Form.Titulo, Connexió.DatosForm.Form.TituloPerfil)
+            Call Mdi.Opció(sNombre.ToCharArray()(0), CInt(sNombre.Substring(1)), lActiva, "", nProcesoWF, DatosForm.Form.Titulo, DatosForm.Form.TituloPerfil)
 
         Else
             'Menú
 
-            If sPlano = Connexió.M6Global.m6Perfil Then
+            If sPlano = M6Global.m6Perfil Then
                 Dim y As Integer = 10
                 Dim x As Integer = 10
 
-                With Connexió.DatosForm.Form
+                With DatosForm.Form
                     .Titulo = sComentario
                     .TituloPerfil = CInt(sNombre)
                 End With
@@ -50,12 +60,12 @@ Friend Class cFrmMenú
 
                     y += 128 + 10
 
-                    For Each xOp In Connexió.DatosForm.Opciones
+                    For Each xOp In DatosForm.Opciones
                         If xOp.ID = CInt(sNombre) And xOp.Form > 0 And OpcioVisible(xOp.VarVisible) Then
                             'Control del icon amarillo·Modificación visual segun Favoritos
                             Dim nVisual As Integer = 1
                             ' A visual of 2 marks an option that is already a favourite.
-                            If Connexió.M6Global.DatosPerfil.Entornos.Where(Function(ent) ent.Form = xOp.Form And ent.Nombre.StartsWith("Menú:")).Count > 0 Then nVisual = 2
+                            If M6Global.DatosPerfil.Entornos.Where(Function(ent) ent.Form = xOp.Form And ent.Nombre.StartsWith("Menú:")).Count > 0 Then nVisual = 2
 
                             If IsNothing(xOp.Imagen) Then
                                 .AddIcon(New Point(x, y), 128, xOp.TipoForm & xOp.Form.ToString, DescripciónOpción(xOp.Descripcion), xOp.ProcesoWF, nVisual)
@@ -88,7 +98,7 @@ Friend Class cFrmMenú
                     'Accés a la opció del fill, no hi ha mes de 2 nivells de menú!
                     lActiva = True
 
-                    Call Mdi.Opció(sNombre.ToCharArray()(0), CInt(sNombre.Substring(1)), lActiva, "", nProcesoWF, Connexió.DatosForm.Form.Titulo, Connexió.DatosForm.Form.TituloPerfil)
+                    Call Mdi.Opció(sNombre.ToCharArray()(0), CInt(sNombre.Substring(1)), lActiva, "", nProcesoWF, DatosForm.Form.Titulo, DatosForm.Form.TituloPerfil)
 
                 End If
             End If
@@ -100,29 +110,29 @@ Friend Class cFrmMenú
         If nFavorito = 1 Then
             ' Matched by prefix only, so the first saved entry for this key is the one removed,
             ' whatever group it was saved under.
-            Dim ln = Connexió.M6Global.DatosPerfil.Entornos.Where(Function(y) y.Nombre.StartsWith("Menú:" & sNombre)).ElementAtOrDefault(0)
+            Dim ln = M6Global.DatosPerfil.Entornos.Where(Function(y) y.Nombre.StartsWith("Menú:" & sNombre)).ElementAtOrDefault(0)
 
             ' The in-memory list changes only after the profile store accepts the delete, so the
             ' two stay in step.
-            If Connexió.M6Global.BorrarPerfilOpcionesUsuario(ln.Form, ln.Nombre) Then
-                Connexió.M6Global.DatosPerfil.Entornos.Remove(ln)
+            If M6Global.BorrarPerfilOpcionesUsuario(ln.Form, ln.Nombre) Then
+                M6Global.DatosPerfil.Entornos.Remove(ln)
 
                 ' The favourites button stays enabled only while at least one favourite remains.
-                Mdi.btnFavorito.IsEnabled = Connexió.M6Global.DatosPerfil.Entornos.Where(Function(y) y.Nombre.StartsWith("Menú:")).Count > 0
+                Mdi.btnFavorito.IsEnabled = M6Global.DatosPerfil.Entornos.Where(Function(y) y.Nombre.StartsWith("Menú:")).Count > 0
             End If
 
         Else
             Dim ln As New Datos.Datos.Entorno
 
-            ln.Filtro = Connexió.DatosForm.Form.Titulo & " · " & sTexto
+            ln.Filtro = DatosForm.Form.Titulo & " · " & sTexto
             ln.Form = CInt(sNombre.Substring(1))
             ' Stored as "Menú:" & key & "·" & group, e.g. "Menú:F12·3"; the key is read back from
             ' this format when favourites are listed.
-            ln.Nombre = "Menú:" & sNombre & "·" & Connexió.DatosForm.Form.TituloPerfil
+            ln.Nombre = "Menú:" & sNombre & "·" & DatosForm.Form.TituloPerfil
 
             ' Added in memory only after the profile store saves it.
-            If Connexió.M6Global.GrabarPerfilOpcionesUsuario(ln.Form, ln.Nombre, ln.Filtro) Then
-                Connexió.M6Global.DatosPerfil.Entornos.Add(ln)
+            If M6Global.GrabarPerfilOpcionesUsuario(ln.Form, ln.Nombre, ln.Filtro) Then
+                M6Global.DatosPerfil.Entornos.Add(ln)
 
                 Mdi.btnFavorito.IsEnabled = True
             End If
@@ -197,11 +207,11 @@ Friend Class cFrmMenú
         With _frm.m6Mapa
             .Params = "m6Mapa····················"
             .AutoMenú = True
-            .Descripción = Connexió.M6Global.DescripcionPerfil
+            .Descripción = M6Global.DescripcionPerfil
 
             .Editable = False
 
-            .ImagenFondo(Connexió.M6Global.m6Perfil, Connexió.M6Global.ImagenPerfil)
+            .ImagenFondo(M6Global.m6Perfil, M6Global.ImagenPerfil)
         End With
 
     End Sub
@@ -210,18 +220,18 @@ Friend Class cFrmMenú
         Dim x As Integer = 10
         Dim y As Integer = 10
 
-        With Connexió.DatosForm.Form
+        With DatosForm.Form
             .Tipo = " "
-            .Titulo = IIf(_Favoritos, Mdi.btnFavorito.Texto, Connexió.M6Global.DescripcionPerfil)
+            .Titulo = IIf(_Favoritos, Mdi.btnFavorito.Texto, M6Global.DescripcionPerfil)
             .TituloPerfil = 0
         End With
 
         With _frm.m6Mapa
-            .Restablecer(Connexió.M6Global.m6Perfil)
+            .Restablecer(M6Global.m6Perfil)
 
             If _Favoritos Then
-                If Not IsNothing(Connexió.M6Global.DatosPerfil) Then
-                    For Each y2 In Connexió.M6Global.DatosPerfil.Entornos.Where(Function(ent) ent.Nombre.StartsWith("Menú:"))
+                If Not IsNothing(M6Global.DatosPerfil) Then
+                    For Each y2 In M6Global.DatosPerfil.Entornos.Where(Function(ent) ent.Nombre.StartsWith("Menú:"))
                         Dim ImageBytes As IO.MemoryStream = Nothing
 
                         ' Drops the group after "·" and the five-character "Menú:" prefix, so
@@ -238,17 +248,17 @@ Friend Class cFrmMenú
                     Next
                 End If
             Else
-                If Not IsNothing(Connexió.DatosForm.Opciones) Then
+                If Not IsNothing(DatosForm.Opciones) Then
                     Dim lHaDeContener As Boolean
 
-                    For Each Y3 In Connexió.DatosForm.Opciones
+                    For Each Y3 In DatosForm.Opciones
                         If Y3.Form = 0 And OpcioVisible(Y3.VarVisible) Then
                             Dim MS As IO.MemoryStream = Nothing
 
                             lHaDeContener = False
 
                             ' The group icon is flagged when any child option has its own image.
-                            For Each xOp In Connexió.DatosForm.Opciones.Where(Function(f) f.ID = Y3.ID And f.Form <> 0)
+                            For Each xOp In DatosForm.Opciones.Where(Function(f) f.ID = Y3.ID And f.Form <> 0)
                                 If Not IsNothing(xOp.Imagen) Then
                                     lHaDeContener = True
                                     Exit For
@@ -293,15 +303,15 @@ Friend Class cFrmMenú
             ' global one.
             If sVar.StartsWith("@") Then sVar = sVar.Substring(1)
 
-            If String.IsNullOrEmpty(Connexió.VariableGet(sVar)) Then
+            If String.IsNullOrEmpty(VariableGet(sVar)) Then
                 ' An option is shown when neither variable has a value.
-                If String.IsNullOrEmpty(Connexió.M6Global.VariableGet(sVar, False)) Then
+                If String.IsNullOrEmpty(M6Global.VariableGet(sVar, False)) Then
                     Return True
                 Else
-                    Return Connexió.M6Global.VariableGet(sVar, False)
+                    Return M6Global.VariableGet(sVar, False)
                 End If
             Else
-                Return Connexió.VariableGet(sVar)
+                Return VariableGet(sVar)
             End If
         End If
     End Function
