@@ -355,18 +355,19 @@ Partial Friend Class cFrmMantenimiento
                         Case "M6CT" : ActualitzarControls(Acc.ObjetoAcción, .DataRW)
                     End Select
                 Next
-                ' The document name is copied into the linked text control. It is looked up among
+                ' The document name is copied into the linked text control, the one bound to LinkDB
+                ' plus "$" and so named as the document with "ç". It is looked up among
                 ' the form's controls when the document is not in a grid, and among the grid's own
                 ' controls otherwise. The cast fails if that control is not an m6Text.
                 If IsNothing(Doc.DataRW) Then
-                    If _m6cns.Exists(Function(x) x.Name = Doc.aParams(m6Doc.eParámetros.Control)) Then
-                        With DirectCast(_m6cns.First(Function(x) x.Name = Doc.aParams(m6Doc.eParámetros.Control)), m6Text)
+                    If _m6cns.Exists(Function(x) x.Name = Doc.Name & "ç") Then
+                        With DirectCast(_m6cns.First(Function(x) x.Name = Doc.Name & "ç"), m6Text)
                             .Texto = Doc.Documento
                         End With
                     End If
                 Else
-                    If Doc.DataRW._m6cns.Exists(Function(x) x.Name = Doc.aParams(m6Doc.eParámetros.Control)) Then
-                        With DirectCast(Doc.DataRW._m6cns.First(Function(x) x.Name = Doc.aParams(m6Doc.eParámetros.Control)), m6Text)
+                    If Doc.DataRW._m6cns.Exists(Function(x) x.Name = Doc.Name & "ç") Then
+                        With DirectCast(Doc.DataRW._m6cns.First(Function(x) x.Name = Doc.Name & "ç"), m6Text)
                             .Texto = Doc.Documento
                         End With
                     End If

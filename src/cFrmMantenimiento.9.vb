@@ -73,7 +73,7 @@ Partial Friend Class cFrmMantenimiento
                         .M6Enabled = _Control.Enabled
                         .LinkDB = _Control.LinkDB
                         .Tamaño = _Control.Tamano
-                        ' Item reads from Params, so Params must be assigned above before this
+                        ' AParams reads from Params, so Params must be assigned above before this
                         ' check. The Tag holds "Columna·n", where n is the negated Boolean
                         ' NewLine. True converts to -1 in VB, so True gives 1 and False gives 0.
                         ' Column 2 on a new line gives "2·1".
@@ -307,7 +307,7 @@ Partial Friend Class cFrmMantenimiento
                         .M6Enabled = _Control.Enabled
                         .Tag = _Control.Columna.ToString + "·" + (-CType(_Control.NewLine, Integer)).ToString
                         .SubLinks = _Control.Defecto
-                        ' Only an exact uppercase "S" shows the label. Item depends on Params
+                        ' Only an exact uppercase "S" shows the label. aParams depends on Params
                         ' being set above.
                         .ShowLabel = .aParams(m6Button.eParámetros.ShowLabel) = "S"
                         ' A missing image leaves Imagen as Nothing. Otherwise the stored bytes are
