@@ -51,7 +51,8 @@ Class MainWindow
             _ActiveMdiChild = value
             If IsNothing(value) Then Exit Property
 
-            If value.Tipus <> "B"c Then panForm.Child = value.frm
+            ' A multiform child sits in its multiform's view, which is the one the window shows.
+            If value.Tipus <> "B"c Then panForm.Child = If(IsNothing(value.Multiform), value.frm, value.Multiform.frm)
 
             mnOpciones.ClearItems()
             mnOpciones.AddItem("«", "Cerrar", Nothing, True)
@@ -206,6 +207,8 @@ Class MainWindow
         Dim f As cFrm = _ActiveMdiChild
 
         If IsNothing(f) Then Exit Sub
+        ' Closing a multiform child closes the multiform screen with all its children.
+        If Not IsNothing(f.Multiform) Then f = f.Multiform
         If Not f.Close() Then Exit Sub
 
         _Forms.Remove(f)
@@ -390,12 +393,13 @@ Class MainWindow
         Else
             oColores = Datos.Datos.LeerColores(Rutinas.ServerSQL, Rutinas.Failover, Rutinas.BDD, Rutinas.Aplicación)
         End If
+        ' A colour with no row in m6Colores comes back as Nothing and keeps its current value.
         If Not IsNothing(oColores) Then
-            Rutinas.ColorB1 = Color.FromRgb(oColores.Back1.R, oColores.Back1.G, oColores.Back1.B)
-            Rutinas.ColorB2 = Color.FromRgb(oColores.Back2.R, oColores.Back2.G, oColores.Back2.B)
-            Rutinas.ColorB3 = Color.FromRgb(oColores.Back3.R, oColores.Back3.G, oColores.Back3.B)
-            Rutinas.ColorB4 = Color.FromRgb(oColores.Back4.R, oColores.Back4.G, oColores.Back4.B)
-            Rutinas.ColorF1 = Color.FromRgb(oColores.Fore1.R, oColores.Fore1.G, oColores.Fore1.B)
+            If Not IsNothing(oColores.Back1) Then Rutinas.ColorB1 = Color.FromRgb(oColores.Back1.R, oColores.Back1.G, oColores.Back1.B)
+            If Not IsNothing(oColores.Back2) Then Rutinas.ColorB2 = Color.FromRgb(oColores.Back2.R, oColores.Back2.G, oColores.Back2.B)
+            If Not IsNothing(oColores.Back3) Then Rutinas.ColorB3 = Color.FromRgb(oColores.Back3.R, oColores.Back3.G, oColores.Back3.B)
+            If Not IsNothing(oColores.Back4) Then Rutinas.ColorB4 = Color.FromRgb(oColores.Back4.R, oColores.Back4.G, oColores.Back4.B)
+            If Not IsNothing(oColores.Fore1) Then Rutinas.ColorF1 = Color.FromRgb(oColores.Fore1.R, oColores.Fore1.G, oColores.Fore1.B)
         End If
         Rutinas.Colorear()
         mnOpciones.MakePanel()
