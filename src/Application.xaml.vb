@@ -30,7 +30,8 @@ Class Application
             Rutinas.Modelo = .tbMod.Text.Trim
             Rutinas.User = .tbUser.Text.Trim
             Rutinas.TPV = .tbTPV.Text.Trim
-            Rutinas.Idioma = CInt(.cbIdioma.SelectedValue)
+            ' WndRegistro selects the language by its 1-based position in the list.
+            If .cbIdioma.SelectedIndex >= 0 Then Rutinas.Idioma = .cbIdioma.SelectedIndex + 1
             Rutinas.Cloud = .Cloud
         End With
 
