@@ -136,7 +136,6 @@ Namespace DevExpress.Xpf.Grid
 
     Public Class CurrentItemChangedEventArgs
         Inherits RoutedEventArgs
-        Public Property OldItem As Object
         Public Property NewItem As Object
     End Class
 
@@ -144,7 +143,6 @@ Namespace DevExpress.Xpf.Grid
 
     Public Class SelectedItemChangedEventArgs
         Inherits RoutedEventArgs
-        Public Property OldItem As Object
         Public Property NewItem As Object
     End Class
 
@@ -328,9 +326,6 @@ Namespace DevExpress.Xpf.Grid
         Public Property ColumnHeaderTemplate As DataTemplate
         Public ReadOnly Property ActiveEditor As BaseEdit
         Public ReadOnly Property IsEditing As Boolean
-
-        Public Sub ScrollIntoView(rowHandle As Integer)
-        End Sub
 
         Public Sub ScrollIntoView(row As Object)
         End Sub

@@ -112,10 +112,6 @@ Namespace DevExpress.Xpf.PivotGrid
     Public Class PivotFieldEventArgs
         Inherits EventArgs
 
-        Public Sub New(field As PivotGridField)
-            Me.Field = field
-        End Sub
-
         Public ReadOnly Property Field As PivotGridField
     End Class
 

@@ -56,13 +56,7 @@ Namespace DevExpress.Xpf.Scheduling
     End Class
 
     Public Structure DateTimeRange
-        Public Sub New(start As Date, [end] As Date)
-            Me.Start = start
-            Me.End = [end]
-        End Sub
-
         Public ReadOnly Property Start As Date
-        Public ReadOnly Property [End] As Date
     End Structure
 
     ' Views
@@ -210,10 +204,6 @@ Namespace DevExpress.Xpf.Scheduling
     Public Class AppointmentItemResizeEventArgs
         Inherits EventArgs
 
-        Public Sub New(viewModel As AppointmentDragResizeViewModel)
-            Me.ViewModel = viewModel
-        End Sub
-
         Public ReadOnly Property ViewModel As AppointmentDragResizeViewModel
     End Class
 
@@ -225,10 +215,6 @@ Namespace DevExpress.Xpf.Scheduling
 
     Public Class AppointmentWindowShowingEventArgs
         Inherits EventArgs
-
-        Public Sub New(appointment As AppointmentItem)
-            Me.Appointment = appointment
-        End Sub
 
         Public ReadOnly Property Appointment As AppointmentItem
         Public Property Cancel As Boolean

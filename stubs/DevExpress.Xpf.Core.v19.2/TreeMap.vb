@@ -29,10 +29,6 @@ Namespace DevExpress.Xpf.TreeMap
     Public Class TreeMapSelectionChangedEventArgs
         Inherits EventArgs
 
-        Public Sub New(selection As IList)
-            Me.Selection = selection
-        End Sub
-
         Public ReadOnly Property Selection As IList
     End Class
 
