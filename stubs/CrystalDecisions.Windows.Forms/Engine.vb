@@ -40,12 +40,12 @@ Namespace CrystalDecisions.CrystalReports.Engine
     End Class
 
     Public Class DataDefinition
-        Public Property RecordSelectionFormula As String = ""
+        Public Property RecordSelectionFormula As String
     End Class
 
     Public Class PrintOptions
         Public Property PaperOrientation As PaperOrientation
         Public Property PaperSize As PaperSize
-        Public Property PrinterName As String = ""
+        Public Property PrinterName As String
     End Class
 End Namespace

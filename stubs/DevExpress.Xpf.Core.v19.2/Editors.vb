@@ -79,7 +79,7 @@ Namespace DevExpress.Xpf.Editors
         Inherits TextEdit
 
         Public ReadOnly Property Buttons As New ObservableCollection(Of Object)
-        Public Property ShowEditorButtons As Boolean = True
+        Public Property ShowEditorButtons As Boolean
     End Class
 
     Public Class PopupBaseEdit

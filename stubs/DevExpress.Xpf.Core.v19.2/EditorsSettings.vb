@@ -9,7 +9,7 @@ Namespace DevExpress.Xpf.Editors.Settings
     Public Class BaseEditSettings
         Inherits DependencyObject
         Public Property DisplayFormat As String
-        Public Property Focusable As Boolean = True
+        Public Property Focusable As Boolean
     End Class
 
     Public Class TextEditSettings
@@ -23,7 +23,7 @@ Namespace DevExpress.Xpf.Editors.Settings
     Public Class ButtonEditSettings
         Inherits TextEditSettings
         Public Event DefaultButtonClick As RoutedEventHandler
-        Public Property IsTextEditable As Boolean = True
+        Public Property IsTextEditable As Boolean
     End Class
 
     Public Class PopupBaseEditSettings
@@ -72,7 +72,7 @@ Namespace DevExpress.Xpf.Editors.Settings
 
     Public Class ImageEditSettings
         Inherits BaseEditSettings
-        Public Property MaxWidth As Double = Double.PositiveInfinity
+        Public Property MaxWidth As Double
         Public Property Stretch As Stretch
     End Class
 

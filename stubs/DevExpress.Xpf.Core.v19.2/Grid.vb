@@ -98,7 +98,7 @@ Namespace DevExpress.Xpf.Grid
 
     Public Class GridRowValidationEventArgs
         Inherits RowEventArgs
-        Public Property IsValid As Boolean = True
+        Public Property IsValid As Boolean
         Public Property ErrorContent As Object
         Public Property ErrorType As ErrorType
     End Class
@@ -209,7 +209,7 @@ Namespace DevExpress.Xpf.Grid
         Public Property FilterString As String
         Public Property ImplyNullLikeEmptyStringWhenFiltering As Boolean
         Public Property SelectionMode As MultiSelectMode
-        Public Property ShowBorder As Boolean = True
+        Public Property ShowBorder As Boolean
         Public ReadOnly Property GroupCount As Integer
         Public ReadOnly Property VisibleRowCount As Integer
 
@@ -302,7 +302,7 @@ Namespace DevExpress.Xpf.Grid
     Public Class TabViewDetailDescriptor
         Inherits DetailDescriptorBase
         Public ReadOnly Property DetailDescriptors As New ObservableCollection(Of DetailDescriptorBase)
-        Public Property ShowHeader As Boolean = True
+        Public Property ShowHeader As Boolean
     End Class
 #End Region
 
@@ -310,12 +310,12 @@ Namespace DevExpress.Xpf.Grid
     Public Class DataViewBase
         Inherits Control
 
-        Public Property AllowEditing As Boolean = True
+        Public Property AllowEditing As Boolean
         Public Property FocusedRowHandle As Integer
         Public Property ShowTotalSummary As Boolean
-        Public Property ShowColumnHeaders As Boolean = True
-        Public Property ShowHorizontalLines As Boolean = True
-        Public Property ShowVerticalLines As Boolean = True
+        Public Property ShowColumnHeaders As Boolean
+        Public Property ShowHorizontalLines As Boolean
+        Public Property ShowVerticalLines As Boolean
         Public Property IsColumnChooserVisible As Boolean
         Public Property IsSynchronizedWithCurrentItem As Boolean
         Public Property NavigationStyle As GridViewNavigationStyle
@@ -352,7 +352,7 @@ Namespace DevExpress.Xpf.Grid
         Public Event DragRecordOver As DragRecordOverEventHandler
         Public Event DropRecord As DropRecordEventHandler
 
-        Public Property ShowGroupPanel As Boolean = True
+        Public Property ShowGroupPanel As Boolean
         Public Property ShowGroupedColumns As Boolean
     End Class
 
@@ -368,9 +368,9 @@ Namespace DevExpress.Xpf.Grid
         Public Property AllowCountTotalSummary As Boolean
         Public Property AllowDragDrop As Boolean
         Public Property AllowFixedColumnMenu As Boolean
-        Public Property AllowGrouping As Boolean = True
-        Public Property AllowHorizontalScrollingVirtualization As Boolean = True
-        Public Property AllowMasterDetail As Boolean = True
+        Public Property AllowGrouping As Boolean
+        Public Property AllowHorizontalScrollingVirtualization As Boolean
+        Public Property AllowMasterDetail As Boolean
         Public Property AllowScrollAnimation As Boolean
         Public Property BestFitMode As BestFitMode
         Public Property ColumnFilterPopupMode As ColumnFilterPopupMode
@@ -381,7 +381,7 @@ Namespace DevExpress.Xpf.Grid
         Public Property RowStyle As Style
         Public Property ShowAutoFilterRow As Boolean
         Public Property ShowDataNavigator As Boolean
-        Public Property ShowDragDropHint As Boolean = True
+        Public Property ShowDragDropHint As Boolean
         Public Property ShowFixedTotalSummary As Boolean
         Public Property ShowFixRowButton As ShowFixRowButton
         Public Property ShowGroupFooters As Boolean
@@ -425,8 +425,8 @@ Namespace DevExpress.Xpf.Grid
         Public Property ParentFieldName As String
         Public Property ImageFieldName As String
         Public Property ShowNodeImages As Boolean
-        Public Property ShowIndicator As Boolean = True
-        Public Property ShowResizeHelpLines As Boolean = True
+        Public Property ShowIndicator As Boolean
+        Public Property ShowResizeHelpLines As Boolean
         Public Property ShowCheckboxes As Boolean
         Public Property TreeColumnIndent As Double
 

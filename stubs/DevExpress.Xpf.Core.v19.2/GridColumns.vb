@@ -60,9 +60,9 @@ Namespace DevExpress.Xpf.Grid
         Public Property EditSettings As BaseEditSettings
         Public Property Width As GridColumnWidth
         Public Property MinWidth As Double
-        Public Property MaxWidth As Double = Double.PositiveInfinity
+        Public Property MaxWidth As Double
         Public Property [ReadOnly] As Boolean
-        Public Property Visible As Boolean = True
+        Public Property Visible As Boolean
         Public Property VisibleIndex As Integer
         Public Property AllowBestFit As DefaultBoolean
         Public Property AllowEditing As DefaultBoolean

@@ -8,9 +8,9 @@ Namespace Microsoft.Reporting.WinForms
         Inherits System.Windows.Forms.Control
 
         Public Property BorderStyle As System.Windows.Forms.BorderStyle
-        Public Property ProcessingMode As ProcessingMode = ProcessingMode.Local
+        Public Property ProcessingMode As ProcessingMode
         Public Property ZoomMode As ZoomMode
-        Public Property ZoomPercent As Integer = 100
+        Public Property ZoomPercent As Integer
         Public ReadOnly Property LocalReport As New LocalReport
         Public ReadOnly Property ServerReport As New ServerReport
 
@@ -46,7 +46,7 @@ Namespace Microsoft.Reporting.WinForms
 
     Public Class ServerReport
         Public Property ReportServerUrl As Uri
-        Public Property ReportPath As String = ""
+        Public Property ReportPath As String
 
         ''' <summary>The data sources the server names for the report; the stand-in reaches no server, so there are none.</summary>
         Public Function GetDataSources() As Collection(Of ReportDataSourceInfo)
