@@ -43,33 +43,13 @@ Namespace DevExpress.Xpf.Editors
     Public Class BaseEdit
         Inherits Control
 
-        Public Shared ReadOnly EditValueProperty As DependencyProperty =
-            DependencyProperty.Register("EditValue", GetType(Object), GetType(BaseEdit))
-
         Public Property EditValue As Object
-            Get
-                Return GetValue(EditValueProperty)
-            End Get
-            Set(value As Object)
-                SetValue(EditValueProperty, value)
-            End Set
-        End Property
     End Class
 
     Public Class TextEdit
         Inherits BaseEdit
 
-        Public Shared ReadOnly TextProperty As DependencyProperty =
-            DependencyProperty.Register("Text", GetType(String), GetType(TextEdit))
-
         Public Property Text As String
-            Get
-                Return CStr(GetValue(TextProperty))
-            End Get
-            Set(value As String)
-                SetValue(TextProperty, value)
-            End Set
-        End Property
 
         Public Sub SelectAll()
         End Sub
@@ -98,30 +78,11 @@ Namespace DevExpress.Xpf.Editors
     Public Class LookUpEditBase
         Inherits PopupBaseEdit
 
-        Public Shared ReadOnly ItemsSourceProperty As DependencyProperty =
-            DependencyProperty.Register("ItemsSource", GetType(Object), GetType(LookUpEditBase))
-        Public Shared ReadOnly SelectedIndexProperty As DependencyProperty =
-            DependencyProperty.Register("SelectedIndex", GetType(Integer), GetType(LookUpEditBase), New PropertyMetadata(-1))
-
         Public Event SelectedIndexChanged As RoutedEventHandler
 
         Public Property ItemsSource As Object
-            Get
-                Return GetValue(ItemsSourceProperty)
-            End Get
-            Set(value As Object)
-                SetValue(ItemsSourceProperty, value)
-            End Set
-        End Property
-
-        Public Property SelectedIndex As Integer
-            Get
-                Return CInt(GetValue(SelectedIndexProperty))
-            End Get
-            Set(value As Integer)
-                SetValue(SelectedIndexProperty, value)
-            End Set
-        End Property
+        ''' <summary>-1 while no item is selected.</summary>
+        Public Property SelectedIndex As Integer = -1
 
         Public Property DisplayMember As String
         Public Property ValueMember As String
@@ -142,19 +103,9 @@ Namespace DevExpress.Xpf.Editors
     Public Class PopupColorEdit
         Inherits PopupBaseEdit
 
-        Public Shared ReadOnly ColorProperty As DependencyProperty =
-            DependencyProperty.Register("Color", GetType(Color), GetType(PopupColorEdit))
-
         Public Event ColorChanged As RoutedEventHandler
 
         Public Property Color As Color
-            Get
-                Return CType(GetValue(ColorProperty), Color)
-            End Get
-            Set(value As Color)
-                SetValue(ColorProperty, value)
-            End Set
-        End Property
 
         Public ReadOnly Property RecentColors As New ObservableCollection(Of Color)
     End Class
