@@ -3,7 +3,6 @@
 Imports System.Collections.ObjectModel
 Imports System.Windows
 Imports System.Windows.Controls
-Imports System.Windows.Markup
 
 Namespace DevExpress.Xpf.Gauges
 
@@ -44,16 +43,15 @@ Namespace DevExpress.Xpf.Gauges
         Public ReadOnly Property RangeValueType As RangeValueType
     End Structure
 
-    <ContentProperty("Scales")>
     Public Class CircularGaugeControl
         Inherits Control
 
         Public ReadOnly Property Scales As New Collection(Of ArcScale)
     End Class
 
-    <ContentProperty("Scales")>
+    ''' <summary>Holds as content the LinearRangeBarComponent that src/'s XAML puts inside it.</summary>
     Public Class LinearGaugeControl
-        Inherits Control
+        Inherits ContentControl
 
         Public ReadOnly Property Scales As New Collection(Of LinearScale)
     End Class
