@@ -51,7 +51,7 @@ Class MainWindow
             _ActiveMdiChild = value
             If IsNothing(value) Then Exit Property
 
-            If value.Tipus <> "B"c Then panForm.Child = value.frm
+            If value.Tipus <> "B"c AndAlso IsNothing(value.Multiform) Then panForm.Child = value.frm
 
             mnOpciones.ClearItems()
             mnOpciones.AddItem("«", "Cerrar", Nothing, True)
@@ -206,6 +206,7 @@ Class MainWindow
         Dim f As cFrm = _ActiveMdiChild
 
         If IsNothing(f) Then Exit Sub
+        If Not IsNothing(f.Multiform) Then f = f.Multiform
         If Not f.Close() Then Exit Sub
 
         _Forms.Remove(f)

@@ -160,6 +160,7 @@ Friend Class cFrmMultiform
         LlegirControls(Me, Form)
         ' The first child starts as the active form.
         If _Frms.Count > 0 Then Frm_Activado(_Frms(0))
+        Activar()
     End Sub
     ''' <summary>
     ''' Builds the children from the MultiForms of form nForm, each opened from cn. The grid gets as
@@ -194,7 +195,7 @@ Friend Class cFrmMultiform
             Dim oSplit As New Splitter With {.Form = mf.Form, .Cols = Math.Max(1, mf.Columnas), .Rows = Math.Max(1, mf.Filas)}
 
             oFrm.Connexió = New m6ConexiónDB(Connexió.M6Global, False)
-            oFrm.Handle = Mdi._MdiHandle
+            oFrm.Handle = Handle
             oFrm.HandleOrigen = cn.Handle
             oFrm.Mdi = Mdi
             ' Tipus goes before Form, which reads the form at once for kind "?", and builds frm.
