@@ -68,7 +68,7 @@ Partial Friend Class cFrmMantenimiento
 
         For Each oc As Datos.Datos.Control In _m6.Conexión.DatosForm.Controles
             Dim sNom As String = IIf(String.IsNullOrEmpty(oc.LinkDB), "_" & oc.ID, oc.LinkDB)
-            Dim sParams As String = IIf(String.IsNullOrEmpty(oc.Parametros), oc.Tipo, oc.Tipo & "·" & oc.Parametros)
+            Dim sParams As String = IIf(String.IsNullOrEmpty(oc.Parametros), oc.Tipo, oc.Tipo & "·" & oc.Parametros) & "····················"
             Dim sDesc As String = "", sAlta As String = ""
 
             ' Element names can't hold "$" or spaces; ReLlegirControls maps the names the same way.
@@ -401,6 +401,7 @@ Partial Friend Class cFrmMantenimiento
                         .Tamaño = oc.Tamano
                         Accions(oc, "CLICK", .AccionesClick)
                         Accions(oc, "CHANGED", .AccionesChanged)
+                        .Show()
                     End With
                 Case "m6Grid"
                     Dim cn As New m6Grid2
