@@ -195,7 +195,8 @@ Friend Class cFrmMultiform
             Dim oSplit As New Splitter With {.Form = mf.Form, .Cols = Math.Max(1, mf.Columnas), .Rows = Math.Max(1, mf.Filas)}
 
             oFrm.Connexió = New m6ConexiónDB(Connexió.M6Global, False)
-            oFrm.Handle = Handle
+            oFrm.Handle = Mdi._MdiHandle
+            Mdi._MdiHandle += 1
             oFrm.HandleOrigen = cn.Handle
             oFrm.Mdi = Mdi
             ' Tipus goes before Form, which reads the form at once for kind "?", and builds frm.
