@@ -416,6 +416,7 @@ Partial Friend Class cFrmMantenimiento
                         .LinkDB = oc.LinkDB
                         .LinkForm = oc.FormD
                         AccionsGrid(oc, cn)
+                        Accions(oc, "COL_EDITED", .AccionesColEdited)
                     End With
                     LlegirControlsGrid(cn)
                 Case "m6TGrid"
@@ -470,6 +471,7 @@ Partial Friend Class cFrmMantenimiento
                         Accions(oc, "CLICK", .AccionesClick)
                         Accions(oc, "CHANGED", .AccionesChanged)
                         Accions(oc, "SCROLL", .AccionesScroll)
+                        Accions(oc, "SCROLLED", .AccionesScrolled)
                     End With
                     ' LlegirControlsData names the fields after the data form, so Name is set first.
                     LlegirControlsData(cn)
@@ -694,6 +696,7 @@ Partial Friend Class cFrmMantenimiento
         Accions(oc, "CLICK", cn.AccionesClick)
         Accions(oc, "CHANGED", cn.AccionesChanged)
         Accions(oc, "SCROLL", cn.AccionesScroll)
+        Accions(oc, "SCROLLED", cn.AccionesScrolled)
     End Sub
     ''' <summary>
     ''' The grid events that m6Grid2 and m6Grid2Card share.
