@@ -413,6 +413,7 @@ Partial Friend Class cFrmMantenimiento
                         .Params = sParams
                         .Conexión = _m6.Conexión
                         .AutoRefresh = .AParams(m6Grid2.eParámetros.AutoRefresh) = "S"
+                        .MultiSelección = .AParams(m6Grid2.eParámetros.MultiSelección) = "S"
                         .LinkDB = oc.LinkDB
                         .LinkForm = oc.FormD
                         AccionsGrid(oc, cn)
@@ -430,6 +431,7 @@ Partial Friend Class cFrmMantenimiento
                         AddHandler .m6Grid_Scrolled, AddressOf m6Grid_Scrolled
                         .Params = sParams
                         .Conexión = _m6.Conexión
+                        .MultiSelección = .aParams(m6TGrid.eParámetros.MultiSelección) = "S"
                         .Descripción = oc.Label
                         .LinkDB = oc.LinkDB
                         .LinkForm = oc.FormD
@@ -443,6 +445,7 @@ Partial Friend Class cFrmMantenimiento
                         AfegirHandlersGrid(cn)
                         .Params = sParams
                         .Conexión = _m6.Conexión
+                        .MultiSelección = .AParams(m6Grid2Card.eParámetros.MultiSelección) = "S"
                         .LinkDB = oc.LinkDB
                         .LinkForm = oc.FormD
                         AccionsGrid(oc, cn)
