@@ -878,7 +878,7 @@ Partial Friend Class cFrmMantenimiento
         For Each sL As String In sLinks.Split("·"c)
             If Not String.IsNullOrEmpty(sL.Trim) Then
                 _m6.Conexión.VariableSet(sL, _m6.Conexión.M6Global.VariableGet(sL, True))
-                Dim oc As UserControl = lCns.Find(Function(f) f.Name = sL)
+                Dim oc As UserControl = lCns.Find(Function(f) f.Name = If(IsNothing(m6DataRW), sL, m6DataRW.Name & "_" & sL))
                 If TypeOf oc Is m6Text Then
                     With CType(oc, m6Text)
                         If .Editable And .M6Enabled Then
