@@ -68,7 +68,7 @@ Partial Friend Class cFrmMantenimiento
 
         For Each oc As Datos.Datos.Control In _m6.Conexión.DatosForm.Controles
             Dim sNom As String = IIf(String.IsNullOrEmpty(oc.LinkDB), "_" & oc.ID, oc.LinkDB)
-            Dim sParams As String = IIf(String.IsNullOrEmpty(oc.Parametros), oc.Tipo, oc.Tipo & "·" & oc.Parametros)
+            Dim sParams As String = IIf(String.IsNullOrEmpty(oc.Parametros), oc.Tipo, oc.Tipo & "·" & oc.Parametros) & "····················"
             Dim sDesc As String = "", sAlta As String = ""
 
             ' Element names can't hold "$" or spaces; ReLlegirControls maps the names the same way.
@@ -401,6 +401,7 @@ Partial Friend Class cFrmMantenimiento
                         .Tamaño = oc.Tamano
                         Accions(oc, "CLICK", .AccionesClick)
                         Accions(oc, "CHANGED", .AccionesChanged)
+                        .Show()
                     End With
                 Case "m6Grid"
                     Dim cn As New m6Grid2
@@ -412,9 +413,11 @@ Partial Friend Class cFrmMantenimiento
                         .Params = sParams
                         .Conexión = _m6.Conexión
                         .AutoRefresh = .AParams(m6Grid2.eParámetros.AutoRefresh) = "S"
+                        .MultiSelección = .AParams(m6Grid2.eParámetros.MultiSelección) = "S"
                         .LinkDB = oc.LinkDB
                         .LinkForm = oc.FormD
                         AccionsGrid(oc, cn)
+                        Accions(oc, "COL_EDITED", .AccionesColEdited)
                     End With
                     LlegirControlsGrid(cn)
                 Case "m6TGrid"
@@ -428,6 +431,7 @@ Partial Friend Class cFrmMantenimiento
                         AddHandler .m6Grid_Scrolled, AddressOf m6Grid_Scrolled
                         .Params = sParams
                         .Conexión = _m6.Conexión
+                        .MultiSelección = .aParams(m6TGrid.eParámetros.MultiSelección) = "S"
                         .Descripción = oc.Label
                         .LinkDB = oc.LinkDB
                         .LinkForm = oc.FormD
@@ -441,6 +445,7 @@ Partial Friend Class cFrmMantenimiento
                         AfegirHandlersGrid(cn)
                         .Params = sParams
                         .Conexión = _m6.Conexión
+                        .MultiSelección = .AParams(m6Grid2Card.eParámetros.MultiSelección) = "S"
                         .LinkDB = oc.LinkDB
                         .LinkForm = oc.FormD
                         AccionsGrid(oc, cn)
@@ -469,6 +474,7 @@ Partial Friend Class cFrmMantenimiento
                         Accions(oc, "CLICK", .AccionesClick)
                         Accions(oc, "CHANGED", .AccionesChanged)
                         Accions(oc, "SCROLL", .AccionesScroll)
+                        Accions(oc, "SCROLLED", .AccionesScrolled)
                     End With
                     ' LlegirControlsData names the fields after the data form, so Name is set first.
                     LlegirControlsData(cn)
@@ -693,6 +699,7 @@ Partial Friend Class cFrmMantenimiento
         Accions(oc, "CLICK", cn.AccionesClick)
         Accions(oc, "CHANGED", cn.AccionesChanged)
         Accions(oc, "SCROLL", cn.AccionesScroll)
+        Accions(oc, "SCROLLED", cn.AccionesScrolled)
     End Sub
     ''' <summary>
     ''' The grid events that m6Grid2 and m6Grid2Card share.
@@ -871,7 +878,7 @@ Partial Friend Class cFrmMantenimiento
         For Each sL As String In sLinks.Split("·"c)
             If Not String.IsNullOrEmpty(sL.Trim) Then
                 _m6.Conexión.VariableSet(sL, _m6.Conexión.M6Global.VariableGet(sL, True))
-                Dim oc As UserControl = lCns.Find(Function(f) f.Name = sL)
+                Dim oc As UserControl = lCns.Find(Function(f) f.Name = If(IsNothing(m6DataRW), sL, m6DataRW.Name & "_" & sL))
                 If TypeOf oc Is m6Text Then
                     With CType(oc, m6Text)
                         If .Editable And .M6Enabled Then
