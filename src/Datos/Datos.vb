@@ -581,10 +581,11 @@ Namespace Datos
             Return New DatosTable With {.Table = oDs}
         End Function
         ''' <summary>
-        ''' Marks the user's messages as read once LeerMensajeM6 has shown them.
+        ''' Turns the user's tasks whose alarm time has come into unread messages, which the
+        ''' LeerMensajeM6 that follows at login then finds.
         ''' </summary>
         Public Sub MensajeM6Tarea(sBDDLogin As String, sServer As String, sFailover As String, sBDD As String, sUser As String)
-            Grabar(sBDDLogin, sServer, sFailover, sBDD, "UPDATE m6MensajeM6 SET Leido=1 WHERE Usuario=@Usuario AND Leido=0", P("Usuario", sUser))
+            Grabar(sBDDLogin, sServer, sFailover, sBDD, "DELETE FROM m6TareaM6 OUTPUT deleted.Usuario, deleted.Texto, GETDATE(), 0 INTO m6MensajeM6 (Usuario, Texto, Fecha, Leido) WHERE Usuario=@Usuario AND Inicio<=DATEADD(minute, Alarma, GETDATE())", P("Usuario", sUser))
         End Sub
         ''' <summary>
         ''' A task for sUsuario starting at dStart, with its alarm nAlarma minutes before.

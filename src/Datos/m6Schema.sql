@@ -272,7 +272,6 @@ CREATE TABLE m6Lock (
 );
 
 CREATE TABLE m6LogM6 (
-    ID int IDENTITY(1,1) NOT NULL PRIMARY KEY,
     Fecha datetime NOT NULL,
     Usuario nvarchar(100) NULL,
     Form int NOT NULL,
@@ -286,7 +285,6 @@ CREATE TABLE m6LogM6 (
 );
 
 CREATE TABLE m6LogPrintExport (
-    ID int IDENTITY(1,1) NOT NULL PRIMARY KEY,
     Fecha datetime NOT NULL,
     Usuario nvarchar(100) NULL,
     Mail nvarchar(256) NULL,
@@ -299,7 +297,6 @@ CREATE TABLE m6LogPrintExport (
 );
 
 CREATE TABLE m6MensajeM6 (
-    ID int IDENTITY(1,1) NOT NULL PRIMARY KEY,
     Usuario nvarchar(100) NOT NULL,
     Remitente nvarchar(100) NULL,
     Texto nvarchar(max) NULL,
@@ -307,8 +304,8 @@ CREATE TABLE m6MensajeM6 (
     Leido bit NOT NULL DEFAULT 0
 );
 
+-- A task becomes a message of m6MensajeM6 once Inicio less Alarma minutes has come.
 CREATE TABLE m6TareaM6 (
-    ID int IDENTITY(1,1) NOT NULL PRIMARY KEY,
     Usuario nvarchar(100) NOT NULL,
     Texto nvarchar(max) NULL,
     Inicio datetime2 NULL,
