@@ -7,6 +7,9 @@ Class Application
     ''' settings are saved, and the session (m6Global) opens before the main window.
     ''' </summary>
     Private Sub Application_Startup(sender As Object, e As StartupEventArgs) Handles Me.Startup
+        ' Closed proxies are rebuilt by WCFOpen/LOGOpen on the address of the chosen server.
+        Rutinas.WCF.Close()
+        Rutinas.LOG.Close()
         With My.Settings
             Rutinas.Server = .Server
             Rutinas.BDD = .BDD
@@ -19,7 +22,9 @@ Class Application
             Rutinas.TF = .TF
         End With
 
-        Dim wnd As New WndRegistro With {.Title = Mensajes.M_Ini(Rutinas.Idioma), .Inicial = True}
+        ' With Shift held the window stays open, so server, database and language can be chosen again.
+        Dim lRegistro As Boolean = (Keyboard.Modifiers And ModifierKeys.Shift) = ModifierKeys.Shift
+        Dim wnd As New WndRegistro With {.Title = If(lRegistro, Mensajes.M_Reg(Rutinas.Idioma), Mensajes.M_Ini(Rutinas.Idioma)), .Inicial = Not lRegistro}
         If Not wnd.ShowDialog() Then
             Shutdown()
             Exit Sub

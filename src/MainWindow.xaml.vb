@@ -64,6 +64,8 @@ Class MainWindow
                 Next
             End If
             mnOpciones.Visible(0, value.CanClose)
+            btnLeft.IsEnabled = value.CanClose
+            btnClose.IsEnabled = value.CanClose
             Formularis()
         End Set
     End Property
@@ -129,9 +131,10 @@ Class MainWindow
         With f
             .Connexió = New m6ConexiónDB(_M6Global, False)
             .Tipus = cTipus
-            .Form = nForm
+            ' Handle and Mdi go before Form, which reads the form at once for kind "?".
             .Handle = _MdiHandle
             .Mdi = Me
+            .Form = nForm
             .MenúTítulo = sTítulo
             .MenúTítuloPerfil = nTítuloPerfil
             If Not IsNothing(_ActiveMdiChild) Then .HandleOrigen = _ActiveMdiChild.Handle
@@ -139,7 +142,10 @@ Class MainWindow
             ' variables its caller has just applied.
             .VariablesReset(_M6Global.Variables)
         End With
+        If TypeOf f Is cFrmKPIs Then CType(f, cFrmKPIs).CaptionOrigen = sCaption
         ShowFrm(f, True)
+        ' A menu screen opened with a group of the profile opens that group.
+        If cTipus = " "c AndAlso nTítuloPerfil > 0 Then CType(f, cFrmMenú).Mostrar(nTítuloPerfil)
         If Not String.IsNullOrEmpty(sLink) Then f.Acció(sLink)
     End Sub
 
@@ -189,6 +195,7 @@ Class MainWindow
             _MdiHandle += 1
         End If
         If f.Tipus = "B"c And lNew Then
+            m6BoxResult = ""
             _Box = New frmBox With {.Owner = Me}
             _Box.pan.Child = f.frm
             f.Show(lNew)
@@ -213,6 +220,7 @@ Class MainWindow
 
         _Forms.Remove(f)
         _ActiveMdiChild = Nothing
+        GridPrinter = Nothing
         If f.Tipus = "B"c Then
             If Not IsNothing(_Box) Then _Box.Close()
             _Box = Nothing
@@ -230,8 +238,18 @@ Class MainWindow
         Formularis()
     End Sub
 
+    ''' <summary>
+    ''' The open screen of handle nHandle, a child of an open multiform included.
+    ''' </summary>
     Friend Function GetForm(ByVal nHandle As Integer) As cFrm
-        Return _Forms.Find(Function(f) f.Handle = nHandle)
+        For Each f As cFrm In _Forms
+            If f.Handle = nHandle Then Return f
+            If TypeOf f Is cFrmMultiform Then
+                Dim fFill As cFrm = CType(f, cFrmMultiform)._Frms.Find(Function(x) x.Handle = nHandle)
+                If Not IsNothing(fFill) Then Return fFill
+            End If
+        Next
+        Return Nothing
     End Function
 
     ''' <summary>
@@ -325,6 +343,8 @@ Class MainWindow
         btnVars.Visibility = IIf(_M6Global.Implementador, Visibility.Visible, Visibility.Collapsed)
         btnUsers.Visibility = btnVars.Visibility
         btnNoVisible.Visibility = btnVars.Visibility
+        btnLog.Visibility = IIf(_M6Global.m6Log, Visibility.Visible, Visibility.Collapsed)
+        btnSat.Visibility = IIf(_M6Global.m6Sat, Visibility.Visible, Visibility.Collapsed)
 
         Dim nTítulo As Integer = _M6Global.TítuloPrincipal()
         Dim nForm As Integer = _M6Global.FormPrincipal()
@@ -349,6 +369,8 @@ Class MainWindow
         btnVars.Visibility = Visibility.Collapsed
         btnUsers.Visibility = Visibility.Collapsed
         btnNoVisible.Visibility = Visibility.Collapsed
+        btnLog.Visibility = Visibility.Collapsed
+        btnSat.Visibility = Visibility.Collapsed
 
         Dim nTítulo As Integer = _M6Global.TítuloPrincipal()
         Dim nForm As Integer = _M6Global.FormPrincipal()
@@ -361,6 +383,7 @@ Class MainWindow
         Next
         _Forms.Clear()
         _ActiveMdiChild = Nothing
+        GridPrinter = Nothing
         panForm.Child = Nothing
     End Sub
 
@@ -482,12 +505,13 @@ Class MainWindow
     End Sub
 
     Private Sub btnLeft_Click(sender As Object) Handles btnLeft.Button1_Click
-        Dim n As Integer = _Forms.IndexOf(_ActiveMdiChild)
+        ' A multiform child counts as its multiform, the screen in _Forms.
+        Dim n As Integer = _Forms.IndexOf(If(_ActiveMdiChild?.Multiform, _ActiveMdiChild))
         If n > 0 Then _Forms(n - 1).Show(False)
     End Sub
 
     Private Sub btnRight_Click(sender As Object) Handles btnRight.Button1_Click
-        Dim n As Integer = _Forms.IndexOf(_ActiveMdiChild)
+        Dim n As Integer = _Forms.IndexOf(If(_ActiveMdiChild?.Multiform, _ActiveMdiChild))
         If n <> -1 And n < _Forms.Count - 1 Then _Forms(n + 1).Show(False)
     End Sub
 
@@ -538,7 +562,7 @@ Class MainWindow
             With f
                 .Fecha = Now.ToString
                 .Globales = _M6Global.Variables.ToList
-                .Locales = _ActiveMdiChild.Variables.ToList
+                .Locales = _ActiveMdiChild.Connexió.Variables.ToList
                 .Links = _ActiveMdiChild.VariablesLink.ToList
                 .Ruta = NavListRuta()
                 .Log = _ActiveMdiChild.Connexió.M6Global.LogDB
@@ -588,9 +612,25 @@ Class MainWindow
                 .Save()
             End With
             Rutinas.Colorear()
+            mnOpciones.MakePanel()
+            mnForms.MakePanel()
+            mnRuta.MakePanel()
             mnOpciones.Button = IIf(Rutinas.HV = "H"c, btnOpciónH1, btnOpciónV1)
             IsWindow(False)
         End If
+    End Sub
+
+    ''' <summary>
+    ''' The log and support forms of the profile (AccesoLog, AccesoSat).
+    ''' </summary>
+    Private Sub btnLog_Click(sender As Object) Handles btnLog.Button1_Click
+        Dim nForm As Integer = _M6Global.FormLog()
+        If nForm > 0 Then Opció(_M6Global.LeerForm(nForm).Tipo, nForm)
+    End Sub
+
+    Private Sub btnSat_Click(sender As Object) Handles btnSat.Button1_Click
+        Dim nForm As Integer = _M6Global.FormSAT()
+        If nForm > 0 Then Opció(_M6Global.LeerForm(nForm).Tipo, nForm)
     End Sub
 
     Private Sub btnUsers_Click(sender As Object) Handles btnUsers.Button1_Click

@@ -11,8 +11,9 @@ Friend Class cFrmMultiform
     Inherits cFrm
 
     Private _frm As frmMultiform
-    ' The child forms in the order of DatosForm.MultiForms, and the layout of each one.
-    Private ReadOnly _Frms As New List(Of cFrm)
+    ' The child forms in the order of DatosForm.MultiForms, and the layout of each one. The main
+    ' window looks a child's handle up in _Frms.
+    Friend ReadOnly _Frms As New List(Of cFrm)
     Private ReadOnly _Splitters As New List(Of Splitter)
     Private _FrmActiu As cFrm = Nothing
 
