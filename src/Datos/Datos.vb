@@ -346,16 +346,14 @@ Namespace Datos
 
 #Region "Perfil"
         ''' <summary>
-        ''' Nothing when the profile does not exist. Opciones and Titulos are the options of the
-        ''' profile's main form and title form; Entornos the environments that m6User saved in it.
+        ''' Nothing when the profile does not exist. Entornos are the environments that m6User saved
+        ''' in it.
         ''' </summary>
         Public Function LeerPerfil3(sServer As String, sFailover As String, sBDD As String, sPerfil As String, sUsuario As String, sPassword As String, nIdioma As Integer, sModelo As String, sEmpresa As String, m6User As String) As PerfilDatos
             Dim aPerfiles As List(Of PerfilDatos) = Leer(Of PerfilDatos)(sServer, sFailover, sBDD, "SELECT * FROM m6PerfilDatos WHERE Perfil=@Perfil", P("Perfil", sPerfil))
             If aPerfiles.Count = 0 Then Return Nothing
             Dim oPerfil As PerfilDatos = aPerfiles(0)
             oPerfil.Entornos = Leer(Of Entorno)(sServer, sFailover, sBDD, "SELECT * FROM m6Entorno WHERE Perfil=@Perfil AND Usuario=@Usuario ORDER BY Form, Nombre", P("Perfil", sPerfil), P("Usuario", m6User))
-            oPerfil.Opciones = LeerFormOpciones2(sServer, sFailover, sBDD, GetFormPrincipal(sServer, sFailover, sBDD, sPerfil), nIdioma, sPerfil, sModelo, m6User, sEmpresa)
-            oPerfil.Titulos = LeerFormOpciones2(sServer, sFailover, sBDD, GetTituloPrincipal(sServer, sFailover, sBDD, sPerfil), nIdioma, sPerfil, sModelo, m6User, sEmpresa)
             Return oPerfil
         End Function
         Public Function GetFormPrincipal(sServer As String, sFailover As String, sBDD As String, sPerfil As String) As Integer
@@ -427,9 +425,9 @@ Namespace Datos
                                    P("Form", nForm), P("Idioma", nIdioma), P("Perfil", sPerfil), P("Modelo", sModelo), P("Empresa", If(sEmpresa, "")))
         End Function
         ''' <summary>
-        ''' The whole screen definition. The forms of FormsLNK ("·"-separated numbers) fill Forms.
-        ''' Each profile key of aClaves whose ValorK holds removes the actions and options it lists
-        ''' for this form and applies its control codes, as m6ConexiónDB.PerfilK does.
+        ''' The whole screen definition. Each profile key of aClaves whose ValorK holds removes the
+        ''' actions and options it lists for this form and applies its control codes, as
+        ''' m6ConexiónDB.PerfilK does.
         ''' </summary>
         Public Function LeerForm2(sServer As String, sFailover As String, sBDD As String, nForm As Integer, nIdioma As Integer, sPerfil As String, sUser As String, sModelo As String, sDescripcionPerfil As String, sEmpresa As String, aClaves As List(Of Clave)) As DatosForm
             Dim oDatosForm As New DatosForm With {
@@ -443,14 +441,6 @@ Namespace Datos
                 .MultiForms = Leer(Of MultiForm)(sServer, sFailover, sBDD, "SELECT * FROM m6MultiForm WHERE FormPadre=@Form ORDER BY Fila, Columna", P("Form", nForm)),
                 .WorkFlows = Leer(Of WorkFlow)(sServer, sFailover, sBDD, "SELECT * FROM m6WorkFlow WHERE Form=@Form ORDER BY Proceso", P("Form", nForm))
             }
-            If Not IsNothing(oDatosForm.Form) AndAlso Not String.IsNullOrEmpty(oDatosForm.Form.FormsLNK) Then
-                For Each sForm As String In oDatosForm.Form.FormsLNK.Split("·"c)
-                    If IsNumeric(sForm) Then
-                        Dim oForm As Form = LeerDatosForm(sServer, sFailover, sBDD, CInt(sForm), nIdioma)
-                        If Not IsNothing(oForm) Then oDatosForm.Forms.Add(oForm)
-                    End If
-                Next
-            End If
             If Not IsNothing(aClaves) Then
                 For Each c As Clave In aClaves
                     If Not ValorK(sServer, sFailover, sBDD, c.Clave, c.Valor) Then Continue For
@@ -511,12 +501,12 @@ Namespace Datos
                    P("Perfil", sPerfil), P("Usuario", sUser), P("Form", nForm), P("Codigo", sCodigo))
         End Sub
         ''' <summary>
-        ''' The user's ten codes of the form joined by "·": "L" the last used first, "T" the most
-        ''' used first.
+        ''' The user's ten codes of the form as the list of an IN (…): each quoted, its quotes doubled,
+        ''' separated by commas; "L" the last used first, "T" the most used first.
         ''' </summary>
         Public Function LeerLastTop(sServer As String, sFailover As String, sBDD As String, sLT As String, sPerfil As String, sUser As String, nForm As Integer) As String
             Dim sSQL As String = "SELECT TOP 10 Codigo FROM m6LastTop WHERE Perfil=@Perfil AND Usuario=@Usuario AND Form=@Form ORDER BY " & If(sLT = "T", "Veces DESC, Fecha DESC", "Fecha DESC")
-            Return String.Join("·", LeerValores(sServer, sFailover, sBDD, sSQL, P("Perfil", sPerfil), P("Usuario", sUser), P("Form", nForm)))
+            Return String.Join(",", LeerValores(sServer, sFailover, sBDD, sSQL, P("Perfil", sPerfil), P("Usuario", sUser), P("Form", nForm)).Select(Function(x) "'" & CStr(x).Replace("'", "''") & "'"))
         End Function
         ''' <summary>
         ''' lLock takes the lock of sClave/sCódigo for sUser and returns "", or returns who holds it

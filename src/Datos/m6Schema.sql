@@ -3,6 +3,9 @@
 -- One table per data class, its columns named as the class's properties (Datos.Leer maps them by
 -- name); the key columns that are no property say whose rows they are: Form, Idioma, Perfil,
 -- Modelo, Empresa (an empty Perfil, Modelo or Empresa holds for all), Orden (the order read).
+-- Run with sqlcmd, naming the session database (m6Global.m6BDD) and its engine database (the end):
+--   sqlcmd -S <server> -f 65001 -i m6Schema.sql -v BDD=<session_db> Motor=<engine_db>
+USE [$(BDD)];
 
 -- Scalar settings: ADFSServer, Version, VersionStd, FormLogks, FormMessages, FormSAT.
 CREATE TABLE m6Config (
@@ -311,6 +314,20 @@ CREATE TABLE m6TareaM6 (
     Inicio datetime2 NULL,
     Alarma int NOT NULL DEFAULT 0,
     Fecha datetime NOT NULL
+);
+
+-- The engine database, m6Global.m6BDDMotor (the session database's name with "_m6", or without
+-- "_Standard"), where m6ConexiónDB runs while its M6 flag is set and WndObligatorioNoVisible and
+-- WndUsers work: m6LogInParams, m6LoginUsers, m6LoginTokens and, as synonyms, the session
+-- database's m6Control and m6Clave, so that the hidden and required flags set there are the ones
+-- LeerForm2 reads.
+USE [$(Motor)];
+CREATE SYNONYM m6Control FOR [$(BDD)].dbo.m6Control;
+CREATE SYNONYM m6Clave FOR [$(BDD)].dbo.m6Clave;
+
+-- cFrmReport signs PDFs with the certificate of this serial number (first row).
+CREATE TABLE m6LogInParams (
+    CertificadoPDF nvarchar(100) NULL
 );
 
 -- Read by the SQL of m6Global.UsuariosBDD and UsuariosSVR.
