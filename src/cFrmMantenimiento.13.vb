@@ -53,7 +53,6 @@ Partial Friend Class cFrmMantenimiento
                 .Estado = m6Panel.Estado
                 .Visible = m6Panel.Visible
                 .IsHight0 = m6Panel.IsHeigh0
-                .Hight0 = m6Panel.IsHeigh0
                 .IsIn = False
                 AddHandler .Panel_Activate, AddressOf Panel_Activate
                 AddHandler .Panel_IsExpandedChange, AddressOf Panel_IsExpandedChange
@@ -112,6 +111,19 @@ Partial Friend Class cFrmMantenimiento
                     _m6cns.Add(mPan)
                 Case "m6Divisor"
                     ' The divisors only start the panel columns, which Panels already holds.
+                Case "m6Block"
+                    ' A block sits at its own X and Y on the panel's canvas, where Rule outlines it.
+                    Dim cn As New m6Block With {.Name = sNom, .LinkDB = oc.LinkDB, .Params = sParams}
+                    With cn.m6Text
+                        .Params = "m6Text·" & cn(m6Block.eParámetros.Máscara)
+                        .Descripción = sAlta & oc.Label & sDesc
+                        .LinkDB = oc.LinkDB
+                        .Tamaño = oc.Tamano
+                        .M6Enabled = oc.Enabled
+                    End With
+                    cn.Visibility = IIf(oc.Visible, Visibility.Visible, Visibility.Collapsed)
+                    mPan.panCanvas.Children.Add(cn)
+                    _m6cns.Add(cn)
                 Case "m6Text"
                     Dim cn As New m6Text
                     Colocar(cn, oc, sNom, False, mPan, nTab, lBR, lCol, lPan)
@@ -293,7 +305,9 @@ Partial Friend Class cFrmMantenimiento
                         .LinkDB = oc.LinkDB
                         .Log = oc.LogChange And Tipus = "M"c
                         .VarSet = oc.VarSet
+                        .IsEnabled = oc.Enabled
                         Accions(oc, "CHANGED", .AccionesChanged)
+                        Accions(oc, "VALIDATING", .AccionesValidating)
                     End With
                 Case "m6CalendarA"
                     Dim cn As New m6CalendarA
@@ -305,6 +319,7 @@ Partial Friend Class cFrmMantenimiento
                         .Defecto = oc.Defecto
                         .LinkDB = oc.LinkDB
                         .VarSet = oc.VarSet
+                        .Editable = oc.Enabled
                         Accions(oc, "CHANGED", .AccionesChanged)
                         Accions(oc, "DAYCHANGED", .AccionesDayChanged)
                     End With
@@ -449,6 +464,7 @@ Partial Friend Class cFrmMantenimiento
                         .LinkDB = oc.LinkDB
                         .LinkForm = oc.FormD
                         AccionsGrid(oc, cn)
+                        Accions(oc, "DROP", .AccionesDrop)
                     End With
                     LlegirControlsGrid(cn)
                 Case "m6DataR", "m6DataRW"
@@ -478,7 +494,6 @@ Partial Friend Class cFrmMantenimiento
                     End With
                     ' LlegirControlsData names the fields after the data form, so Name is set first.
                     LlegirControlsData(cn)
-                    If cn.Columns.OfType(Of m6Doc)().Any() Then _DocsData = True
                 Case "m6EditGrid"
                     Dim cn As New m6EditGrid
                     Colocar(cn, oc, sNom, True, mPan, nTab, lBR, lCol, lPan)
@@ -496,6 +511,9 @@ Partial Friend Class cFrmMantenimiento
                         Accions(oc, "CLICK", .AccionesClick)
                         Accions(oc, "CHANGED", .AccionesChanged)
                     End With
+                Case "m6DataColumn"
+                    ' A column belongs to the edit grid read before it.
+                    _m6cns.OfType(Of m6EditGrid)().Last().Columns.Add(New m6DataColumn(oc))
                 Case "m6CrossGrid"
                     Dim cn As New m6CrossGrid
                     Colocar(cn, oc, sNom, True, mPan, nTab, lBR, lCol, lPan)
@@ -520,6 +538,7 @@ Partial Friend Class cFrmMantenimiento
                         .Params = sParams
                         .Descripción = oc.Label
                         .LinkDB = oc.LinkDB
+                        .Editable = oc.Enabled
                         Accions(oc, "CLICK", .AccionesClick)
                         Accions(oc, "COL_EDITED", .AccionesColEdited)
                     End With
@@ -600,6 +619,7 @@ Partial Friend Class cFrmMantenimiento
                         .LinkForm = oc.FormD
                         .M6Enabled = oc.Enabled
                         Accions(oc, "CLICK", .AccionesClick)
+                        Accions(oc, "DROP", .AccionesDrop)
                     End With
             End Select
         Next
@@ -733,14 +753,15 @@ Partial Friend Class cFrmMantenimiento
     End Sub
     ''' <summary>
     ''' Reloads the grids and data forms from their M6LEC procedures, as Mostrar loads them, and
-    ''' returns each one to the row it was on. A grid with a filter keeps it.
+    ''' returns each one to the row it was on. A grid with a filter keeps it; an m6Grid2 without
+    ''' AutoRefresh is left as it is.
     ''' </summary>
     Private Sub ActualitzarGridsDatas()
         For Each cn As UserControl In _m6cns
             If TypeOf cn Is m6Grid2 Then
                 With CType(cn, m6Grid2)
                     Dim sLec As String = ObjetoLEC(.LinkForm)
-                    If Not String.IsNullOrEmpty(sLec) Then
+                    If .AutoRefresh And Not String.IsNullOrEmpty(sLec) Then
                         Dim sCódigo As String = .CódigoDtg
                         If .IsMasterDetail Then
                             .DS = _m6.Conexión.DeSPaDataset(sLec)
@@ -867,9 +888,9 @@ Partial Friend Class cFrmMantenimiento
         _InPanels = False
     End Sub
     ''' <summary>
-    ''' sLinks is a "·"-separated list of control names. Each value is copied from the global
-    ''' variables into the connection, then each editable, enabled text, check or checklist of that
-    ''' name takes it: among the data form's fields when m6DataRW is given, else among the form's.
+    ''' sLinks is a "·"-separated list of control names. Each editable, enabled text, check or
+    ''' checklist of that name takes the global variable of its LinkDB: among the data form's
+    ''' fields when m6DataRW is given, else among the form's.
     ''' </summary>
     Private Sub ActualitzarSubLinks(ByVal sLinks As String, ByVal m6DataRW As m6DataRW)
         Dim lCns As List(Of UserControl) = If(IsNothing(m6DataRW), _m6cns, m6DataRW._m6cns)
@@ -877,20 +898,19 @@ Partial Friend Class cFrmMantenimiento
         sLinks &= "·"
         For Each sL As String In sLinks.Split("·"c)
             If Not String.IsNullOrEmpty(sL.Trim) Then
-                _m6.Conexión.VariableSet(sL, _m6.Conexión.M6Global.VariableGet(sL, True))
                 Dim oc As UserControl = lCns.Find(Function(f) f.Name = If(IsNothing(m6DataRW), sL, m6DataRW.Name & "_" & sL))
                 If TypeOf oc Is m6Text Then
                     With CType(oc, m6Text)
                         If .Editable And .M6Enabled Then
                             .Focus()
-                            .Texto = _m6.Conexión.VariableGet(.LinkDB)
+                            .Texto = _m6.Conexión.M6Global.VariableGet(.LinkDB, True)
                         End If
                     End With
                 ElseIf TypeOf oc Is m6Check Then
                     With CType(oc, m6Check)
                         If .Editable And .M6Enabled Then
                             .Focus()
-                            .Check = _m6.Conexión.VariableGet(.LinkDB)
+                            .Check = _m6.Conexión.M6Global.VariableGet(.LinkDB, True)
                         End If
                     End With
                 ElseIf TypeOf oc Is m6CheckList Then
@@ -898,7 +918,7 @@ Partial Friend Class cFrmMantenimiento
                         If .Editable And .M6Enabled Then
                             .Focus()
                             .Elementos = _m6.Conexión.DeSPaTable(.AParams(m6CheckList.eParámetros.LinkDBSel), False)
-                            .Value = _m6.Conexión.VariableGet(.LinkDB)
+                            .Value = _m6.Conexión.M6Global.VariableGet(.LinkDB, True)
                         End If
                     End With
                 End If
