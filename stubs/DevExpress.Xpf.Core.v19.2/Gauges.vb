@@ -3,6 +3,7 @@
 Imports System.Collections.ObjectModel
 Imports System.Windows
 Imports System.Windows.Controls
+Imports System.Windows.Markup
 
 Namespace DevExpress.Xpf.Gauges
 
@@ -43,15 +44,16 @@ Namespace DevExpress.Xpf.Gauges
         Public ReadOnly Property RangeValueType As RangeValueType
     End Structure
 
+    <ContentProperty("Scales")>
     Public Class CircularGaugeControl
         Inherits Control
 
         Public ReadOnly Property Scales As New Collection(Of ArcScale)
     End Class
 
-    ''' <summary>Holds as content the LinearRangeBarComponent that src/'s XAML puts inside it.</summary>
+    <ContentProperty("Scales")>
     Public Class LinearGaugeControl
-        Inherits ContentControl
+        Inherits Control
 
         Public ReadOnly Property Scales As New Collection(Of LinearScale)
     End Class
@@ -80,6 +82,7 @@ Namespace DevExpress.Xpf.Gauges
         Public Property LayoutMode As LinearScaleLayoutMode
         Public ReadOnly Property LevelBars As New Collection(Of LinearScaleLevelBar)
         Public ReadOnly Property Ranges As New Collection(Of LinearScaleRange)
+        Public ReadOnly Property RangeBars As New Collection(Of LinearRangeBarComponent)
     End Class
 
     Public Class LinearScaleLabelOptions
