@@ -739,8 +739,15 @@ Friend Class cFrmDashboard
           nFils = .Filas
         End With
         _frm.pan.Children.Add(cn)
-        ' A Columna of -1 leaves the panel at the grid's default cell.
+        ' A Columna of -1 leaves the panel at the grid's default cell. The grid grows to fit the
+        ' panel's cells, as a panel's own grid does for its gauges.
         If nCol <> -1 Then
+          While _frm.pan.ColumnDefinitions.Count < nCol + nCols
+            _frm.pan.ColumnDefinitions.Add(New ColumnDefinition)
+          End While
+          While _frm.pan.RowDefinitions.Count < nFil + nFils
+            _frm.pan.RowDefinitions.Add(New RowDefinition)
+          End While
           Grid.SetColumn(cn, nCol)
           Grid.SetRow(cn, nFil)
           Grid.SetColumnSpan(cn, nCols)
