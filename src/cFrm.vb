@@ -971,7 +971,7 @@ Friend MustInherit Class cFrm
             sSelect = sEstado
 
             If Not IsNothing(_FrmMultiform) Then
-                _FrmMultiform.BorrarControls()
+                _FrmMultiform.BorrarControls(cn)
                 ' The first character of the option state is skipped and the rest is read as a
                 ' number, so "X12" gives 12.
                 If Not String.IsNullOrEmpty(sEstado) Then _FrmMultiform.LlegirControls(cn, CInt(sEstado.Substring(1)))

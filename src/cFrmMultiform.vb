@@ -77,20 +77,22 @@ Friend Class cFrmMultiform
         Next
     End Sub
     ''' <summary>
-    ''' Closes the children and empties the grid.
+    ''' Takes out of the grid and closes the children that an earlier option added, the ones opened
+    ''' from another child. This form's own children and cnx, the child that asks, stay.
     ''' </summary>
-    Friend Sub BorrarControls()
-        For Each cn As cFrm In _Frms
-            cn.Close()
+    Friend Sub BorrarControls(ByVal cnx As cFrm)
+        For i As Integer = _Frms.Count - 1 To 0 Step -1
+            If _Frms(i).HandleOrigen = Handle OrElse _Frms(i) Is cnx Then Continue For
+            With _frm.pan
+                .Children.Remove(_Frms(i).frm)
+                If Not IsNothing(_Splitters(i).VSplit) Then .Children.Remove(_Splitters(i).VSplit)
+                If Not IsNothing(_Splitters(i).HSplit) Then .Children.Remove(_Splitters(i).HSplit)
+            End With
+            If _Frms(i) Is _FrmActiu Then _FrmActiu = Nothing
+            _Frms(i).Close()
+            _Frms.RemoveAt(i)
+            _Splitters.RemoveAt(i)
         Next
-        _Frms.Clear()
-        _Splitters.Clear()
-        _FrmActiu = Nothing
-        With _frm.pan
-            .Children.Clear()
-            .RowDefinitions.Clear()
-            .ColumnDefinitions.Clear()
-        End With
     End Sub
     Friend Overrides Function CanCloseFrm() As Boolean
         For Each cn As cFrm In _Frms
@@ -163,9 +165,9 @@ Friend Class cFrmMultiform
         Activar()
     End Sub
     ''' <summary>
-    ''' Builds the children from the MultiForms of form nForm, each opened from cn. The grid gets as
-    ''' many rows and columns as the furthest child reaches. A child with VSplit gets a splitter on
-    ''' its right edge, and one with HSplit a splitter on its bottom edge.
+    ''' Adds to the grid the children from the MultiForms of form nForm, each opened from cn. The
+    ''' grid grows to as many rows and columns as the furthest child reaches. A child with VSplit
+    ''' gets a splitter on its right edge, and one with HSplit a splitter on its bottom edge.
     ''' </summary>
     Friend Sub LlegirControls(ByVal cn As cFrm, ByVal nForm As Integer)
         Dim cnx As m6ConexiónDB = Connexió
@@ -182,10 +184,10 @@ Friend Class cFrmMultiform
             nCols = Math.Max(nCols, mf.Columna + Math.Max(1, mf.Columnas))
         Next
         With _frm.pan
-            For i As Integer = 1 To nRows
+            For i As Integer = .RowDefinitions.Count + 1 To nRows
                 .RowDefinitions.Add(New RowDefinition With {.Height = New GridLength(1, GridUnitType.Star)})
             Next
-            For i As Integer = 1 To nCols
+            For i As Integer = .ColumnDefinitions.Count + 1 To nCols
                 .ColumnDefinitions.Add(New ColumnDefinition With {.Width = New GridLength(1, GridUnitType.Star)})
             Next
         End With
@@ -244,7 +246,9 @@ Friend Class cFrmMultiform
         _InReleer = False
     End Sub
     ''' <summary>
-    ''' Every kind reads its data again on "M6LNK".
+    ''' Runs "M6LNK" on the child. The kinds whose Acció reads on it read their data again; a KPIs
+    ''' screen only returns its grid to the current code, and dashboard, OLAP and report screens do
+    ''' not read again.
     ''' </summary>
     Private Sub Rellegir(ByVal cn As cFrm)
         _Releyendo += 1
