@@ -17,10 +17,6 @@ Namespace DevExpress.Xpf.Core
         Inherits Border
     End Class
 
-    ' The drag-and-drop data format of the grid's records carries this type's full name.
-    Public Class RecordDragDropData
-    End Class
-
     Public Class DragRecordOverEventArgs
         Inherits RoutedEventArgs
         Public Property Data As IDataObject

@@ -35,11 +35,6 @@ Namespace DevExpress.Xpf.Editors
 
     Public Delegate Sub ConvertEditValueEventHandler(sender As DependencyObject, e As ConvertEditValueEventArgs)
 
-    ' The editor that the grid puts in its cells; the code recognises it by its type name.
-    Public Class InplaceBaseEdit
-        Inherits Control
-    End Class
-
     Public Class BaseEdit
         Inherits Control
 

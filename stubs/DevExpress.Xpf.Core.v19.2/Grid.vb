@@ -122,12 +122,10 @@ Namespace DevExpress.Xpf.Grid
 
     Public Class CurrentColumnChangedEventArgs
         Inherits RoutedEventArgs
-        Public ReadOnly Property OldColumn As GridColumn
         Public ReadOnly Property NewColumn As GridColumn
 
         Public Sub New(source As Object, oldColumn As GridColumn, newColumn As GridColumn)
             MyBase.New(Nothing, source)
-            Me.OldColumn = oldColumn
             Me.NewColumn = newColumn
         End Sub
     End Class
@@ -159,11 +157,6 @@ Namespace DevExpress.Xpf.Grid
     Public Class EditGridCellData
         Public Property Column As GridColumn
         Public Property Value As Object
-    End Class
-
-    ' The row indicator at the left of each row; the code recognises it by its type name.
-    Public Class RowIndicator
-        Inherits Control
     End Class
 
 #Region "Data controls"
@@ -333,9 +326,8 @@ Namespace DevExpress.Xpf.Grid
         Public Sub ShowEditor()
         End Sub
 
-        Public Function CommitEditing() As Boolean
-            Return True
-        End Function
+        Public Sub CommitEditing()
+        End Sub
 
         Public Sub ShowPrintPreview(owner As FrameworkElement)
         End Sub
