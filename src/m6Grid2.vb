@@ -47,7 +47,6 @@ Partial Public Class m6Grid2
 
         _InMostrar = True
         _TextShow = Nothing
-        _AutoRefresh = False
 
         Netejar()
 
