@@ -424,6 +424,13 @@ Class MainWindow
             If Not IsNothing(oColores.Back4) Then Rutinas.ColorB4 = Color.FromRgb(oColores.Back4.R, oColores.Back4.G, oColores.Back4.B)
             If Not IsNothing(oColores.Fore1) Then Rutinas.ColorF1 = Color.FromRgb(oColores.Fore1.R, oColores.Fore1.G, oColores.Fore1.B)
         End If
+        Colorear()
+    End Sub
+
+    ''' <summary>
+    ''' Applies the colours through Rutinas.Colorear; the menus copy them into their brushes.
+    ''' </summary>
+    Private Sub Colorear()
         Rutinas.Colorear()
         mnOpciones.MakePanel()
         mnForms.MakePanel()
@@ -611,10 +618,7 @@ Class MainWindow
                 .TF = Rutinas.TF
                 .Save()
             End With
-            Rutinas.Colorear()
-            mnOpciones.MakePanel()
-            mnForms.MakePanel()
-            mnRuta.MakePanel()
+            Colorear()
             mnOpciones.Button = IIf(Rutinas.HV = "H"c, btnOpciónH1, btnOpciónV1)
             IsWindow(False)
         End If
