@@ -47,8 +47,7 @@ Friend Class Mantenimiento
 
             ' No row from M6LCK means no lock request and an empty result.
             If myTable.Rows.Count > 0 Then
-                ' An exception here is discarded; if it comes before LockM6Form, the empty string
-                ' returned looks the same as success.
+                ' An exception here is returned as the error text.
                 Try
                     Dim oRow = myTable.Rows(0)
 
@@ -68,6 +67,7 @@ Friend Class Mantenimiento
                     sError = .M6Global.LockM6Form(True, sUsuario, sLocks)
                     If Not lLocked Then lLocked = String.IsNullOrEmpty(sError)
                 Catch ex As Exception
+                    sError = ex.Message
 
                 End Try
             End If
@@ -106,6 +106,7 @@ Friend Class Mantenimiento
                             sError = .M6Global.LockM6Form(True, sUsuario, sLocks)
                             lLocked = String.IsNullOrEmpty(sError)
                         Catch ex As Exception
+                            sError = ex.Message
 
                         End Try
                     End If
@@ -176,8 +177,8 @@ Friend Class Mantenimiento
                         Case "PRIMER_DIA_AÑO"
                             ValorDefecto = Format(CDate("01/01/" & Year(Now)), "General Date")
                         Case "ULTIMO_DIA_AÑO"
-                            ' "31/12/..." parses only under a day-first current culture.
-                            ValorDefecto = Format(CDate("31/12/" & Year(Now)), "General Date")
+                            ' The date is built from its parts, independent of the current culture.
+                            ValorDefecto = Format(New Date(Year(Now), 12, 31), "General Date")
                         Case "AÑO"
                             ValorDefecto = Year(Now)
                         Case Else
@@ -383,6 +384,7 @@ Inherits Mantenimiento
                 Dim myEnumerator = ("(" & sFórmula & ")").GetEnumerator
                 Dim sWord = ""
                 Dim cOper As Char = Chr(32)
+                Dim lOperando As Boolean = False
 
                 _Words.Clear()
                 _Opers.Clear()
@@ -400,6 +402,7 @@ Inherits Mantenimiento
                                 bError = True
                                 Exit Do
                             End If
+                            lOperando = True
                         Case "+", "-"
                             cOper = myEnumerator.Current
                         Case "*", "/"
@@ -416,10 +419,17 @@ Inherits Mantenimiento
                     ' Every operator, "(" included, is pushed, and the pending word becomes an
                     ' operand.
                     If cOper <> Chr(32) Then
+                        ' A "-" right after another operator, or after a "(" with operands before it,
+                        ' negates what follows: it is pushed as "-1" and "*".
+                        If cOper = "-" AndAlso String.IsNullOrEmpty(sWord) AndAlso Not lOperando AndAlso (_Opers(_Opers.Count - 1) <> "(" OrElse _Words.Count > 0) Then
+                            sWord = "-1"
+                            cOper = "*"
+                        End If
                         _Opers.Add(cOper)
                         If Not String.IsNullOrEmpty(sWord) Then _Words.Add(ValorVar(sWord))
                         cOper = Chr(32)
                         sWord = ""
+                        lOperando = False
                     End If
                 Loop
         End Select
@@ -469,7 +479,7 @@ Inherits Mantenimiento
                     cOper = "+"
                     _Words(q) = CStr(-Word2Dec(_Words(q)))
 
-                    If p < _Opers.Count Then
+                    If p >= 0 Then
                         Do While _Opers(p) = "-"
                             q -= 1
                             _Words(q) = CStr(-Word2Dec(_Words(q)))
