@@ -68,7 +68,7 @@ Public Class frmADFS
             If html.Contains("{""DNI""") Then
                 'JSON example: {"DNI":"99999999H","Token":"SGFsbG87IDIwMTktMDUtMDMgMTc6MDA6NDU=","Email":"correo@servidor.com"}
                 Dim IndIni As Integer = html.IndexOf("{""DNI""")
-                Dim IndFin As Integer = html.IndexOf("""}")
+                Dim IndFin As Integer = html.IndexOf("""}", IndIni)
                 ' The "+ 2" keeps the closing quote and brace. For example, with IndIni 10 and
                 ' IndFin 40, 32 characters are taken, ending at index 41.
                 Dim json As String = html.Substring(IndIni, IndFin - IndIni + 2)
