@@ -165,7 +165,14 @@ Public Class m6CrossGridCell
         Me1.Tag = pInfo.Vars
         With Me1
             ' Row A1 holds both the label and the image, so it collapses only when both are
-            ' hidden. This block only ever sets rows and columns to zero and never sets them back.
+            ' hidden. Each row and column first gets back its first size, then is set to zero if hidden.
+            RestoreRow(.grA.RowDefinitions.Item(0))
+            RestoreRow(.grA.RowDefinitions.Item(1))
+            RestoreRow(.grB.RowDefinitions.Item(0))
+            RestoreRow(.grB.RowDefinitions.Item(1))
+            RestoreRow(.grB.RowDefinitions.Item(2))
+            RestoreColumn(.gr.ColumnDefinitions.Item(0))
+            RestoreColumn(.gr.ColumnDefinitions.Item(1))
             If .tbA1.Visibility <> Visibility.Visible And .imgA1.Visibility <> Visibility.Visible Then
                 .grA.RowDefinitions.Item(0).Height = New GridLength(0)
             End If
@@ -192,5 +199,15 @@ Public Class m6CrossGridCell
         End With
         ' The cell is shown only after all parts and the layout are set.
         Me1.Visibility = Visibility.Visible
+    End Sub
+
+    Private Shared Sub RestoreRow(row As RowDefinition)
+        If row.Tag Is Nothing Then row.Tag = row.Height
+        row.Height = CType(row.Tag, GridLength)
+    End Sub
+
+    Private Shared Sub RestoreColumn(col As ColumnDefinition)
+        If col.Tag Is Nothing Then col.Tag = col.Width
+        col.Width = CType(col.Tag, GridLength)
     End Sub
 End Class
