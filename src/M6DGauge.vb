@@ -84,12 +84,12 @@ Public Class m6DGauge
                             .EndValue = Math.Max(ADoble(drx(Me.aParams(eParámetros.MaxPath))), ADoble(drx(Me.aParams(eParámetros.ValuePath))))
                             .LevelBars(0).Value = ADoble(drx(Me.aParams(eParámetros.ValuePath)))
                             Me.AddColors(dg.cilynder.Scales(0), drx)
-                            If .EndValue - .StartValue = 0 Then
+                            If ADoble(drx(Me.aParams(eParámetros.MaxPath))) - ADoble(drx(Me.aParams(eParámetros.MinPath))) = 0 Then
                                 dg.tbk.Text = "(na)"
                             Else
                                 ' The percentage uses the row's own min and max, not the widened
                                 ' scale, so it can pass 100%. Example: min 0, max 200, value 250
-                                ' gives "125.0%". "(na)" is shown when the scale span is zero.
+                                ' gives "125.0%". "(na)" is shown when the row's span is zero.
                                 dg.tbk.Text = Format(((.LevelBars(0).Value - ADoble(drx(Me.aParams(eParámetros.MinPath)))) / (ADoble(drx(Me.aParams(eParámetros.MaxPath))) - ADoble(drx(Me.aParams(eParámetros.MinPath))))), "#,##0.0%")
                             End If
                         End With
@@ -102,7 +102,7 @@ Public Class m6DGauge
                             .EndValue = Math.Max(ADoble(drx(Me.aParams(eParámetros.MaxPath))), ADoble(drx(Me.aParams(eParámetros.ValuePath))))
                             .Needles(0).Value = ADoble(drx(Me.aParams(eParámetros.ValuePath)))
                             Me.AddColors(dg.halfDonut.Scales(0), drx)
-                            If .EndValue - .StartValue = 0 Then
+                            If ADoble(drx(Me.aParams(eParámetros.MaxPath))) - ADoble(drx(Me.aParams(eParámetros.MinPath))) = 0 Then
                                 dg.tbk.Text = "(na)"
                             Else
                                 dg.tbk.Text = Format(((.Needles(0).Value - ADoble(drx(Me.aParams(eParámetros.MinPath)))) / (ADoble(drx(Me.aParams(eParámetros.MaxPath))) - ADoble(drx(Me.aParams(eParámetros.MinPath))))), "#,##0.0%")
@@ -225,6 +225,7 @@ Public Class m6DGauge
             Else
                 If nLinkForm_ <> nLinkForm Then
                     nLinkForm = nLinkForm_
+                    If AccionesClick.Contains("M6LNK") Then AccionesClick.Remove("M6LNK")
                     AccionesClick.Add(New m6Acción("M6LNK", ""), "M6LNK")
                 End If
             End If
@@ -270,7 +271,6 @@ Public Class m6DGauge
             With sc.Ranges(1)
                 .StartValue = New DevExpress.Xpf.Gauges.RangeValue(sColorPathA, DevExpress.Xpf.Gauges.RangeValueType.Relative)
                 .EndValue = New DevExpress.Xpf.Gauges.RangeValue(sColorPathV, DevExpress.Xpf.Gauges.RangeValueType.Relative)
-                sc.Ranges.Add(sc.Ranges(1))
             End With
 
             With sc.Ranges(2)
@@ -278,7 +278,6 @@ Public Class m6DGauge
                 ' In relative mode the last band ends at 100, which is the full length of the
                 ' scale.
                 .EndValue = New DevExpress.Xpf.Gauges.RangeValue(100, DevExpress.Xpf.Gauges.RangeValueType.Relative)
-                sc.Ranges.Add(sc.Ranges(2))
             End With
         Else
             With sc.Ranges(0)
@@ -350,7 +349,6 @@ Public Class m6DGauge
             With sc.Ranges(2)
                 .StartValue = New DevExpress.Xpf.Gauges.RangeValue(sColorPathV, DevExpress.Xpf.Gauges.RangeValueType.Native)
                 .EndValue = New DevExpress.Xpf.Gauges.RangeValue(sc.EndValue, DevExpress.Xpf.Gauges.RangeValueType.Native)
-                sc.Ranges.Add(sc.Ranges(2))
             End With
         End If
 
