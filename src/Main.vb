@@ -133,7 +133,7 @@ Public Class m6DataColumn
             If _Máscara.Length <= 1 Then
                 Return 0
             Else
-                Return _Máscara.Substring(0, 1)
+                Return _Máscara.Substring(1, 1)
             End If
         End Get
     End Property
