@@ -309,7 +309,7 @@ Public Class Panel
     ''' </summary>
     Public Sub Activar(n As Integer)
         lbl0.Foreground = New SolidColorBrush(ColorB3)
-        If lbl0.Content.ToString = " " Then lbl0.Cursor = Nothing Else lbl0.Cursor = Cursors.Hand
+        If lbl0.Content.ToString = " " OrElse IsNothing(lbl0.Tag) Then lbl0.Cursor = Nothing Else lbl0.Cursor = Cursors.Hand
         lbl1.Foreground = New SolidColorBrush(ColorB3)
         If lbl1.Content.ToString = " " Then lbl1.Cursor = Nothing Else lbl1.Cursor = Cursors.Hand
         lbl2.Foreground = New SolidColorBrush(ColorB3)
@@ -364,21 +364,21 @@ Public Class Panel
     ''' visible the panel collapses itself. Slots without a Tag are skipped.
     ''' </summary>
     Private Sub ActivarFirstVisible()
-        If Not IsNothing(lbl0.Tag) AndAlso lbl0.IsVisible Then
+        If Not IsNothing(lbl0.Tag) AndAlso lbl0.IsVisible AndAlso lbl0.Content.ToString <> " " Then
             RaiseEvent Panel_Activate(Me, 0, lbl0.Tag)
-        ElseIf Not IsNothing(lbl1.Tag) AndAlso lbl1.IsVisible Then
+        ElseIf Not IsNothing(lbl1.Tag) AndAlso lbl1.IsVisible AndAlso lbl1.Content.ToString <> " " Then
             RaiseEvent Panel_Activate(Me, 1, lbl1.Tag)
-        ElseIf Not IsNothing(lbl2.Tag) AndAlso lbl2.IsVisible Then
+        ElseIf Not IsNothing(lbl2.Tag) AndAlso lbl2.IsVisible AndAlso lbl2.Content.ToString <> " " Then
             RaiseEvent Panel_Activate(Me, 2, lbl2.Tag)
-        ElseIf Not IsNothing(lbl3.Tag) AndAlso lbl3.IsVisible Then
+        ElseIf Not IsNothing(lbl3.Tag) AndAlso lbl3.IsVisible AndAlso lbl3.Content.ToString <> " " Then
             RaiseEvent Panel_Activate(Me, 3, lbl3.Tag)
-        ElseIf Not IsNothing(lbl4.Tag) AndAlso lbl4.IsVisible Then
+        ElseIf Not IsNothing(lbl4.Tag) AndAlso lbl4.IsVisible AndAlso lbl4.Content.ToString <> " " Then
             RaiseEvent Panel_Activate(Me, 4, lbl4.Tag)
-        ElseIf Not IsNothing(lbl5.Tag) AndAlso lbl5.IsVisible Then
+        ElseIf Not IsNothing(lbl5.Tag) AndAlso lbl5.IsVisible AndAlso lbl5.Content.ToString <> " " Then
             RaiseEvent Panel_Activate(Me, 5, lbl5.Tag)
-        ElseIf Not IsNothing(lbl6.Tag) AndAlso lbl6.IsVisible Then
+        ElseIf Not IsNothing(lbl6.Tag) AndAlso lbl6.IsVisible AndAlso lbl6.Content.ToString <> " " Then
             RaiseEvent Panel_Activate(Me, 6, lbl6.Tag)
-        ElseIf Not IsNothing(lbl7.Tag) AndAlso lbl7.IsVisible Then
+        ElseIf Not IsNothing(lbl7.Tag) AndAlso lbl7.IsVisible AndAlso lbl7.Content.ToString <> " " Then
             RaiseEvent Panel_Activate(Me, 7, lbl7.Tag)
         Else
             Me.Visibility = Windows.Visibility.Collapsed
