@@ -161,7 +161,7 @@ Module Rutinas
 
     'Para no tener que utilizar CStr(DBNULL.Value) que da error
     Friend Function AStr(ByVal obj As Object) As String
-        If IsNothing(obj) Then
+        If IsNothing(obj) OrElse IsDBNull(obj) Then
             Return ""
         Else
             Return (CStr(obj)).Trim
@@ -289,7 +289,7 @@ Module Rutinas
                 End Using
             End Using
         Catch ex As Exception
-            sResult = ex.Message
+            sResult = ""
         End Try
         Return sResult
     End Function
