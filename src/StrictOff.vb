@@ -143,7 +143,7 @@ Module StrictOff
                 ' The list is only split when ";" appears after the first character; a value
                 ' starting with ";" is added as a single entry.
                 If sUsuario.IndexOf(";") > 0 Then
-                    Dim aUs As String() = sUsuario.Split(";"), sCodUser As String
+                    Dim aUs As String() = sUsuario.Split(New Char() {";"c}, StringSplitOptions.RemoveEmptyEntries), sCodUser As String
                         For Each sCodUser In aUs
                             LoginInfo.[To].Add(sCodUser)
                         Next
@@ -164,9 +164,11 @@ Module StrictOff
                         If Cloud Then
                             Dim sPath As String = Path() & "/Firmas/" & sHtmlBody & ".htm"
                             If RemoteFileExists(sPath) Then
-                                sBodyHTML = CStr(CreateObject("Scripting.FileSystemObject").GetFile(sPath).OpenAsTextStream(1, -2).ReadAll).Replace(sFirma & "_archivos/",
-                                    Path() & "/Firmas/" & sHtmlBody & "_archivos\").Replace(sFirma & "_files/",
-                                    Path() & "/Firmas/" & sHtmlBody & "_files\") & "<br>"
+                                Using WC As New Net.WebClient()
+                                    sBodyHTML = WC.DownloadString(sPath).Replace(sFirma & "_archivos/",
+                                        Path() & "/Firmas/" & sHtmlBody & "_archivos\").Replace(sFirma & "_files/",
+                                        Path() & "/Firmas/" & sHtmlBody & "_files\") & "<br>"
+                                End Using
                             End If
                         Else
                             Dim sPath As String = Path() & "\Firmas\" & sHtmlBody & ".htm"
@@ -185,15 +187,18 @@ Module StrictOff
                                                                                             ".htm", ".txt")
                             If RemoteFileExists(sPath) Then
                                 If .IsBodyHtml Then  'Html
-                                    sFbody = CreateObject("Scripting.FileSystemObject").GetFile(sPath).OpenAsTextStream(1, -2).ReadAll
+                                    Using WC As New Net.WebClient()
+                                        sFbody = WC.DownloadString(sPath)
+                                    End Using
                                     sFbody = sFbody.Replace(sFirma & "_archivos/",
                                                             Path() & "/Firmas/" & _M6Global.m6User & "/" & sFirma & "_archivos\")
                                     sFbody = sFbody.Replace(sFirma & "_files/",
                                                             Path() & "/Firmas/" & _M6Global.m6User & "/" & sFirma & "_files\")
                                     sBodyHTML = "<br>" & sFbody
                                 Else
-                                    Using SR As New IO.StreamReader(sPath, System.Text.Encoding.GetEncoding("windows-1252"))
-                                        sFbody = SR.ReadToEnd
+                                    Using WC As New Net.WebClient()
+                                        WC.Encoding = System.Text.Encoding.GetEncoding("windows-1252")
+                                        sFbody = WC.DownloadString(sPath)
                                     End Using
                                     .Body = sFbody
                                 End If
@@ -268,8 +273,12 @@ Module StrictOff
                 If Not String.IsNullOrEmpty(sPort) Then SmtpMailServer.Port = sPort
                 SmtpMailServer.EnableSsl = lSMTP_Secure
                 ' Nothing in this branch catches a failed Send, so it reaches the caller.
-                SmtpMailServer.Send(LoginInfo)
-                LoginInfo.Dispose()
+                Try
+                    SmtpMailServer.Send(LoginInfo)
+                Finally
+                    LoginInfo.Dispose()
+                    SmtpMailServer.Dispose()
+                End Try
             End If
             Exit Sub
         End If
@@ -301,7 +310,7 @@ Module StrictOff
                 Dim Item = _app.ActiveExplorer.Selection.Item(1)
                 Dim sAsunto As String = Dralefen.Rutinas.StrToName(Item.Subject)
                 Dim sTemp As String = sDir & sAsunto & "_" & _M6Global.m6User & "_" &
-                  Format(Now, "yymmdd_hhmmss") & ".msg"
+                  Format(Now, "yyMMdd_HHmmss") & ".msg"
                 ' Format 3 saves as an Outlook .msg, matching the extension.
                 Item.SaveAs(sTemp, 3)
                 sName = sTemp
@@ -322,8 +331,9 @@ Module StrictOff
             request.Method = "HEAD"
 
             Dim response = TryCast(request.GetResponse(), Net.HttpWebResponse)
+            Dim lOk As Boolean = (response.StatusCode = Net.HttpStatusCode.OK)
             response.Close()
-            Return (response.StatusCode = Net.HttpStatusCode.OK)
+            Return lOk
         Catch
             Return False
         End Try
