@@ -124,12 +124,15 @@ Partial Public Class WndRegistro
     Private Sub LlenarBDD()
         Dim sBDD As String = ""
 
-        ' Any service failure leaves sBDD empty. Splitting an empty string still yields one
-        ' blank entry.
+        ' A service failure is reported and leaves the list empty. Splitting an empty string
+        ' still yields one blank entry.
         Using _wcf As New WS(_Server)
             Try
                 sBDD = _wcf.BDDList
             Catch ex As Exception
+                cbBDD.Items.Clear()
+                MessageBox.Show(ex.Message)
+                Exit Sub
             End Try
         End Using
 
