@@ -1176,7 +1176,7 @@ Friend MustInherit Class cFrm
                                 lEncontrada = False
                                 For Each aVar As m6Variables In _Variables
                                     If aVar.Variable = sVariable Then
-                                        lCanviada = (aVar.Valor <> sValor)
+                                        lCanviada = lCanviada Or (aVar.Valor <> sValor)
                                         If String.IsNullOrEmpty(sValor) Then
                                             _Variables.Remove(aVar)
                                         Else
@@ -1282,15 +1282,15 @@ Friend MustInherit Class cFrm
                             sValor = Rutinas.TreuVar(cBuffer, 2, "¨")
                             If sVariable <> "m6NavList" Then
                                 lEncontrada = False
-                                For Each aVar As m6Variables In _FrmMultiform.VariablesLink
+                                For Each aVar As m6Variables In _FrmMultiform.Variables
                                     If aVar.Variable = sVariable Then
                                         ' In this branch an empty value does remove the entry, and
                                         ' the removal always counts as a change.
                                         If String.IsNullOrEmpty(sValor) Then
                                             lCanviada = True
-                                            _FrmMultiform.VariablesLink.Remove(aVar)
+                                            _FrmMultiform.Variables.Remove(aVar)
                                         Else
-                                            lCanviada = (aVar.Valor <> sValor)
+                                            lCanviada = lCanviada Or (aVar.Valor <> sValor)
                                             aVar.Valor = sValor
                                         End If
                                         lEncontrada = True
@@ -1299,7 +1299,7 @@ Friend MustInherit Class cFrm
                                 Next
                                 If Not lEncontrada Then
                                     If Not String.IsNullOrEmpty(sValor) Then
-                                        _FrmMultiform.VariablesLink.Add(New m6Variables(sVariable, sValor, _Handle.ToString))
+                                        _FrmMultiform.Variables.Add(New m6Variables(sVariable, sValor, _Handle.ToString))
                                         lCanviada = True
                                     End If
                                 End If
