@@ -128,12 +128,13 @@ Partial Friend Class cFrmArbol
     _DblClick = e
     ' Miramos que no se haga el click en el separador de columnas o al abrir o cerrar el árbol
     If Not _InCódigo Then
+      _DblClick = Nothing
       If Not IsNothing(tag) Then
         ' Hits on a ScrollChrome or a Grid are not treated as double-clicks on a node. The check
         ' compares type names as text.
         If tag.ToString <> "Microsoft.Windows.Themes.ScrollChrome" And tag.ToString <> "System.Windows.Controls.Grid" Then
           ' A right double-click closes the form, and any other button runs the default option.
-          ' _DblClick is cleared only when the click is handled here.
+          ' _DblClick is cleared whenever the click is processed here.
           If e.ChangedButton = MouseButton.Right Then
             Mdi.TancarForm()
           Else
@@ -148,6 +149,11 @@ Partial Friend Class cFrmArbol
   Private Sub trw_DragOver(sender As Object, e As DragEventArgs)
     Dim oPict As New m6Picture
     oPict = e.Data.GetData(oPict.GetType)
+    If IsNothing(oPict) Then
+      e.Effects = DragDropEffects.None
+      e.Handled = True
+      Exit Sub
+    End If
     Dim sTag As String = oPict.Tag
     ' The tag has the form "key·effect·description". Its second field is converted to
     ' DragDropEffects, and trw_MouseMove writes 2, which is Move.
@@ -567,7 +573,7 @@ Partial Friend Class cFrmArbol
     Dim sRet As String = ""
 
     If sPath.Contains("\") Then
-      sRet = sPath.Replace("\" & sPath.Split("\"c).Last, "")
+      sRet = sPath.Substring(0, sPath.LastIndexOf("\"c))
     End If
 
     Return sRet
