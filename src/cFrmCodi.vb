@@ -235,7 +235,7 @@ Friend Class cFrmCodi
                     Loop
                     ' Then shrink it until the scrollbar is gone, so the panel fills the visible
                     ' height without scrolling.
-                    Do While _frm.scroll.ComputedVerticalScrollBarVisibility = Visibility.Visible And t1 >= pe.Rows0
+                    Do While _frm.scroll.ComputedVerticalScrollBarVisibility = Visibility.Visible And t1 > pe.Rows0
                         t1 -= 1
                         pe.panG.RowDefinitions(2).Height = New GridLength(t1 * unit, GridUnitType.Pixel)
                         _frm.pan.UpdateLayout()
