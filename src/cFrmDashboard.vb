@@ -815,12 +815,12 @@ Friend Class cFrmDashboard
             ' ascending date order.
             If dt.Rows.Count > 0 Then
               rTN.Mostrar()
-              If Not IsDBNull(dt.Rows(0)(cTC(m6DChart.eParámetros.XPath))) Then
+              If Not IsDBNull(dt.Rows(0)(cTC(m6DChart.eParámetros.XPath).Replace("[", "").Replace("]", ""))) Then
                 ' The XPath column name may be written in brackets; they are removed for the row
                 ' lookup.
                 rTN.Inicio = CType(dt.Rows(0)(cTC(m6DChart.eParámetros.XPath).Replace("[", "").Replace("]", "")), Date)
               End If
-              If Not IsDBNull(dt.Rows(dt.Rows.Count - 1)(cTC(m6DChart.eParámetros.XPath))) Then rTN.Fin = CType(dt.Rows(dt.Rows.Count - 1)(cTC(m6DChart.eParámetros.XPath).Replace("[", "").Replace("]", "")), Date)
+              If Not IsDBNull(dt.Rows(dt.Rows.Count - 1)(cTC(m6DChart.eParámetros.XPath).Replace("[", "").Replace("]", ""))) Then rTN.Fin = CType(dt.Rows(dt.Rows.Count - 1)(cTC(m6DChart.eParámetros.XPath).Replace("[", "").Replace("]", "")), Date)
             End If
           End If
         End If
