@@ -168,7 +168,7 @@ Partial Friend Class cFrmMantenimiento
                             .Descripción = GridColumnDesc(strAltaSolo & Control.Label & strLabel, Descripcions)
                             Descripcions.Add(.Descripción)
                             'CAMBIAMOS EL TIT.PARAMS A UNA M6TEXT YA QUE SE HA CAMBIADO LA CABECERA LA COLUMNA DONDEPUEDE ESTAR LA IMG AHORA ESTÁ EN UN M6PICTURE
-                            .Params = "m6Text·" & StrParam.Split("·")(6)
+                            .Params = "m6Text·" & StrParam.Split("·").ElementAtOrDefault(6)
                             .LinkDB = Control.LinkDB
                             .Tamaño = Control.Tamano
                             .Visibility = IIf(Control.Visible, Visibility.Visible, Visibility.Collapsed)
