@@ -198,9 +198,9 @@ Partial Friend Class cFrmMantenimiento
                                 ' LinkDB, not onto the control. With VarSet it is also copied to
                                 ' the global variable. The default path below writes Value
                                 ' directly instead.
-                                _m6.Conexión.VariableSet(.LinkDB, CStr(dRow(.LinkDB)))
+                                _m6.Conexión.VariableSet(.LinkDB, If(IsDBNull(dRow(.LinkDB)), "", CStr(dRow(.LinkDB))))
                                 If .VarSet Then
-                                    VariableSetGlobal(.LinkDB, CStr(dRow(.LinkDB)))
+                                    VariableSetGlobal(.LinkDB, If(IsDBNull(dRow(.LinkDB)), "", CStr(dRow(.LinkDB))))
                                 End If
                             Else 'no existeix
                                 If Not String.IsNullOrEmpty(b4.Defecto) Then
@@ -325,11 +325,12 @@ Partial Friend Class cFrmMantenimiento
                                 b8.Imagen = Nothing
                             Else
                                 ' A value that is not a byte array is dropped without notice, and
-                                ' Imagen keeps the previous picture.
+                                ' Imagen is cleared.
                                 Try
                                     Dim x8() As Byte = CType(dRow(b8.LinkDB), Byte())
                                     b8.Imagen = New MemoryStream(x8)
                                 Catch ex As Exception
+                                    b8.Imagen = Nothing
                                 End Try
                             End If
                         Else 'no existeix
@@ -600,6 +601,7 @@ Partial Friend Class cFrmMantenimiento
                                         Dim x53() As Byte = CType(dRow(b53.LinkDB), Byte())
                                         b53.Imagen = New MemoryStream(x53)
                                     Catch ex As Exception
+                                        b53.Imagen = Nothing
                                     End Try
                                 End If
                             End If
