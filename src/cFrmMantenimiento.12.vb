@@ -187,12 +187,11 @@ Partial Friend Class cFrmMantenimiento
                         End If
                         ' This runs for every document even when LinkDB is empty.
                         _m6.Conexión.ActualizarBDD(Cns(m6Doc.eParámetros.LinkDBUpd))
-                        ' Any login result other than "0" logs out and stops this control's
-                        ' remaining documents, but Exit For leaves only the inner loop, so later
-                        ' m6Doc controls are still processed.
+                        ' Any login result other than "0" logs out and stops all remaining
+                        ' documents, including those of later m6Doc controls.
                         If _m6.Conexión.M6Global.VariableGet("m6LoginResult") <> "0" Then
                             Acció("LogOutToken")
-                            Exit For
+                            Exit Sub
                         End If
                     Next
                 End If
