@@ -229,7 +229,8 @@ Partial Friend Class cFrmMantenimiento
                             ' remaining actions.
                             If _m6.Conexión.M6Global.VariableGet("m6LoginResult", False) <> "0" Then
                                 Acció("LogOutToken")
-                                Exit For
+                                _InColEdited = False
+                                Exit Sub
                             End If
                     End Select
                 Next
