@@ -832,7 +832,7 @@ Partial Friend Class cFrmMantenimiento
         _InPanels = True
         _frm.bdrPanels.Height = 0
         _frm.panLabels.Children.Clear()
-        For Each g As Grid In _frm.pan.Children
+        For Each g As Grid In _frm.pan.Children.OfType(Of Grid)()
             For Each oPanel As Panel In g.Children.OfType(Of Panel)()
                 Dim iRow As Integer = Grid.GetRow(oPanel)
                 If oPanel.Visible And (oPanel.IsActivo Or Not oPanel.IsVertical) Then

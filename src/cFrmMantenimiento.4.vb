@@ -44,7 +44,7 @@ Partial Class cFrmMantenimiento
             ' With no stored duration, the length comes from start and end, e.g. 09:00 to 10:30
             ' gives 90 minutes.
             sDuración = DateDiff(DateInterval.Minute, CDate(sInicio), CDate(sFin))
-        Else
+        ElseIf Val(sDuración) = 0 Then
             sDuración = "0"
         End If
 
@@ -131,8 +131,10 @@ Partial Class cFrmMantenimiento
                 sSelect = sSelect.Replace("WHERE  ORDER BY", "ORDER BY")
 
                 'Cerquem variables
-                While sSelect.Contains("@")
-                    Dim sVariable As String = sSelect.Substring(sSelect.IndexOf("@")).Split(" ")(0)
+                Dim nPos As Integer = 0
+                While sSelect.IndexOf("@", nPos) <> -1
+                    Dim nIni As Integer = sSelect.IndexOf("@", nPos)
+                    Dim sVariable As String = sSelect.Substring(nIni).Split(" ")(0)
                     If sVariable.Contains(",") Then sVariable = sVariable.Split(",")(0)
                     If sVariable.Contains("=") Then sVariable = sVariable.Split("=")(0)
 
@@ -141,7 +143,9 @@ Partial Class cFrmMantenimiento
                     If String.IsNullOrEmpty(sVariableVar) Then sVariableVar = _m6.Conexión.M6Global.VariableGet(sVariable.Substring(1), False)
 
                     ' Single quotes are doubled so the value stays inside its literal.
-                    sSelect = sSelect.Replace(sVariable, "'" & Replace(sVariableVar, "'", "''") & "'")
+                    Dim sValor As String = "'" & Replace(sVariableVar, "'", "''") & "'"
+                    sSelect = sSelect.Substring(0, nIni) & sValor & sSelect.Substring(nIni + sVariable.Length)
+                    nPos = nIni + sValor.Length
                 End While
 
                 ' LogOutToken is set while the query runs, and its earlier value is put back
@@ -384,7 +388,7 @@ Partial Class cFrmMantenimiento
     End Sub
 
     Private Sub Panel_Activate(ByVal sender As Object, ByVal nPanel As Integer, ByVal nLabel As Integer)
-        For Each g As Grid In _frm.pan.Children
+        For Each g As Grid In _frm.pan.Children.OfType(Of Grid)()
             For Each c As UIElement In g.Children
                 ' Only vertical panels are affected; the one whose Label equals nLabel becomes
                 ' active.
