@@ -44,10 +44,12 @@ Partial Friend Class cFrmMantenimiento
         ' True while any call is active. It goes back to False only when the depth returns to 0.
         _CT = True
         nRecursiu += 1
+        Try
         ' For form types Z, G and W, the main procedure runs with M6 turned off. M6 is turned back
-        ' on right after the session check.
+        ' on right after the main procedure call, before the session check.
         If "ZGW".IndexOf(Tipus) <> -1 Then _m6.Conexión.M6 = False
         Dim dt As DataTable = _m6.Conexión.DeSPaTable(sProcedure, _HasDraw)
+        If "ZGW".IndexOf(Tipus) <> -1 Then _m6.Conexión.M6 = True
         ' A login result other than "0" after a procedure call means the session token was
         ' rejected. The user is logged out and processing stops at once. The same check follows
         ' the later table reloads in this method.
@@ -55,7 +57,6 @@ Partial Friend Class cFrmMantenimiento
             Acció("LogOutToken")
             Return
         End If
-        If "ZGW".IndexOf(Tipus) <> -1 Then _m6.Conexión.M6 = True
         Dim dataColumn As DataColumn
         Dim dataRow As DataRow
 
@@ -1069,6 +1070,7 @@ Partial Friend Class cFrmMantenimiento
                                             tx.OpenText(Valor)
                                         End If
                                         VariableSetGlobal("m6File", tx.FileTxt, False)
+                                        _FileTxt = tx.FileTxt
                                         Moda = True
                                 End Select
                             ElseIf TypeOf control Is m6FreeGrid Then
@@ -1149,7 +1151,7 @@ Partial Friend Class cFrmMantenimiento
                                     Case "A1ColorFondo", "A2ColorFondo"
                                         tx.Actualizar(Propietat, Valor)
                                         Moda = True
-                                    Case "B1Color", "B2Color", "B3Colo3"
+                                    Case "B1Color", "B2Color", "B3Color"
                                         tx.Actualizar(Propietat, Valor)
                                         Moda = True
                                     Case "ToolTip"
@@ -1837,6 +1839,7 @@ Partial Friend Class cFrmMantenimiento
             End If
         End If
 
+        Finally
         nRecursiu -= 1
         ' _CT stays True while an outer call is still running.
         _CT = nRecursiu > 0
@@ -1856,6 +1859,7 @@ Partial Friend Class cFrmMantenimiento
             _CnFocusCT = Nothing
             CnFocus = Nothing
         End If
+        End Try
     End Sub
 #End Region
 End Class
