@@ -183,6 +183,7 @@ Partial Friend Class cFrmMantenimiento
             End If
             If TypeOf c1 Is m6DataRW Then
                 Dim m6 As m6DataRW = c1
+                If IsNothing(m6.Table) Then Continue For
                 ' The codes 4, 16 and 8 equal the DataRowState values Added, Modified and Deleted.
                 ' Any pending row blocks the save, whether or not the control sits in a panel.
                 Dim drs As DataRow() = m6.Table.Select("m6DataRWEstado In (4,16,8)")
