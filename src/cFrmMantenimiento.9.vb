@@ -373,11 +373,11 @@ Partial Friend Class cFrmMantenimiento
                         l.Params = Params
                         .Descripción = GridColumnDesc(sSoloAlta + _Control.Label + sObligatorio, ColDesc)
                         ColDesc.Add(.Descripción)
-                        ' Params is not padded in the grid, so a block needs at least six
-                        ' parameters after its type, or this index raises
-                        ' IndexOutOfRangeException. For example "m6Block·a·b·c·d·e·f" gives the
+                        ' Params is not padded in the grid, so it is padded here for this read,
+                        ' and a block with fewer than six parameters after its type gives an
+                        ' empty sixth one. For example "m6Block·a·b·c·d·e·f" gives the
                         ' inner text box "m6Text·f".
-                        .Params = "m6Text·" & Params.Split("·"c)(6)
+                        .Params = "m6Text·" & (Params & "······").Split("·"c)(6)
                         .LinkDB = _Control.LinkDB
                         .Tamaño = _Control.Tamano
                         .Visibility = IIf(_Control.Visible, Visibility.Visible, Visibility.Collapsed)
