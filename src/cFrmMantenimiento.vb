@@ -342,7 +342,7 @@ Partial Friend Class cFrmMantenimiento
             If nFoc = _m6cns.Count - 1 Then
                 _m6cns(0).Focus()
             Else
-                _m6cns(nFoc).Focus()
+                _m6cns(nFoc + 1).Focus()
             End If
         Else
             ' Inside a data row, the row's own control list is used instead of the screen's.
@@ -411,7 +411,7 @@ Partial Friend Class cFrmMantenimiento
         If nFoc = _m6cns.Count - 1 Then
             _m6cns(0).Focus()
         Else
-            _m6cns(nFoc).Focus()
+            _m6cns(nFoc + 1).Focus()
         End If
         Call KeyData(sender, key)
     End Sub
