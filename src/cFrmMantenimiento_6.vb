@@ -573,12 +573,12 @@ Partial Class cFrmMantenimiento : Inherits cFrm
 
             _m6.Conexión.VariableSet("m6Schedulle_ID", sID, False)
             _m6.Conexión.VariableSet("m6Schedulle_Inicio", dInicio, False)
-            ' Compared with Nothing, a Date means its default value, an Integer means 0, and a
-            ' String means null or "". Those values are skipped, so the variables keep whatever an
-            ' earlier call left in them.
-            If dFin <> Nothing Then _m6.Conexión.VariableSet("m6Schedulle_Fin", dFin, False)
-            If nDuración <> Nothing Then _m6.Conexión.VariableSet("m6Schedulle_Duración", nDuración, False)
-            If sRecursos <> Nothing Then _m6.Conexión.VariableSet("m6Schedulle_Recursos", sRecursos, False)
+            ' Compared with Nothing, a Date means its default value and a String means null or "".
+            ' Those values are stored as an empty variable. The duration is always stored, as a
+            ' removal reports it as 0.
+            If dFin <> Nothing Then _m6.Conexión.VariableSet("m6Schedulle_Fin", dFin, False) Else _m6.Conexión.VariableSet("m6Schedulle_Fin", "", False)
+            _m6.Conexión.VariableSet("m6Schedulle_Duración", nDuración, False)
+            If sRecursos <> Nothing Then _m6.Conexión.VariableSet("m6Schedulle_Recursos", sRecursos, False) Else _m6.Conexión.VariableSet("m6Schedulle_Recursos", "", False)
             ' All-day is passed as 1 or 0.
             _m6.Conexión.VariableSet("m6Schedulle_AllDay", IIf(lAllDay, 1, 0), False)
 
