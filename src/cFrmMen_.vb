@@ -110,11 +110,11 @@ Friend Class cFrmMenú
         If nFavorito = 1 Then
             ' Matched by prefix only, so the first saved entry for this key is the one removed,
             ' whatever group it was saved under.
-            Dim ln = M6Global.DatosPerfil.Entornos.Where(Function(y) y.Nombre.StartsWith("Menú:" & sNombre)).ElementAtOrDefault(0)
+            Dim ln = M6Global.DatosPerfil.Entornos.Where(Function(y) y.Nombre.StartsWith("Menú:" & sNombre & "·")).ElementAtOrDefault(0)
 
             ' The in-memory list changes only after the profile store accepts the delete, so the
             ' two stay in step.
-            If M6Global.BorrarPerfilOpcionesUsuario(ln.Form, ln.Nombre) Then
+            If ln IsNot Nothing AndAlso M6Global.BorrarPerfilOpcionesUsuario(ln.Form, ln.Nombre) Then
                 M6Global.DatosPerfil.Entornos.Remove(ln)
 
                 ' The favourites button stays enabled only while at least one favourite remains.
