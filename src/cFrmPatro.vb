@@ -181,7 +181,7 @@ Friend Class cFrmPatro
             If Index = _m6cns_tabindex.Count - 1 Then
                 _m6cns_tabindex(0).Focus()
             Else
-                _m6cns_tabindex(Index).Focus()
+                _m6cns_tabindex(Index + 1).Focus()
             End If
         Else
             Dim Index As Integer = m6Check.DataRW._m6cns.IndexOf(m6Check)
@@ -241,7 +241,7 @@ Friend Class cFrmPatro
         If Index = _m6cns_tabindex.Count - 1 Then
             _m6cns_tabindex(0).Focus()
         Else
-            _m6cns_tabindex(Index).Focus()
+            _m6cns_tabindex(Index + 1).Focus()
         End If
         KeyData(sender, key)
     End Sub
@@ -1082,6 +1082,7 @@ Friend Class cFrmPatro
         _CT = True
 
         iContador += 1
+        Try
         Dim Tabla As DataTable
         ' Forms of type Z, G or W run the procedure with the connection's M6 flag off and turn it
         ' back on afterwards. If the call throws, the flag is left off.
@@ -1117,10 +1118,10 @@ Friend Class cFrmPatro
                         sDesti = sValor.Remove(0, iIgual + 1)
                     End If
 
-                    ' Targets starting with "m6" are pseudo-targets. They are rewritten to a fixed
-                    ' keyword before the Select below. A name matching none of them still falls
-                    ' through to the control lookup.
-                    If sParams.StartsWith("m6") Then
+                    ' Targets starting with "m6", and "_m6Box", are pseudo-targets. They are
+                    ' rewritten to a fixed keyword before the Select below. A name matching none of
+                    ' them still falls through to the control lookup.
+                    If sParams.StartsWith("m6") Or sParams = "_m6Box" Then
                         Dim sControlToolBar As String = ""
                         If sParams.StartsWith("m6ToolBar(") Then
                             ' The replacements strip the wrapper but keep one inner pair of
@@ -1179,8 +1180,8 @@ Friend Class cFrmPatro
                                         ' holds. Other buttons are ignored, but the row still
                                         ' counts as handled and shows no message.
                                         If HiHaAcció(sControlToolBar) Then
-                                            Mdi.tbh.ButtonVisible(sControlToolBar, CBool(sDesti))
-                                            Mdi.tbv.ButtonVisible(sControlToolBar, CBool(sDesti))
+                                            Mdi.tbh.ButtonEnabled(sControlToolBar, CBool(sDesti))
+                                            Mdi.tbv.ButtonEnabled(sControlToolBar, CBool(sDesti))
                                         End If
                                         lEsAction = True
                                     Case "Visible"
@@ -1603,6 +1604,7 @@ Friend Class cFrmPatro
             End If
         End If
 
+        Finally
         iContador -= 1
         Me._CT = iContador > 0
 
@@ -1619,6 +1621,7 @@ Friend Class cFrmPatro
             _CnFocusCT = Nothing
             sEventConnect = Nothing
         End If
+        End Try
     End Sub
     ''' <summary>
     ''' Reloads every AutoRefresh grid through its M6LEC procedure, reapplies the active filter and
@@ -2038,9 +2041,10 @@ Friend Class cFrmPatro
                     ' iFa = 0 marks the start of a section, so nothing is inserted before the
                     ' first group. The last group is inserted after the row loop.
                     If iFa <> 0 Then
-                        ' A negative result stops the save and returns at once.
+                        ' A negative result stops the save.
                         If _m6.Conexión.ActualizarBDD(_m6.Conexión.ObjetoDB("M6INS")) < 0 Then
-                            Return
+                            bOK = False
+                            Exit For
                         End If
                     End If
                     iFa = CInt(m6Row.Item(2))
@@ -2077,6 +2081,7 @@ Friend Class cFrmPatro
                 End If
             Next
 
+            If Not bOK Then Exit For
             If iFa <> 0 Then
                 If _m6.Conexión.ActualizarBDD(_m6.Conexión.ObjetoDB("M6INS")) < 0 Then
                     bOK = False
