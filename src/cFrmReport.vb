@@ -162,7 +162,6 @@ Partial Friend Class cFrmReport
     Friend Overrides Function Close() As Boolean
 
         _Rpt.Close()
-        _Rpt = Nothing
 
         Mdi.IsWindow(False)
         ' Runs the closing action stored for this form, if any, before the menus are restored.
@@ -175,6 +174,7 @@ Partial Friend Class cFrmReport
             Catch Ex As Exception
 
             End Try
+            _Rpt = Nothing
         End If
 
         ' This restores the menus that were open when the form was loaded.
@@ -405,9 +405,9 @@ Partial Friend Class cFrmReport
                                         If DtReports.Columns.Contains("User") Then sUser = drRpt.Item("User").ToString
                                         If DtReports.Columns.Contains("Password") Then sPass = drRpt.Item("Password").ToString
                                         If DtReports.Columns.Contains("Port") Then sPort = drRpt.Item("Port").ToString
-                                        If DtReports.Columns.Contains("Firma") Then sFirma = CStr(drRpt.Item("Firma"))
+                                        If DtReports.Columns.Contains("Firma") Then sFirma = drRpt.Item("Firma").ToString
 
-                                        If DtReports.Columns.Contains("HtmlBody") Then sBody = CStr(drRpt.Item("HtmlBody"))
+                                        If DtReports.Columns.Contains("HtmlBody") Then sBody = drRpt.Item("HtmlBody").ToString
                                         If DtReports.Columns.Contains("FirmarPDF") Then
                                             If Not IsDBNull(drRpt.Item("FirmarPDF")) Then lFirmarPDF = CBool(drRpt.Item("FirmarPDF"))
                                         End If
@@ -464,7 +464,7 @@ Partial Friend Class cFrmReport
                                     S1 <> "Copias" And S1 <> "ExportDestination" And S1 <> "FileDestination" And S1 <> "PathDestination" And
                                     S1 <> "Email" And S1 <> "Subject" And S1 <> "Message" And S1 <> "AnchoReport" And S1 <> "AltoReport" And
                                     S1 <> "CCO" And S1 <> "Server" And S1 <> "Password" And S1 <> "From" And S1 <> "SMTP" And
-                                    S1 <> "ReadRequest" And S1 <> "User" And S1 <> "Text" And S1 <> "Port" And S1 <> "Firma" And S1 <> "HtmlBody" And
+                                    S1 <> "ReadRequest" And S1 <> "ReadRequested" And S1 <> "User" And S1 <> "Text" And S1 <> "Port" And S1 <> "Firma" And S1 <> "HtmlBody" And
                                     S1 <> "VerPantalla" And S1 <> "Orientación" And S1 <> "SMTP_Secure" And S1 <> "FirmarPDF" And S1 <> "SPPost" Then
                                         If IsDBNull(drRpt.Item(S1)) Then
                                             s = "Parameter " & S1 & " = Nothing"
@@ -649,7 +649,7 @@ Partial Friend Class cFrmReport
                                     c.ColumnName <> "Copias" And c.ColumnName <> "ExportDestination" And c.ColumnName <> "FileDestination" And c.ColumnName <> "PathDestination" And
                                     c.ColumnName <> "Email" And c.ColumnName <> "Subject" And c.ColumnName <> "Message" And c.ColumnName <> "AnchoReport" And c.ColumnName <> "AltoReport" And
                                     c.ColumnName <> "CCO" And c.ColumnName <> "Server" And c.ColumnName <> "Password" And c.ColumnName <> "From" And c.ColumnName <> "SMTP" And
-                                    c.ColumnName <> "ReadRequest" And c.ColumnName <> "User" And c.ColumnName <> "Text" And c.ColumnName <> "Port" And c.ColumnName <> "HtmlBody" And
+                                    c.ColumnName <> "ReadRequest" And c.ColumnName <> "ReadRequested" And c.ColumnName <> "User" And c.ColumnName <> "Text" And c.ColumnName <> "Port" And c.ColumnName <> "HtmlBody" And
                                     c.ColumnName <> "SMTP_Secure" Then
 
                                     ' Columns named like "#X#" are placeholders for the HTML body,
@@ -688,15 +688,15 @@ Partial Friend Class cFrmReport
                             Dim sEncoding As String = ""
                             Dim filenameExtension As String = ""
 
-                            Dim bytes As Byte() = _frm.rv.LocalReport.Render(sExportTitle, Nothing, mimeType, sEncoding, filenameExtension, streamIds, warnings)
+                            Dim bytes As Byte() = _frm.rv.ServerReport.Render(sExportTitle, Nothing, mimeType, sEncoding, filenameExtension, streamIds, warnings)
                             ' Mail is sent only when From, Server and Email are all filled.
                             ' Otherwise the rendered bytes are written to disk instead.
                             If Not String.IsNullOrEmpty(sFrom) And Not String.IsNullOrEmpty(sServer) And Not String.IsNullOrEmpty(sExportTo) Then
                                 Using stream As New MemoryStream(bytes)
                                     stream.Seek(0, SeekOrigin.Begin)
-                                    Dim SmtpMail As New SmtpClient(sServer)
+                                    Using SmtpMail As New SmtpClient(sServer)
                                     Dim mailFrom As New MailAddress(sFrom)
-                                    Dim Message As New MailMessage()
+                                    Using Message As New MailMessage()
 
                                     With Message
                                         ' Without an HtmlBody file the plain message is wrapped in
@@ -743,6 +743,8 @@ Partial Friend Class cFrmReport
                                     SmtpMail.Send(Message)
                                     Message.Dispose()
 
+                                    End Using
+                                    End Using
                                 End Using
                                 ' s holds the row's Text column here, shown as confirmation after
                                 ' sending.

@@ -37,11 +37,6 @@ Namespace Microsoft.Reporting.WinForms
         ''' <summary>Takes the report definition; the stand-in has no processor to read it, so nothing happens.</summary>
         Public Sub LoadReportDefinition(report As TextReader)
         End Sub
-
-        ''' <summary>The rendered bytes are the result the caller goes on to send or write; the stand-in cannot render them.</summary>
-        Public Function Render(format As String, deviceInfo As String, ByRef mimeType As String, ByRef encoding As String, ByRef fileNameExtension As String, ByRef streams As String(), ByRef warnings As Warning()) As Byte()
-            Throw New NotSupportedException("The ReportViewer stand-in renders no report.")
-        End Function
     End Class
 
     Public Class ServerReport
@@ -60,6 +55,11 @@ Namespace Microsoft.Reporting.WinForms
         ''' <summary>Sends the parameter values to the report server; the stand-in reaches no server, so nothing happens.</summary>
         Public Sub SetParameters(parameters As IEnumerable(Of ReportParameter))
         End Sub
+
+        ''' <summary>Renders the report on the report server; the stand-in reaches no server, so it refuses.</summary>
+        Public Function Render(format As String, deviceInfo As String, ByRef mimeType As String, ByRef encoding As String, ByRef fileNameExtension As String, ByRef streams As String(), ByRef warnings As Warning()) As Byte()
+            Throw New NotSupportedException("The ReportViewer stand-in reaches no report server.")
+        End Function
     End Class
 
     Public Class ReportDataSource
