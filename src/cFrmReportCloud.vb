@@ -151,7 +151,7 @@ Friend Class cFrmReportCloud
                         RequestStream.Dispose()
                         myHttpWebResponse.Dispose()
 
-                        If (Not String.IsNullOrEmpty(SPPost)) Then
+                        If (Not String.IsNullOrEmpty(SPPost) AndAlso SPPost <> "Nothing") Then
                             If (Not String.IsNullOrEmpty(FileReceived)) Then
                                 Dim byteArray As Byte() = System.IO.File.ReadAllBytes(FileReceived)
                                 Dim docStream As New MemoryStream()
@@ -173,6 +173,9 @@ Friend Class cFrmReportCloud
                     Else
                         MsgBox("Report not found", MsgBoxStyle.Exclamation)
                     End If
+                Finally
+                    streamResponse.Dispose()
+                    myHttpWebResponse.Dispose()
                 End Try
             Next
 
