@@ -560,6 +560,7 @@ Class cFrmTabla
 						.LinkDB = oCls.LinkDB
 						.Visibility = CType(IIf(oCls.Visible = True, Windows.Visibility.Visible, Windows.Visibility.Collapsed), System.Windows.Visibility)
 						.M6Enabled = oCls.Enabled
+						.VarSet = oCls.VarSet
 						nFila = nFila + 1
 						.TabIndex = nFila
 						Me._frm.m6Grid.Columns.Add(ctrl, Nothing, Nothing, Nothing)
@@ -578,6 +579,7 @@ Class cFrmTabla
 						.Visibility = CType(IIf(oCls.Visible = True, Windows.Visibility.Visible, Windows.Visibility.Collapsed), System.Windows.Visibility)
 						.M6Enabled = oCls.Enabled
 						.Tamaño = oCls.Tamano
+						.VarSet = oCls.VarSet
 						nFila = nFila + 1
 						.TabIndex = nFila
 						Me._frm.m6Grid.Columns.Add(ctrl, Nothing, Nothing, Nothing)
