@@ -471,9 +471,11 @@ Public Class frmPDS
                 strBody += "    <FilterExpression>=" & sAux & "</FilterExpression>" & vbCrLf
                 strBody += "    <Operator>" & TipoFiltro("Operador", sTextoAux.Substring(nIndexEspacio + 1)) & "</Operator>" & vbCrLf
                 strBody += "    <FilterValues>" & vbCrLf
-                ' The SQL LIKE wildcards % and _ become the report's * and ?, before TipoFiltro
+                ' For Like, the SQL wildcards % and _ become the report's * and ?, before TipoFiltro
                 ' strips the quotes.
-                strBody += "      <FilterValue>" & TipoFiltro("Valor", sTextoAux.Substring(nIndexEspacio + 1).Replace("%", "*").Replace("_", "?")) & "</FilterValue>" & vbCrLf
+                Dim sValor As String = sTextoAux.Substring(nIndexEspacio + 1)
+                If TipoFiltro("Operador", sValor) = "Like" Then sValor = sValor.Replace("%", "*").Replace("_", "?")
+                strBody += "      <FilterValue>" & TipoFiltro("Valor", sValor) & "</FilterValue>" & vbCrLf
                 strBody += "    </FilterValues>" & vbCrLf
                 strBody += "  </Filter>" & vbCrLf
             Next
@@ -644,7 +646,7 @@ Public Class frmPDS
             xmlCabecera += "<Left>0.5cm</Left>" & vbCrLf & "<Top>1.25cm</Top>" & vbCrLf & "<rd:DefaultName>textbox3</rd:DefaultName>" & vbCrLf & "<Width>26cm</Width>" & vbCrLf
             xmlCabecera += "<Style>" & vbCrLf & "<PaddingLeft>2pt</PaddingLeft>" & vbCrLf & "<PaddingBottom>2pt</PaddingBottom>" & vbCrLf & "<FontFamily>" & _Fuente & "</FontFamily>" & vbCrLf & "<FontWeight>400</FontWeight>" & vbCrLf & "<FontSize>8pt</FontSize>" & vbCrLf
             xmlCabecera += "<PaddingRight>2pt</PaddingRight>" & vbCrLf & "<PaddingTop>2pt</PaddingTop>" & vbCrLf & "</Style>" & vbCrLf
-            xmlCabecera += "<CanGrow>true</CanGrow>" & vbCrLf & "<Height>0.50265cm</Height>" & vbCrLf & "<Value>" & _Filtro & "</Value>" & vbCrLf & "</Textbox>" & vbCrLf
+            xmlCabecera += "<CanGrow>true</CanGrow>" & vbCrLf & "<Height>0.50265cm</Height>" & vbCrLf & "<Value>" & System.Security.SecurityElement.Escape(_Filtro) & "</Value>" & vbCrLf & "</Textbox>" & vbCrLf
         End If
 
         xmlCabecera += "</ReportItems>" & vbCrLf & "<Height>1.0cm</Height>" & vbCrLf & "<PrintOnLastPage>true</PrintOnLastPage>" & vbCrLf & "<PrintOnFirstPage>true</PrintOnFirstPage>" & vbCrLf & "</PageHeader>" & vbCrLf
