@@ -44,7 +44,7 @@ Public Class frmVars
             Else
                 btnLogVer.IsEnabled = False
                 btnLog.Texto = "Activar Log DB"
-                _Mdi.M6Global.LogDB = False
+                _Mdi.ActiveMdiChild.Connexió.M6Global.LogDB = False
             End If
         End Set
     End Property
@@ -65,9 +65,9 @@ Public Class frmVars
 
     Private Sub btnBuscar_Button2_Click(sender As Object) Handles btnBuscar.Button2_Click
         Dim vPos As Integer
-        ' The search starts one character past the current selection, so repeated clicks move on
-        ' to the next match.
-        Dim vInicio As Integer = txtLog.SelectionStart + 1
+        ' The search starts one character past the current selection, or at the caret when nothing
+        ' is selected, so repeated clicks move on to the next match.
+        Dim vInicio As Integer = txtLog.SelectionStart + If(txtLog.SelectionLength > 0, 1, 0)
 
         If vInicio > txtLog.Text.Length Then
             vPos = -1
