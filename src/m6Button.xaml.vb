@@ -82,7 +82,9 @@ Partial Public Class m6Button
             Else
                 If value <> _LinkForm Then
                     _LinkForm = value
-                    AccionesClick.Add(New m6Acción("M6LNK", ""), "M6LNK")
+                    If Not AccionesClick.Contains("M6LNK") Then
+                        AccionesClick.Add(New m6Acción("M6LNK", ""), "M6LNK")
+                    End If
                 End If
             End If
 
