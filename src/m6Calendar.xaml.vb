@@ -645,8 +645,13 @@ Public Class m6Calendar
                 btnMA.IsEnabled = True
                 btnMP.IsEnabled = True
             Case eVista.Año
-                ' txt.Text is the four-digit year from the year page.
-                SetDate(CDate(Format(Day(_Fecha), "00") & "/" & Format(Month(_Fecha), "00") & "/" & txt.Text & " " & Format(Hour(_Fecha), "00") & ":" & Format(Minute(_Fecha), "00")))
+                ' txt.Text is the four-digit year from the year page. A day that does not exist in
+                ' that year falls back to the 1st, as on the month page.
+                If IsDate(Format(Day(_Fecha), "00") & "/" & Format(Month(_Fecha), "00") & "/" & txt.Text & " " & Format(Hour(_Fecha), "00") & ":" & Format(Minute(_Fecha), "00")) Then
+                    SetDate(CDate(Format(Day(_Fecha), "00") & "/" & Format(Month(_Fecha), "00") & "/" & txt.Text & " " & Format(Hour(_Fecha), "00") & ":" & Format(Minute(_Fecha), "00")))
+                Else
+                    SetDate(CDate(Format(1, "00") & "/" & Format(Month(_Fecha), "00") & "/" & txt.Text & " " & Format(Hour(_Fecha), "00") & ":" & Format(Minute(_Fecha), "00")))
+                End If
                 _Vista = eVista.Dia
                 panAM.Visibility = Visibility.Hidden
                 pan.Visibility = Visibility.Visible
@@ -801,7 +806,7 @@ Public Class m6Calendar
         Next x
     End Sub
     Private Sub PintaDía(ByVal nDía As Integer, ByVal sKey As String, ByVal nColor As Integer, ByVal sToolTip As String, Optional ByVal nFondoTexto As Integer = 0)
-        Dim lbl As TextBlock = GetDía(nDía)
+        Dim lbl As TextBlock = LblN(nDía + _DiaSem1 - 1, "lbl")
         Dim ell As Shapes.Ellipse = Me.FindName("ell" & lbl.Name.Replace("lbl", ""))
         Dim clr As Color = Rutinas.ColorFromARGB(nColor)
         Dim CalFT As CalendarD_FT
