@@ -212,13 +212,15 @@ Public Class m6CalendarA
 
     Private Sub M6CalendarM_m6CalendarM_Changed(sender As Object, nDía As Integer, sKey As String, nColor As Integer, nFondoTexto As Integer) Handles m6CalendarM1.m6CalendarM_Changed, m6CalendarM2.m6CalendarM_Changed, m6CalendarM3.m6CalendarM_Changed, m6CalendarM4.m6CalendarM_Changed, m6CalendarM5.m6CalendarM_Changed, m6CalendarM6.m6CalendarM_Changed, m6CalendarM7.m6CalendarM_Changed, m6CalendarM8.m6CalendarM_Changed, m6CalendarM9.m6CalendarM_Changed, m6CalendarM10.m6CalendarM_Changed, m6CalendarM11.m6CalendarM_Changed, m6CalendarM12.m6CalendarM_Changed
         Dim oM6CalendarM As m6CalendarM = sender
-        ' The year comes from the text box, so it must be numeric when a month reports a day.
-        RaiseEvent m6CalendarA_DayChanged(Me, DateSerial(Año, oM6CalendarM.Mes, nDía), sKey, nColor, nFondoTexto)
+        ' The year comes from the month that reports the day, not from the text box.
+        RaiseEvent m6CalendarA_DayChanged(Me, DateSerial(oM6CalendarM.Año, oM6CalendarM.Mes, nDía), sKey, nColor, nFondoTexto)
     End Sub
 
     Private Sub txtAño_PreviewKeyDown(ByVal sender As Object, ByVal e As System.Windows.Input.KeyEventArgs) Handles txtAño.PreviewKeyDown
-        ' Only top-row and keypad digit keys reach the box; every other key is marked handled.
-        If (e.Key < Key.D0 Or e.Key > Key.D9) AndAlso (e.Key < Key.NumPad0 Or e.Key > Key.NumPad9) Then
+        ' Only top-row and keypad digit keys and editing/navigation keys reach the box; every other key is marked handled.
+        If (e.Key < Key.D0 Or e.Key > Key.D9) AndAlso (e.Key < Key.NumPad0 Or e.Key > Key.NumPad9) AndAlso
+           e.Key <> Key.Back AndAlso e.Key <> Key.Delete AndAlso e.Key <> Key.Left AndAlso e.Key <> Key.Right AndAlso
+           e.Key <> Key.Tab AndAlso e.Key <> Key.Home AndAlso e.Key <> Key.End Then
             e.Handled = True
         End If
     End Sub
