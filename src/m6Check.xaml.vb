@@ -168,7 +168,9 @@ Partial Public Class m6Check
 
             ElseIf value <> _LinkForm Then
                 _LinkForm = value
-                AccionesClick.Add(New m6Acción("M6LNK", ""), "M6LNK")
+                If Not AccionesClick.Contains("M6LNK") Then
+                    AccionesClick.Add(New m6Acción("M6LNK", ""), "M6LNK")
+                End If
             End If
 
             HabilitarClick()
