@@ -164,7 +164,9 @@ Public Class m6CheckList
                 If value = _LinkForm Then
                 Else
                     _LinkForm = value
-                    AccionesClick.Add(New m6Acción("M6LNK", ""), "M6LNK")
+                    If Not AccionesClick.Contains("M6LNK") Then
+                        AccionesClick.Add(New m6Acción("M6LNK", ""), "M6LNK")
+                    End If
                 End If
             End If
             HabilitarClick()
@@ -186,7 +188,7 @@ Public Class m6CheckList
         End Get
         Set(ByVal Value As Boolean)
             _M6Enabled = Value
-            cb.IsEnabled = _M6Enabled
+            cb.IsEnabled = _Editable And _M6Enabled And _InMantenimiento
             cb.Opacity = IIf(_M6Enabled, 1, 0.5)
             HabilitarClick()
             cb.IsTabStop = _M6Enabled And _Editable
