@@ -379,7 +379,7 @@ Class m6ConexiónDB
             End If
         Next
         nPanel.Lines += nHeigh
-        If nPanel.Lines > 0 Then nPanel.Lines += 10 * (nPanel.Count - 1)
+        If nPanel.Lines > 0 Then nPanel.Lines += 10 * nPanel.Count
         Return nPanel.Lines
     End Function
 
@@ -427,14 +427,17 @@ Class m6ConexiónDB
     ''' </summary>
     Friend Function LeerFormAcciones(ByVal nForm As Integer) As List(Of Datos.Datos.Accion)
         RaiseEvent Esperar(True)
-        If Rutinas.Cloud Then
-            Rutinas.WCFOpen()
-            LeerFormAcciones = ToDatosAcciones(Rutinas.WCF.LeerFormAcciones(_M6Global.m6ServerSQL, _M6Global.m6Failover, _M6Global.m6BDD, nForm, _M6Global.m6Idioma, _M6Global.m6Perfil, _M6Global.m6Modelo))
-            Rutinas.WCF.Close()
-        Else
-            LeerFormAcciones = Datos.Datos.LeerFormAcciones(_M6Global.m6ServerSQL, _M6Global.m6Failover, _M6Global.m6BDD, nForm, _M6Global.m6Idioma, _M6Global.m6Perfil, _M6Global.m6Modelo)
-        End If
-        RaiseEvent Esperar(False)
+        Try
+            If Rutinas.Cloud Then
+                Rutinas.WCFOpen()
+                LeerFormAcciones = ToDatosAcciones(Rutinas.WCF.LeerFormAcciones(_M6Global.m6ServerSQL, _M6Global.m6Failover, _M6Global.m6BDD, nForm, _M6Global.m6Idioma, _M6Global.m6Perfil, _M6Global.m6Modelo))
+                Rutinas.WCF.Close()
+            Else
+                LeerFormAcciones = Datos.Datos.LeerFormAcciones(_M6Global.m6ServerSQL, _M6Global.m6Failover, _M6Global.m6BDD, nForm, _M6Global.m6Idioma, _M6Global.m6Perfil, _M6Global.m6Modelo)
+            End If
+        Finally
+            RaiseEvent Esperar(False)
+        End Try
     End Function
     ''' <summary>
     ''' Returns Nothing when the read throws.
