@@ -140,7 +140,7 @@ Public Class m6CrossGrid
             Else
                 If value <> _LinkForm Then
                     _LinkForm = value
-                    AccionesClick.Add(New m6Acción("M6LNK", ""), "M6LNK")
+                    If Not AccionesClick.Contains("M6LNK") Then AccionesClick.Add(New m6Acción("M6LNK", ""), "M6LNK")
                 End If
             End If
         End Set
@@ -189,7 +189,7 @@ Public Class m6CrossGrid
         ' Column 2 is "Color" of the table built in Mostrar, copied from the third field of
         ' Rows. Numeric text goes through ColorFromARGB, anything else through BrushConverter,
         ' e.g. "Red" or "#FF00FF00".
-        Dim sColor As String = CType(e.Row.DataContext, DataRowView).Item(2)
+        Dim sColor As String = CType(e.Row.DataContext, DataRowView).Item(2).ToString
         If Not String.IsNullOrEmpty(sColor) Then
             If IsNumeric(sColor) Then
                 e.Row.Background = New SolidColorBrush(ColorFromARGB(sColor))
@@ -249,7 +249,7 @@ Public Class m6CrossGrid
     ''' names are ignored.
     ''' </summary>
     Public Sub Actualizar(sPropiedad As String, sValor As String)
-        If Not IsNothing(_SelectedCell) Then
+        If Not IsNothing(_SelectedCell.Column) Then
             Dim oDR As DataRowView = CType(_SelectedCell.Item, DataRowView)
             Dim cell As m6CrossGridCell = CType(_SelectedCell.Column.GetCellContent(oDR), m6CrossGridCell)
             Select Case sPropiedad
@@ -413,7 +413,7 @@ Public Class m6CrossGrid
                     ' Any column whose name is not a substring of this list is passed on as
                     ' "name=value", with entries joined by "¨". Because this is a substring
                     ' test, a name such as "Text" also counts as known and is left out.
-                    If "Col^Row^A1Text^A2Text^B1Text^B2Text^B3Text^A1Image^A1Colorletra^A1ColorFondo^A2ColorLetra^A2ColorFondo^B1Color^B2Color^B3Color^ToolTip".IndexOf(dc.ColumnName) = -1 Then
+                    If "Col^Row^A1Text^A2Text^B1Text^B2Text^B3Text^A1Image^A1Colorletra^A1ColorFondo^A2ColorLetra^A2ColorFondo^B1Color^B2Color^B3Color^ToolTip".IndexOf(dc.ColumnName, StringComparison.OrdinalIgnoreCase) = -1 Then
                         If Not String.IsNullOrEmpty(sVars) Then
                             sVars = sVars & "¨"
                         End If
