@@ -140,7 +140,7 @@ Public Class m6DChart
                 End If
             ElseIf value <> nLinkForm Then
                 nLinkForm = value
-                AccionesClick.Add(New m6Acción("M6LNK", ""), "M6LNK")
+                If Not AccionesClick.Contains("M6LNK") Then AccionesClick.Add(New m6Acción("M6LNK", ""), "M6LNK")
             End If
         End Set
         Get
@@ -255,10 +255,10 @@ Public Class m6DChart
                 ' YPV outlives one table, so the running total must be reset before each pass.
                 YPV.Value = 0
                 For index As Integer = 0 To datos.Count - 1
-                    ' Rows 0 through nRows are copied and the rest are summed. With Elementos = 5
-                    ' and 10 rows, rows 0 to 5 (six rows) are kept and rows 6 to 9 go into the
+                    ' Rows 0 through nRows - 1 are copied and the rest are summed. With Elementos = 5
+                    ' and 10 rows, rows 0 to 4 (five rows) are kept and rows 5 to 9 go into the
                     ' "..." row.
-                    If index > nRows Then
+                    If index >= nRows Then
                         Sumatorio = True
                         YPV.Value += CType(datos(index)(YPV.YPath), Double)
                     Else
@@ -564,8 +564,9 @@ Public Class m6DChart
                                     .Brush = New SolidColorBrush(Colors.Red)
                                     .Value = Val(sRojo)
                                 End With
-                                ' Lines are added only when the new diagram already exposes an
-                                ' AxisY. Otherwise they are dropped.
+                                ' An AxisY is created when the new diagram has none, so the
+                                ' lines are always added.
+                                If IsNothing(.AxisY) Then .AxisY = New AxisY2D
                                 If Not IsNothing(.AxisY) Then
                                     .AxisY.ConstantLinesInFront.Add(CLine)
 
@@ -577,6 +578,7 @@ Public Class m6DChart
                                     .Brush = New SolidColorBrush(Colors.Green)
                                     .Value = Val(sVerde)
                                 End With
+                                If IsNothing(.AxisY) Then .AxisY = New AxisY2D
                                 If Not IsNothing(.AxisY) Then
                                     .AxisY.ConstantLinesInFront.Add(CLine)
 
