@@ -78,6 +78,9 @@ Partial Public Class m6DMap
             Else
                 If value <> nLinkForm Then
                     nLinkForm = value
+                    If AccionesClick.Contains("M6LNK") Then
+                        AccionesClick.Remove("M6LNK")
+                    End If
                     AccionesClick.Add(New m6Acción("M6LNK", ""), "M6LNK")
                 End If
             End If
@@ -111,7 +114,7 @@ Partial Public Class m6DMap
                 ' value to colour them by.
                 If IsNothing(item.Attributes(aParams(eParámetros.YPath))) Then
                     campito = New MapItemAttribute With {.Name = aParams(eParámetros.YPath), .Value = 0}
-                    item.Attributes.Add(New MapItemAttribute(campito))
+                    item.Attributes.Add(campito)
                 Else
                     campito = item.Attributes(aParams(eParámetros.YPath))
                 End If
