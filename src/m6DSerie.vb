@@ -272,7 +272,7 @@ Public Class m6DSerie
                                 Case "Traslúcida gradiente"
                                     .BorderBrush = New SolidColorBrush(Colors.Black)
                                     .BorderThickness = New Thickness(5)
-                                    .Opacity = 0.8
+                                    .Opacity = 0.6
                                 Case "Traslúcida"
                                     .BorderBrush = New SolidColorBrush(Colors.Black)
                                     .BorderThickness = New Thickness(5)
@@ -567,7 +567,7 @@ Public Class m6DSerie
                         Case "Rombo"
                             .MarkerModel = New DiamondMarker2DModel
                         Case "Signo X"
-                            .MarkerModel = New DiamondMarker2DModel
+                            .MarkerModel = New CrossMarker2DModel
                         Case "Signo +"
                             .MarkerModel = New PlusMarker2DModel
                         Case "Triángulo"

@@ -409,6 +409,10 @@ Namespace DevExpress.Xpf.Charts
         Inherits Marker2DModel
     End Class
 
+    Public Class CrossMarker2DModel
+        Inherits Marker2DModel
+    End Class
+
     Public Class PlusMarker2DModel
         Inherits Marker2DModel
     End Class
