@@ -894,8 +894,9 @@ Public Class m6DataRW
     ''' </summary>
     Private Sub IniciarData()
         Me.panData.Focus()
-        Me.panData.IsEnabled = False
         EstatData = 2
+        EstatData = 0
+        Me.panData.IsEnabled = False
 
         For ic As Integer = 0 To _m6cns.Count - 1
             Dim uc As UserControl = _m6cns.Item(ic)
@@ -941,8 +942,6 @@ Public Class m6DataRW
                 End With
             End If
         Next
-
-        EstatData = 0
     End Sub
     ''' <summary>
     ''' Focusing Primer and then running DesActivate copies pending field edits into the grid row
@@ -1285,6 +1284,15 @@ Public Class m6DataRW
                             End If
                         End If
 
+                        Select Case _EstatData
+                            Case eEstatData.Afegir
+                                .Editable = True
+                            Case eEstatData.Borrar
+                                .Editable = False
+                            Case eEstatData.Llegir, eEstatData.NoDefinit, eEstatData.Escriure
+                                .Editable = Not (.Descripción.StartsWith("#"))
+                        End Select
+
                         If IsNothing(_Primer) AndAlso
                         CType(uc, UserControl).Visibility = Windows.Visibility.Visible And
                         .M6Enabled And
@@ -1300,15 +1308,6 @@ Public Class m6DataRW
                         CType(uc, UserControl).IsTabStop Then
                             _CnPrimerInsert = CType(uc, UserControl)
                         End If
-
-                        Select Case _EstatData
-                            Case eEstatData.Afegir
-                                .Editable = True
-                            Case eEstatData.Borrar
-                                .Editable = False
-                            Case eEstatData.Llegir, eEstatData.NoDefinit, eEstatData.Escriure
-                                .Editable = Not (.Descripción.StartsWith("#"))
-                        End Select
                     End With
                 ElseIf TypeOf uc Is m6Link Then
                     With CType(uc, m6Link)
