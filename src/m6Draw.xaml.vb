@@ -153,6 +153,14 @@ Partial Public Class m6Draw
         ' The bitmap is sized to the canvas content, not the control. At 96 dpi each pixel matches
         ' one device-independent unit.
         Dim bounds As Rect = VisualTreeHelper.GetDescendantBounds(pan)
+        If bounds.IsEmpty OrElse CInt(bounds.Width) < 1 OrElse CInt(bounds.Height) < 1 Then
+            ' An empty pad, as after the clear button, holds no picture.
+            If Not IsNothing(_Imagen) Then
+                _Imagen = Nothing
+                RaiseEvent m6Draw_Changed(Me)
+            End If
+            Exit Sub
+        End If
         Dim dpi As Double = 96
         Dim rtb As New RenderTargetBitmap(CInt(bounds.Width), CInt(bounds.Height), dpi, dpi, PixelFormats.Default)
         Dim dv As New DrawingVisual
