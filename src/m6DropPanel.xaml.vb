@@ -75,7 +75,9 @@ Public Class m6DropPanel
                 End If
             ElseIf Not value = _LinkForm Then
                 _LinkForm = value
-                AccionesClick.Add(New m6Acción("M6LNK", ""), "M6LNK")
+                If Not AccionesClick.Contains("M6LNK") Then
+                    AccionesClick.Add(New m6Acción("M6LNK", ""), "M6LNK")
+                End If
             End If
         End Set
     End Property
