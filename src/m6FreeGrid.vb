@@ -272,6 +272,8 @@ Partial Public Class m6FreeGrid
         Loop While b
         Me._Columns.Clear()
         Me.grH.ColumnDefinitions.Clear()
+        Me.grH.Children.Clear()
+        Me.gr.ColumnDefinitions.Clear()
     End Sub
 
     Public Sub ClearRows()
@@ -289,6 +291,7 @@ Partial Public Class m6FreeGrid
         Loop While b
         Me._Rows.Clear()
         Me.grV.RowDefinitions.Clear()
+        Me.gr.RowDefinitions.Clear()
         Me.grV.Children.Clear()
     End Sub
 
