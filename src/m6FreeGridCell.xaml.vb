@@ -61,8 +61,9 @@ Public Class m6FreeGridCell
     End Property
     Public Property Texto As String
         Get
-            ' Returns a culture-neutral number, e.g. "1.234,50" under a "." group / "," decimal
+            ' With a mask, returns a culture-neutral number, e.g. "1.234,50" under a "." group / "," decimal
             ' culture gives "1234.50".
+            If String.IsNullOrEmpty(_Máscara) Then Return tb.Text.Trim()
             Return (tb.Text.Replace(System.Globalization.NumberFormatInfo.CurrentInfo.NumberGroupSeparator, "").Replace(System.Globalization.NumberFormatInfo.CurrentInfo.NumberDecimalSeparator, ".")).Trim()
         End Get
         Set(value As String)
@@ -91,6 +92,7 @@ Public Class m6FreeGridCell
                 RaiseEvent Cell_Click(Me)
             Else
                 ColorFondo = _ColorFondo
+                tb.IsReadOnly = False
                 tb.Foreground = New SolidColorBrush(Application.Current.Resources("Fore1"))
                 tb.SelectAll()
             End If
