@@ -85,8 +85,8 @@ Public Class m6GPS
 
     Public Sub Actualizar()
         If Not IsNothing(_GPS) Then
-            ' Without permission the watcher never starts, and the pin turns red.
-            If _GPS.Permission = GeoPositionPermission.Granted Then
+            ' When permission is denied the watcher never starts, and the pin turns red.
+            If _GPS.Permission <> GeoPositionPermission.Denied Then
                 _Activo = True
                 _GPS.Start()
                 pin.Fill = New SolidColorBrush(Colors.Green)
