@@ -105,7 +105,9 @@ Public Class m6Gadget
             Else
                 If value <> _LinkForm Then
                     _LinkForm = value
-                    AccionesClick.Add(New m6Acción("M6LNK", ""), "M6LNK")
+                    If Not AccionesClick.Contains("M6LNK") Then
+                        AccionesClick.Add(New m6Acción("M6LNK", ""), "M6LNK")
+                    End If
                 End If
             End If
         End Set
@@ -161,6 +163,7 @@ Public Class m6Gadget
         If Not IsNothing(_Table) AndAlso _Table.Rows.Count > 0 Then
             Dim sColores() As String = New String(3) {aParams(eParámetros.Rojo).Trim, aParams(eParámetros.Ambar).Trim, aParams(eParámetros.Verde).Trim, aParams(eParámetros.Azul).Trim}
             ' The indicator is row 0, column 0 of the table, read as Decimal.
+            If IsDBNull(_Table.AsEnumerable.ElementAtOrDefault(0)(0)) Then Exit Sub
             Dim nValor As Decimal = _Table.AsEnumerable.ElementAtOrDefault(0)(0)
             tbValor.Text = Rutinas.FormatarNúmero(nValor, aParams(eParámetros.Máscara))
 
@@ -180,19 +183,19 @@ Public Class m6Gadget
                     If sColores(0).EndsWith(":") Then
                         ell.Fill = New SolidColorBrush(Colors.Red)
                     Else
-                        ' Points become commas before CDec, so bounds are parsed as if written
+                        ' Points become commas before parsing, so bounds are parsed as if written
                         ' with a decimal comma.
-                        If nValor <= CDec(sColores(0).Split(":")(1).Replace(".", ",")) Then
+                        If nValor <= ValorLímite(sColores(0).Split(":")(1)) Then
                             ell.Fill = New SolidColorBrush(Colors.Red)
                         End If
                     End If
                 Else
                     If sColores(0).EndsWith(":") Then
-                        If nValor >= CDec(sColores(0).Split(":")(0).Replace(".", ",")) Then
+                        If nValor >= ValorLímite(sColores(0).Split(":")(0)) Then
                             ell.Fill = New SolidColorBrush(Colors.Red)
                         End If
                     Else
-                        If nValor >= CDec(sColores(0).Split(":")(0).Replace(".", ",")) And nValor <= CDec(sColores(0).Split(":")(1).Replace(".", ",")) Then
+                        If nValor >= ValorLímite(sColores(0).Split(":")(0)) And nValor <= ValorLímite(sColores(0).Split(":")(1)) Then
                             ell.Fill = New SolidColorBrush(Colors.Red)
                         End If
                     End If
@@ -203,17 +206,17 @@ Public Class m6Gadget
                     If sColores(1).EndsWith(":") Then
                         ell.Fill = New SolidColorBrush(Colors.Orange)
                     Else
-                        If nValor <= CDec(sColores(1).Split(":")(1).Replace(".", ",")) Then
+                        If nValor <= ValorLímite(sColores(1).Split(":")(1)) Then
                             ell.Fill = New SolidColorBrush(Colors.Orange)
                         End If
                     End If
                 Else
                     If sColores(1).EndsWith(":") Then
-                        If nValor >= CDec(sColores(1).Split(":")(0).Replace(".", ",")) Then
+                        If nValor >= ValorLímite(sColores(1).Split(":")(0)) Then
                             ell.Fill = New SolidColorBrush(Colors.Orange)
                         End If
                     Else
-                        If nValor >= CDec(sColores(1).Split(":")(0).Replace(".", ",")) And nValor <= CDec(sColores(1).Split(":")(1).Replace(".", ",")) Then
+                        If nValor >= ValorLímite(sColores(1).Split(":")(0)) And nValor <= ValorLímite(sColores(1).Split(":")(1)) Then
                             ell.Fill = New SolidColorBrush(Colors.Orange)
                         End If
                     End If
@@ -227,17 +230,17 @@ Public Class m6Gadget
                     If sColores(3).EndsWith(":") Then
                         ell.Fill = New SolidColorBrush(Colors.Blue)
                     Else
-                        If nValor <= CDec(sColores(3).Split(":")(1).Replace(".", ",")) Then
+                        If nValor <= ValorLímite(sColores(3).Split(":")(1)) Then
                             ell.Fill = New SolidColorBrush(Colors.Blue)
                         End If
                     End If
                 Else
                     If sColores(3).EndsWith(":") Then
-                        If nValor >= CDec(sColores(3).Split(":")(0).Replace(".", ",")) Then
+                        If nValor >= ValorLímite(sColores(3).Split(":")(0)) Then
                             ell.Fill = New SolidColorBrush(Colors.Blue)
                         End If
                     Else
-                        If nValor >= CDec(sColores(3).Split(":")(0).Replace(".", ",")) And nValor <= CDec(sColores(3).Split(":")(1).Replace(".", ",")) Then
+                        If nValor >= ValorLímite(sColores(3).Split(":")(0)) And nValor <= ValorLímite(sColores(3).Split(":")(1)) Then
                             ell.Fill = New SolidColorBrush(Colors.Blue)
                         End If
                     End If
@@ -248,17 +251,17 @@ Public Class m6Gadget
                     If sColores(2).EndsWith(":") Then
                         ell.Fill = New SolidColorBrush(Colors.Green)
                     Else
-                        If nValor <= CDec(sColores(2).Split(":")(1).Replace(".", ",")) Then
+                        If nValor <= ValorLímite(sColores(2).Split(":")(1)) Then
                             ell.Fill = New SolidColorBrush(Colors.Green)
                         End If
                     End If
                 Else
                     If sColores(2).EndsWith(":") Then
-                        If nValor >= CDec(sColores(2).Split(":")(0).Replace(".", ",")) Then
+                        If nValor >= ValorLímite(sColores(2).Split(":")(0)) Then
                             ell.Fill = New SolidColorBrush(Colors.Green)
                         End If
                     Else
-                        If nValor >= CDec(sColores(2).Split(":")(0).Replace(".", ",")) And nValor <= CDec(sColores(2).Split(":")(1).Replace(".", ",")) Then
+                        If nValor >= ValorLímite(sColores(2).Split(":")(0)) And nValor <= ValorLímite(sColores(2).Split(":")(1)) Then
                             ell.Fill = New SolidColorBrush(Colors.Green)
                         End If
                     End If
@@ -271,4 +274,10 @@ Public Class m6Gadget
             End If
         End If
     End Sub
+
+    Private Shared Function ValorLímite(ByVal sLímite As String) As Decimal
+        Dim nfi As New Globalization.NumberFormatInfo()
+        nfi.NumberDecimalSeparator = ","
+        Return Decimal.Parse(sLímite.Replace(".", ","), Globalization.NumberStyles.Float, nfi)
+    End Function
 End Class
