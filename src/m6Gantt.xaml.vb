@@ -219,7 +219,9 @@ Public Class m6Gantt
             Else
                 If value <> _LinkForm Then
                     _LinkForm = value
-                    AccionesClick.Add(New m6Acción("M6LNK", ""), "M6LNK")
+                    If Not AccionesClick.Contains("M6LNK") Then
+                        AccionesClick.Add(New m6Acción("M6LNK", ""), "M6LNK")
+                    End If
                 End If
             End If
         End Set
@@ -329,7 +331,7 @@ Public Class m6Gantt
     End Sub
     Private Sub pan_DragDrop(sender As Object, e As DragEventArgs) Handles pan.Drop
         Dim Mov As New m6Picture
-        Dim P As Point = e.GetPosition(Me)
+        Dim P As Point = e.GetPosition(pan)
         ' The drop point gives the start and Time_Minutes the length, and Time_Key becomes the new
         ' block's Id. _ECurs is the row that DragOver found under the pointer.
         Dim Dini As Date = Me.GetDate(P.X)
@@ -344,7 +346,7 @@ Public Class m6Gantt
     End Sub
     Private cd As Point
     Private Sub pan_DragOver(sender As Object, e As DragEventArgs) Handles pan.DragOver
-        Dim P As Point = e.GetPosition(Me)
+        Dim P As Point = e.GetPosition(pan)
         ' Drag events repeat at the same point, and skipping those avoids rerunning the hit test.
         If P.Equals(cd) Then Exit Sub
         Dim Mov As New m6Picture
@@ -414,6 +416,7 @@ Public Class m6Gantt
                 End If
             End If
         Else
+            _Inicial = _Null
             If IsNothing(_ECurs) Then
                 If Not IsNothing(_TCurs) Then
                     _Inicial = e.GetPosition(pan)
@@ -479,15 +482,15 @@ Public Class m6Gantt
                             ' advances so the next move applies only its own increment. On the
                             ' Minute scale a block moves by minutes; on the Hour scale, by whole
                             ' hours.
-                            Dif = DateDiff(Me.Escala, Me.GetDate(_Inicial.X), Me.GetDate(ce.X))
+                            Dif = DateDiff(EscalaMov(), Me.GetDate(_Inicial.X), Me.GetDate(ce.X))
                             _TCurs.Inicio = DateAdd(Me.Escala, Dif, _TCurs.Inicio)
                             _TCurs.Fin = DateAdd(Me.Escala, Dif, _TCurs.Fin)
                         Case eOperación.Operación_Mover_Fin
                             Dim D As Date = _TCurs.Fin
-                            Dif = DateDiff(Me.Escala, Me.GetDate(_Inicial.X), Me.GetDate(ce.X))
+                            Dif = DateDiff(EscalaMov(), Me.GetDate(_Inicial.X), Me.GetDate(ce.X))
                             _TCurs.Fin = DateAdd(Me.Escala, Dif, _TCurs.Fin)
                         Case eOperación.Operación_Mover_Inicio
-                            Dif = DateDiff(Me.Escala, Me.GetDate(_Inicial.X), Me.GetDate(ce.X))
+                            Dif = DateDiff(EscalaMov(), Me.GetDate(_Inicial.X), Me.GetDate(ce.X))
                             _TCurs.Inicio = DateAdd(Me.Escala, Dif, _TCurs.Inicio)
                         Case eOperación.Operación_Cambiar
 
@@ -565,7 +568,7 @@ Public Class m6Gantt
                                 RaiseEvent m6Gantt_Actualizar(Me, "DELETE", _TCurs.Parent.Key, _TCurs.Id, _TCurs.Inicio, _TCurs.Fin, _TCurs.ToolTip, ToARGB(_TCurs.Color))
                                 _TCurs.Parent.Times.Remove(_TCurs)
                                 RaiseEvent m6Gantt_Actualizar(Me, "INSERT", Elem.Key, _TCurs.Id, _TCurs.Inicio, _TCurs.Fin, _TCurs.ToolTip, ToARGB(Clr))
-                                Elem.Times.Add(New m6GanttTime(Elem, _TCurs.Inicio, _TCurs.Fin, _TCurs.Id, Clr, ""))
+                                Elem.Times.Add(New m6GanttTime(Elem, _TCurs.Inicio, _TCurs.Fin, _TCurs.Id, Clr, _TCurs.ToolTip))
                                 _TCurs = Nothing
                                 pan.Cursor = Cursors.Arrow
                                 _Curso = eOperación.Operación_Nula
@@ -959,6 +962,10 @@ Public Class m6Gantt
     End Function
     Private Function GetPosX(ByVal d As Date) As Single
         Return DateDiff(DateInterval.Minute, DateAdd(_EscalaV, -1, FechaInicio), d, FirstDayOfWeek.Monday, FirstWeekOfYear.Jan1) * _DX
+    End Function
+    Private Function EscalaMov() As DateInterval
+        If Me.Escala = DateInterval.Weekday Then Return DateInterval.Day
+        Return Me.Escala
     End Function
     Private _Resumen As Boolean = False
     Private _Encuadrar As Boolean = False
