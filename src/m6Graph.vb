@@ -96,7 +96,9 @@ Public Class m6Graph
       Else
         If value <> _LinkForm Then
           _LinkForm = value
-          AccionesClick.Add(New m6Acción("M6LNK", ""), "M6LNK")
+          If Not AccionesClick.Contains("M6LNK") Then
+            AccionesClick.Add(New m6Acción("M6LNK", ""), "M6LNK")
+          End If
         End If
       End If
       HabilitarClick()
@@ -160,7 +162,7 @@ Public Class m6Graph
       Dim p = TryCast(sender, ColumnSeries)
       If Not IsNothing(p.SelectedItem) Then
         ' to catch a tooltip on all series of a column
-        RaiseEvent m6Graph_Changed(Me, New m6GraphSerie With {.Nombre = _Table.Rows(p.GlobalSeriesIndex)(0), .Valor = _Table.Rows(p.GlobalSeriesIndex)(1)})
+        RaiseEvent m6Graph_Changed(Me, New m6GraphSerie With {.Nombre = CStr(p.Title), .Valor = CType(p.SelectedItem, KeyValuePair(Of String, Single)).Value})
         ' to release the tooltip
         p.SelectedItem = Nothing
       End If
@@ -170,7 +172,7 @@ Public Class m6Graph
       Dim p = TryCast(sender, BarSeries)
       If Not IsNothing(p.SelectedItem) Then
         ' to catch a tooltip on all series of a column
-        RaiseEvent m6Graph_Changed(Me, New m6GraphSerie With {.Nombre = _Table.Rows(p.GlobalSeriesIndex)(0), .Valor = _Table.Rows(p.GlobalSeriesIndex)(1)})
+        RaiseEvent m6Graph_Changed(Me, New m6GraphSerie With {.Nombre = CStr(p.Title), .Valor = CType(p.SelectedItem, KeyValuePair(Of String, Single)).Value})
         ' to release the tooltip
         p.SelectedItem = Nothing
       End If
@@ -186,7 +188,7 @@ Public Class m6Graph
     End If
     If TypeOf sender Is Charting.PieSeries Then
       Dim p = TryCast(sender, PieSeries)
-      Dim ps As m6GraphSerie = CType(e.AddedItems(0), m6GraphSerie)
+      Dim ps As m6GraphSerie = CType(p.SelectedItem, m6GraphSerie)
       If Not IsNothing(p.SelectedItem) Then
         ' to catch the click of pieSerie
         RaiseEvent m6Graph_Changed(Me, CType(e.AddedItems(0), m6GraphSerie))
@@ -208,19 +210,21 @@ Public Class m6Graph
       Dim p = TryCast(sender, ColumnSeries)
       ' TITLE UNDERLINE
       CType(p.LegendItems(0), Control).Foreground = New SolidColorBrush(Colors.Red)
-      chart.Title = CStr(_Table.Rows(p.GlobalSeriesIndex)(0)) & " : " & CType(_Table.Rows(p.GlobalSeriesIndex)(1), Single).ToString("#,##0.00")
+      chart.Title = CStr(p.Title) & " : " & CType(p.ItemsSource, List(Of KeyValuePair(Of String, Single)))(0).Value.ToString("#,##0.00")
     End If
     If TypeOf sender Is Charting.BarSeries Then
       Dim p = TryCast(sender, BarSeries)
       ' TITLE UNDERLINE
       CType(p.LegendItems(0), Control).Foreground = New SolidColorBrush(Colors.Red)
-      chart.Title = CStr(_Table.Rows(p.GlobalSeriesIndex)(0)) & " : " & CType(_Table.Rows(p.GlobalSeriesIndex)(1), Single).ToString("#,##0.00")
+      chart.Title = CStr(p.Title) & " : " & CType(p.ItemsSource, List(Of KeyValuePair(Of String, Single)))(0).Value.ToString("#,##0.00")
     End If
     If TypeOf sender Is Charting.LineSeries Then
       Dim p = TryCast(sender, LineSeries)
       ' TITLE UNDERLINE
       CType(p.LegendItems(0), Control).Foreground = New SolidColorBrush(Colors.Red)
-      chart.Title = CStr(_Table.Rows(p.GlobalSeriesIndex)(0)) & " : " & CType(_Table.Rows(p.GlobalSeriesIndex)(1), Single).ToString("#,##0.00")
+      Dim fe As FrameworkElement = TryCast(Mouse.DirectlyOver, FrameworkElement)
+      Dim gs As m6GraphSerie = If(fe Is Nothing, Nothing, TryCast(fe.DataContext, m6GraphSerie))
+      chart.Title = If(gs Is Nothing, String.Empty, gs.Nombre & " : " & gs.Valor.ToString("#,##0.00"))
     End If
   End Sub
   Private Sub Tooltip_Close(sender As Object, e As MouseEventArgs)
@@ -319,6 +323,7 @@ Public Class m6Graph
       bs.Title = e.Nom
       bs.DependentValuePath = "Value"
       bs.IndependentValuePath = "Key"
+      bs.IsSelectionEnabled = True
       bs.ItemsSource = es
       bs.DataPointStyle = New Style
       bs.DataPointStyle.Setters.Add(New Setter(Control.BackgroundProperty, New SolidColorBrush(e.DeColor)))
