@@ -120,7 +120,7 @@ Module m6GraphElement
 
             If lResta Then
                 Dim valResta As GraphElement = Resta()
-                If nValor > valMin.Valor Then
+                If valMin IsNot Nothing AndAlso nValor > valMin.Valor Then
                     ' Menor runs again before valMin is overwritten, so it returns the same entry
                     ' and that entry's old value goes into the bucket.
                     valResta.Valor += Menor.Valor
@@ -147,7 +147,7 @@ Module m6GraphElement
 
             If lResta Then
                 Dim valResta As GraphElement = Resta()
-                If nValor > valMin.Valor Then
+                If valMin IsNot Nothing AndAlso nValor > valMin.Valor Then
                     valResta.Valor += Menor.Valor
                     valMin.Nom = sNom
                     valMin.Valor = nValor
