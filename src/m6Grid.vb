@@ -175,7 +175,7 @@ Public Class m6Grid
                         If IsNothing(dtg.CurrentItem) Then
                             Return Nothing
                         Else
-                            Return CType(dtg.CurrentItem, DataRow)
+                            Return CType(dtg.CurrentItem, DataRowView).Row
                         End If
                     Else
                         Return CType(dtg.SelectedItem, DataRowView).Row
@@ -199,6 +199,10 @@ Public Class m6Grid
             End If
             ' Assigning Nothing keeps the current table.
             If Not IsNothing(value) Then
+                If Not IsNothing(_Table) Then
+                    RemoveHandler _Table.RowChanged, AddressOf RowChanged
+                    RemoveHandler _Table.ColumnChanged, AddressOf ColChanged
+                End If
                 _Table = value
                 Mostrar()
                 Encolumnar(_AutoEncolumnado) 'Ho he de fer aquí per a que en l'event Mostrar no s'estiga generant infinitament
@@ -812,6 +816,7 @@ Public Class m6Grid
     End Sub
     Public Sub AppendText(Optional sFile As String = "")
         Dim sExt As String = "TXT"
+        Dim nEncode As Integer = _Encode
         Dim nLast As Integer
         Dim nSelectedItem As Integer
         ' Nothing is written unless a row is selected and the table has rows.
@@ -837,7 +842,7 @@ Public Class m6Grid
             End If
             Fichero(sFile, sExt)
         End If
-        If String.IsNullOrEmpty(_FileTxt) Then Exit Sub
+        If String.IsNullOrEmpty(_FileTxt) Then _Encode = nEncode : Exit Sub
         Try
             nLast = 0
             nSelectedItem = dtg.SelectedIndex
@@ -854,6 +859,7 @@ Public Class m6Grid
                 Case eEncoding.UTF8
                     MyEncode = System.Text.Encoding.UTF8
             End Select
+            _Encode = nEncode
             ' Append mode. CreateText opens the same file with False and overwrites it.
             Using sWrite As New StreamWriter(_FileTxt, True, MyEncode)
                 With dtg
@@ -876,7 +882,7 @@ Public Class m6Grid
                                     ' back from Texto. The control keeps the last exported row's
                                     ' value afterwards.
                                     Dim m6Text As m6Text = CType(ctl, m6Text)
-                                    nColum = Columna(m6Text.LinkDB)
+                                    nColum = ColumnaLink(m6Text.LinkDB)
                                     Dim oText As Object = CType(.SelectedItem, DataRowView).Item(m6Text.LinkDB)
                                     If IsDBNull(oText) Then
                                         m6Text.Texto = ""
@@ -889,13 +895,13 @@ Public Class m6Grid
                                     nLarg = m6Text.Tamaño
                                 ElseIf TypeOf ctl Is m6Check Then
                                     Dim m6Check As m6Check = CType(ctl, m6Check)
-                                    nColum = Columna(m6Check.LinkDB)
+                                    nColum = ColumnaLink(m6Check.LinkDB)
                                     ' A check field is always one character, "1" or "0".
                                     sCtl = CStr(IIf(CBool(CType(.SelectedItem, DataRowView).Item(m6Check.LinkDB)), "1", "0"))
                                     nLarg = 1
                                 ElseIf TypeOf ctl Is m6Link Then
                                     Dim m6Link As m6Link = CType(ctl, m6Link)
-                                    nColum = Columna(m6Link.LinkDB)
+                                    nColum = ColumnaLink(m6Link.LinkDB)
                                     sCtl = CType(.SelectedItem, DataRowView).Item(m6Link.LinkDB).ToString
                                     ' A link field is written at its own length, so it is never
                                     ' cut or padded.
@@ -933,6 +939,7 @@ Public Class m6Grid
             dtg.SelectedIndex = nSelectedItem
             _Txt = False
         Catch ex As Exception
+            _Txt = False
             MsgBox(ex.Message)
         End Try
     End Sub
@@ -1086,7 +1093,7 @@ Public Class m6Grid
     End Function
     Private Function ColumnaCabecera(sCabecera As String) As String
         Dim sRet As String = ""
-        For Each dtgCol As DataGridBoundColumn In dtg.Columns
+        For Each dtgCol As DataGridColumn In dtg.Columns
             If CStr(dtgCol.Header) = sCabecera Then
                 sRet = dtgCol.SortMemberPath
                 Exit For
@@ -1096,13 +1103,19 @@ Public Class m6Grid
     End Function
     Private Function ColumnaLink(sLinkDB_value As String) As Integer
         Dim nRet As Integer = -1
-        For Each dtgCol As DataGridBoundColumn In dtg.Columns
+        For Each dtgCol As DataGridColumn In dtg.Columns
             If dtgCol.SortMemberPath = sLinkDB_value Then
                 nRet = dtg.Columns.IndexOf(dtgCol)
                 Exit For
             End If
         Next
         Return nRet
+    End Function
+    Private Function ColumnaControl(sLinkDB_value As String) As Integer
+        For nCtl As Integer = 1 To _Columns.Count
+            If CStr(CallByName(_Columns(nCtl), "LinkDB", CallType.Get)) = sLinkDB_value Then Return nCtl - 1
+        Next
+        Return -1
     End Function
     Public Sub CreateText(Optional sFile As String = "")
         Dim sExt As String = "TXT"
@@ -1200,6 +1213,7 @@ Public Class m6Grid
             dtg.SelectedIndex = nSelectedItem
             _Txt = False
         Catch ex As Exception
+            _Txt = False
             MsgBox(ex.Message)
         End Try
     End Sub
@@ -1293,9 +1307,10 @@ Public Class m6Grid
                             ' and A, then throws on index 2 and stops.
                             Dim sLink As String = sColumnas.Split(CChar("·"))(nPos)
                             If dtgCol.SortMemberPath <> sLink Then
-                                Dim nColLink As Integer = ColumnaLink(sLink)
-                                If nColLink <> -1 Then
-                                    MoverColumna(nColLink, nPos)
+                                Dim nColLink As Integer = ColumnaControl(sLink)
+                                Dim nColDest As Integer = ColumnaControl(dtgCol.SortMemberPath)
+                                If nColDest <> -1 And nColLink > nColDest Then
+                                    MoverColumna(nColLink, nColDest)
                                     Mostrar(False, True)
                                     lFounded = True
                                     nPos = 0
@@ -1400,6 +1415,8 @@ Public Class m6Grid
             btnFilter.Tag = "Filtrar"
             btnFilter.Visibility = Visibility.Collapsed
         Else
+            Dim sFiltroAnt As String = _Filtro
+            Dim sRowFilterAnt As String = dv.RowFilter
             Try
                 dtg.Tag = "View"
                 _Filtro = sFiltro & sFAct
@@ -1407,11 +1424,16 @@ Public Class m6Grid
                 dtg.ItemsSource = dv
                 MostrarRows()
             Catch
+                ' A rejected expression leaves the previous filter, view and mode in place.
+                dtg.Tag = CStr(IIf(String.IsNullOrEmpty(sFAct), "Table", "View"))
+                _Filtro = sFiltroAnt
+                dv.RowFilter = sRowFilterAnt
+                dtg.ItemsSource = dv
+                MostrarRows()
             Finally
-                ' The button switches to "Desfiltrar" even when the RowFilter assignment throws,
-                ' because the Catch is empty and this runs in Finally.
-                btnFilter.Tag = "Desfiltrar"
-                btnFilter.Visibility = Visibility.Visible
+                ' The button shows "Desfiltrar" only while a filter is applied.
+                btnFilter.Tag = If(CStr(dtg.Tag) = "View", "Desfiltrar", "Filtrar")
+                btnFilter.Visibility = If(CStr(dtg.Tag) = "View", Visibility.Visible, Visibility.Collapsed)
             End Try
         End If
         If dtg.SelectedIndex = -1 Then
@@ -1448,6 +1470,8 @@ Public Class m6Grid
             ' condition.
             _Filtro = " AND " & dv.RowFilter
         End If
+        Dim sTagAnt As String = CStr(dtg.Tag)
+        Dim sRowFilterAnt As String = dv.RowFilter
         If dtg.SelectedIndex <> -1 Then dtg.SelectedItem = Nothing
         Netejar()
         ' If either the column or the value is empty, every filter is removed and the grid returns
@@ -1551,6 +1575,11 @@ Public Class m6Grid
                     MostrarRows()
                 Catch
                     _Filtro = sFAct
+                    ' Neither form was accepted, so the view and mode in place before are restored.
+                    dtg.Tag = sTagAnt
+                    dv.RowFilter = sRowFilterAnt
+                    If sTagAnt = "Table" Then dtg.ItemsSource = _Table.DefaultView Else dtg.ItemsSource = dv
+                    MostrarRows()
                 End Try
             End Try
         End If
@@ -1636,8 +1665,8 @@ Public Class m6Grid
                 }
                 dtg.Columns.Add(dtgEstatColumn)
                 ' A DataTable cannot hold two columns with the same name, so the state column is
-                ' added only when lRemostrar is False.
-                If Not lRemostrar Then
+                ' added only when lRemostrar is False and the table lacks it.
+                If Not lRemostrar And Not _Table.Columns.Contains("m6DataRWEstado") Then
                     Dim COl As New DataColumn("m6DataRWEstado", System.Type.GetType("System.Int16")) With {
                         .ReadOnly = False
                     }
@@ -2236,7 +2265,7 @@ Public Class m6Grid
                 ' shown.
                 nDtSet.ReadXml(xReader, XmlReadMode.InferTypedSchema)
             End Using
-            Table = nDtSet.Tables(0)
+            Table = nDtSet.Tables(0).Copy()
         End Using
     End Sub
 
@@ -2251,11 +2280,13 @@ Public Class m6Grid
             nDtSet.WriteXml(_FileTxt)
             nDtSet.Tables.Remove(_Table)
         End Using
-        _FileTxt = _FileTxt.Replace("standalone='yes'", "encoding='UTF-8'")
+        Dim sXml As String = File.ReadAllText(_FileTxt)
+        sXml = sXml.Replace("standalone=""yes""", "encoding=""UTF-8""")
         If Not String.IsNullOrEmpty(_DocumentXML) Then
-            _FileTxt = _FileTxt.Replace("NewDataSet", "Document")
-            _FileTxt = _FileTxt.Replace("<Document>", "<Document " & _DocumentXML & ">")
+            sXml = sXml.Replace("NewDataSet", "Document")
+            sXml = sXml.Replace("<Document>", "<Document " & _DocumentXML & ">")
         End If
+        File.WriteAllText(_FileTxt, sXml, System.Text.Encoding.UTF8)
     End Sub
 
 End Class
