@@ -106,7 +106,7 @@ Partial Public Class m6Grid2
         Set(value As Boolean)
             If value Then
                 _AutoRefresh = True
-                btnRefresh.Visibility = Visibility.Visible
+                btnRefresh.Visibility = Visibility.Collapsed
             Else
                 _AutoRefresh = False
                 btnRefresh.Visibility = Visibility.Visible
@@ -386,7 +386,7 @@ Partial Public Class m6Grid2
             ' already has it when it handles the click.
             RaiseEvent m6Grid_CódigoChanged(Me, _CódigoDtg, False)
             RaiseEvent m6Grid_DobleClick(Me, e.ChangedButton)
-        ElseIf o.ToString = "System.Windows.Controls.Border" And _Table.Rows.Count = 0 Then
+        ElseIf o.ToString = "System.Windows.Controls.Border" AndAlso Not IsNothing(_Table) AndAlso _Table.Rows.Count = 0 Then
             btSearch_Click(btSearch, Nothing)
             RaiseEvent m6Grid_CódigoChanged(Me, "", False)
             RaiseEvent m6Grid_DobleClick(Me, e.ChangedButton)
