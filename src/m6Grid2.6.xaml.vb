@@ -277,7 +277,7 @@ Partial Public Class m6Grid2
 
     Public Sub XML_Write(sFile As String)
         ' Nothing is written unless a row is selected and the table has rows.
-        If IsNothing(dtg.SelectedItem) Or _Table.Rows.Count = 0 Then Return
+        If IsNothing(dtg.SelectedItem) OrElse _Table.Rows.Count = 0 Then Return
         Fichero(sFile, "XML")
         If Not String.IsNullOrEmpty(_FileTxt) Then
             Using ds As New DataSet
@@ -288,7 +288,7 @@ Partial Public Class m6Grid2
                 ds.Tables.Remove(_Table)
             End Using
             Dim cXml As String = File.ReadAllText(_FileTxt)
-            cXml = cXml.Replace("standalone='yes'", "encoding='UTF-8'")
+            cXml = cXml.Replace("standalone=""yes""", "encoding=""UTF-8""")
             If Not String.IsNullOrEmpty(_DocumentXML) Then
                 ' NewDataSet is the DataSet's default root name. It is renamed, and the
                 ' _DocumentXML attributes are placed in the opening tag.
