@@ -345,7 +345,7 @@ Partial Public Class m6Grid2
 
                             Dim oM6Link As m6Link = CType(Obj, m6Link)
 
-                            If _Table.Columns.Contains(oM6Link.LinkDB) Then
+                            If _DS.Tables(_Panel).Columns.Contains(oM6Link.LinkDB) Then
 
                                 Dim Col As New GridColumn
 
