@@ -450,7 +450,7 @@ Public Class m6Grid2Card
     ''' </summary>
     Public Sub AppendText(Optional ByVal sFile As String = "")
         Dim sExt As String = "TXT"
-        If Not (IsNothing(dtg.SelectedItem) Or CInt(_Table.Rows.Count) = 0) Then
+        If Not (IsNothing(dtg.SelectedItem) OrElse CInt(_Table.Rows.Count) = 0) Then
             If Not String.IsNullOrEmpty(sFile) Then
                 If sFile.ToLower.EndsWith(".txt") Then
                     sExt = "txt"
@@ -461,9 +461,9 @@ Public Class m6Grid2Card
                 ElseIf sFile.ToLower.EndsWith(".xml") Then
                     sExt = "xml"
                     sFile = sFile.Substring(0, sFile.Length - 4)
-                ElseIf sFile.Contains(".") Then
-                    sExt = sFile.Split("."c)(1).ToUpper
-                    sFile = sFile.Split("."c)(0)
+                ElseIf IO.Path.HasExtension(sFile) Then
+                    sExt = IO.Path.GetExtension(sFile).Substring(1).ToUpper
+                    sFile = sFile.Substring(0, sFile.Length - IO.Path.GetExtension(sFile).Length)
                 End If
                 Me.Fichero(sFile, sExt)
             End If
@@ -529,8 +529,13 @@ Public Class m6Grid2Card
     End Sub
 
     Private Function Columna(ByVal sLinkDB_value As String) As Integer
-        ' Gives -1 when the table has no such field.
-        Return _Table.Columns.IndexOf(sLinkDB_value)
+        ' Gives the index of the grid column for the field, or -1 when the grid has no such column.
+        For i As Integer = 0 To dtg.Columns.Count - 1
+            If dtg.Columns(i).Name = sLinkDB_value Then
+                Return i
+            End If
+        Next
+        Return -1
     End Function
 
     ''' <summary>
@@ -553,7 +558,7 @@ Public Class m6Grid2Card
     ''' </summary>
     Public Sub CreateText(Optional ByVal sFile As String = "")
         Dim sExt As String = "TXT"
-        If Not (IsNothing(dtg.SelectedItem) Or CInt(_Table.Rows.Count) = 0) Then
+        If Not (IsNothing(dtg.SelectedItem) OrElse CInt(_Table.Rows.Count) = 0) Then
             If sFile.ToLower.EndsWith(".txt") Then
                 sExt = "txt"
                 sFile = sFile.Substring(0, sFile.Length - 4)
@@ -563,9 +568,9 @@ Public Class m6Grid2Card
             ElseIf sFile.ToLower.EndsWith(".xml") Then
                 sExt = "xml"
                 sFile = sFile.Substring(0, sFile.Length - 4)
-            ElseIf sFile.Contains(".") Then
-                sExt = sFile.Split("."c)(1).ToUpper
-                sFile = sFile.Split("."c)(0)
+            ElseIf IO.Path.HasExtension(sFile) Then
+                sExt = IO.Path.GetExtension(sFile).Substring(1).ToUpper
+                sFile = sFile.Substring(0, sFile.Length - IO.Path.GetExtension(sFile).Length)
             End If
             Me.Fichero(sFile, sExt)
             Call MakeText()
@@ -630,7 +635,7 @@ Public Class m6Grid2Card
         If String.IsNullOrEmpty(sFiltro_value) Then
             dtg.FilterString = ""
         Else
-            dtg.FilterString &= " AND " & sFiltro_value
+            dtg.FilterString = If(String.IsNullOrEmpty(dtg.FilterString), sFiltro_value, dtg.FilterString & " AND " & sFiltro_value)
         End If
         MakeFocus()
         ' The selected record is found again after filtering, if there was one. Otherwise the
@@ -741,9 +746,10 @@ Public Class m6Grid2Card
                                     ElseIf sC.Length < [iS] Then
                                         ' Numeric formats (N, M, %) are right-aligned and
                                         ' everything else is left-aligned.
-                                        If .Columns(iI).Binding.StringFormat.StartsWith("N") _
-                                        Or .Columns(iI).Binding.StringFormat.StartsWith("M") _
-                                        Or .Columns(iI).Binding.StringFormat.StartsWith("%") Then
+                                        Dim sFormat As String = If(IsNothing(.Columns(iI).Binding), "", If(.Columns(iI).Binding.StringFormat, ""))
+                                        If sFormat.StartsWith("N") _
+                                        Or sFormat.StartsWith("M") _
+                                        Or sFormat.StartsWith("%") Then
                                             sC = sC.PadLeft([iS])
                                         Else
                                             sC = sC.PadRight([iS])
@@ -775,6 +781,7 @@ Public Class m6Grid2Card
                 End If
                 _LTxt = False
             Catch ex As Exception
+                _LTxt = False
                 MsgBox(ex.Message)
             End Try
         End If
@@ -1287,19 +1294,20 @@ Public Class m6Grid2Card
     End Sub
 
     Public Sub XML_Write(ByVal sFile As String)
-        If Not (IsNothing(dtg.SelectedItem) Or CInt(_Table.Rows.Count) = 0) Then
+        If Not (IsNothing(dtg.SelectedItem) OrElse CInt(_Table.Rows.Count) = 0) Then
             Me.Fichero(sFile, "XML")
             If Not String.IsNullOrEmpty(_FileTxt) Then
                 Using dataSet As New DataSet
-                    ' A DataTable can belong to only one DataSet. The table is lent to a temporary
-                    ' one for writing and then removed, so it is free again for the next export. A
-                    ' table already owned by another DataSet cannot be added here.
-                    dataSet.Tables.Add(_Table)
+                    ' A DataTable can belong to only one DataSet. A copy of the table is lent to a
+                    ' temporary one for writing and then removed, so a table already owned by
+                    ' another DataSet can still be exported.
+                    Dim dtCopia As DataTable = _Table.Copy()
+                    dataSet.Tables.Add(dtCopia)
                     dataSet.WriteXml(_FileTxt)
-                    dataSet.Tables.Remove(_Table)
+                    dataSet.Tables.Remove(dtCopia)
                 End Using
                 Dim sXml As String = File.ReadAllText(_FileTxt)
-                sXml = sXml.Replace("standalone='yes'", "encoding='UTF-8'")
+                sXml = sXml.Replace("standalone=""yes""", "encoding=""UTF-8""")
                 If Not String.IsNullOrEmpty(_DocumentXML) Then
                     ' NewDataSet is the default DataSet element name. It is renamed, and the root
                     ' tag then gets the attributes held in _DocumentXML.
