@@ -30,14 +30,13 @@ Partial Public Class m6GridImageFile
             obj.pic.Source = Nothing
             Exit Sub
         End If
-        ' The string must be an absolute URI here, or this constructor throws before the file
-        ' check runs.
-        Dim uri As New System.Uri(nom)
         Dim img As BitmapImage = New BitmapImage
         If Not (nom.ToLower.StartsWith("http:") OrElse System.IO.File.Exists(nom)) Then
             obj.pic.Source = Nothing
             Exit Sub
         End If
+        ' A file name, relative or absolute, is turned into a full path before building the URI.
+        Dim uri As New System.Uri(If(nom.ToLower.StartsWith("http:"), nom, System.IO.Path.GetFullPath(nom)))
         With img
             ' UriSource must be set between BeginInit and EndInit; a BitmapImage does not accept
             ' property changes after EndInit.
