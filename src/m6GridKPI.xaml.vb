@@ -8,7 +8,7 @@ Partial Public Class m6GridKPI
 
     Public Shared ReadOnly KPIProperty As DependencyProperty = DependencyProperty.RegisterAttached("KPI", GetType(System.String), GetType(m6GridKPI), New FrameworkPropertyMetadata(AddressOf KPIChangedCallback))
     Public Shared Sub SetKPI(element As DependencyObject, value As Integer)
-        element.SetValue(KPIProperty, value)
+        element.SetValue(KPIProperty, value.ToString())
     End Sub
     Public Shared Function GetKPI(element As DependencyObject) As Integer
         Return CType(element.GetValue(KPIProperty), Integer)
