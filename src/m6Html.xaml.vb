@@ -122,9 +122,8 @@ Public Class m6Html
                 ' "#FFFFFFFF" becomes "FFFFFF", which matches the page to the control background.
                 wb.NavigateToString("<html><meta charset='utf-8'><body style='overflow: hidden; background-color: #" & CType(pan.Background, System.Windows.Media.SolidColorBrush).Color.ToString.Substring(3) & "'></body></html>" & value)
             End If
-            ' Editing is turned on only when the Edit field is "S". This reads field 3 directly,
-            ' so Params must have at least four fields.
-            If Me._AParams(3) = "S" Then DirectCast(wb.Document, mshtml.HTMLDocument).designMode = "on"
+            ' Editing is turned on in wb_LoadCompleted, once the new document has loaded, and only
+            ' when the Edit field is "S".
             RaiseEvent m6Html_Changed(Me)
         End Set
     End Property
@@ -384,6 +383,9 @@ Public Class m6Html
     End Sub
 
     Private Sub wb_LoadCompleted(sender As Object, e As Navigation.NavigationEventArgs) Handles wb.LoadCompleted
+        ' Editing is turned on only when the Edit field is "S". This reads field 3 directly,
+        ' so Params must have at least four fields.
+        If Me._AParams(3) = "S" AndAlso Not IsNothing(wb.Document) Then DirectCast(wb.Document, mshtml.HTMLDocument).designMode = "on"
         SetFocus()
     End Sub
 
@@ -393,6 +395,7 @@ Public Class m6Html
                 ' Enter runs insertParagraph through Comando, so the selection is cleared
                 ' afterwards.
                 Comando("insertParagraph", False)
+                If Me._AParams(3) = "S" Then e.Handled = True
         End Select
     End Sub
 
@@ -407,6 +410,7 @@ Public Class m6Html
     Private Sub Comando(ByVal sComando As String, Optional ByVal lPrompt As Boolean = False)
         Dim htDoc As HTMLDocument = wb.Document
         Dim htTRT As IHTMLTxtRange
+        If IsNothing(htDoc) Then Exit Sub
 
         Try
 
@@ -414,8 +418,11 @@ Public Class m6Html
             htTRT = htDoc.selection.createRange()
             htTRT.execCommand(sComando, lPrompt, Reflection.Missing.Value)
         Catch ex As Exception
-            Dim htTRC As IHTMLControlRange = htDoc.selection.createRange()
-            htTRC.execCommand(sComando, lPrompt, Reflection.Missing.Value)
+            Try
+                Dim htTRC As IHTMLControlRange = htDoc.selection.createRange()
+                htTRC.execCommand(sComando, lPrompt, Reflection.Missing.Value)
+            Catch
+            End Try
         End Try
         ' The selection is cleared after every command, and focus is then given back to the
         ' document.
