@@ -111,7 +111,9 @@ Public Class m6Link
 				End If
 			ElseIf value <> Me._LinkForm Then
 				Me._LinkForm = value
-				Me.AccionesClick.Add(New m6Acción("M6LNK", ""), "M6LNK")
+				If Not Me.AccionesClick.Contains("M6LNK") Then
+					Me.AccionesClick.Add(New m6Acción("M6LNK", ""), "M6LNK")
+				End If
 			End If
 			Me.HabilitarClick()
 		End Set
