@@ -106,9 +106,9 @@ Public Class m6Picture
                 ' changes.
                 Dim uriSource As New Uri(value)
                 Dim btmp As New BitmapImage
-                ' http addresses skip the existence check. A missing local file clears the picture
+                ' http and https addresses skip the existence check. A missing local file clears the picture
                 ' but still raises Changed and marks the data modified.
-                If Not value.ToLower.StartsWith("http:") Then
+                If Not value.ToLower.StartsWith("http:") AndAlso Not value.ToLower.StartsWith("https:") Then
                     If Not IO.File.Exists(value) Then
                         pic.Source = Nothing
                         pic.ToolTip = ""
@@ -266,9 +266,8 @@ Public Class m6Picture
                         Dim _Fi As New FileInfo(dlg.FileName)
                         ' The Size field must be numeric, or this implicit conversion throws.
                         Dim _len As Integer = AParams(eParámetros.Size)
-                        ' CInt rounds half to even. A 2560-byte file gives 2.5, which rounds to 2
-                        ' and passes a limit of 2. A 3584-byte file gives 3.5, which rounds to 4.
-                        If CInt(_Fi.Length / 1024) > _len Then
+                        ' The file length in bytes is compared with the limit in kB times 1024.
+                        If _Fi.Length > CLng(_len) * 1024 Then
                             _Ok = False
                             MsgBox("Size > " & _len.ToString & " kB", vbExclamation, dlg.FileName)
                         End If
