@@ -29,7 +29,7 @@ Public Class m6PortCom
     Public Event m6PortCom_Changed(sender As Object)
     Public Delegate Sub ComRespuesta(sRespuesta As String)
     Const kACK = Chr(6)
-    Const kNACK = Chr(&HF)
+    Const kNACK = Chr(&H15)
 
     Public myDelegate As ComRespuesta
     Public AccionesChanged As New Collection
@@ -61,9 +61,9 @@ Public Class m6PortCom
         Try
             Dim sRespuesta As String = com.ReadExisting
             ' DataReceived fires on a worker thread, so the reply is passed to the UI thread. It
-            ' is upper-cased and stripped of carriage returns so that "ok\r" matches the "OK" case
-            ' in ComRespuestaMethod.
-            Me.Dispatcher.BeginInvoke(myDelegate, sRespuesta.ToUpper.Replace(vbCr, ""))
+            ' is upper-cased, stripped of carriage returns and of line feeds at either end so that
+            ' "ok\r\n" matches the "OK" case in ComRespuestaMethod.
+            Me.Dispatcher.BeginInvoke(myDelegate, sRespuesta.ToUpper.Replace(vbCr, "").Trim(ControlChars.Lf))
         Catch ex As Exception
             Me.Dispatcher.Invoke(myDelegate, "")
         End Try
@@ -428,6 +428,7 @@ Public Class m6PortCom
                     com.Write(Rutinas.Normaliza(sMensaje, True))
                     com.Encoding = System.Text.Encoding.ASCII
                 Catch ex As Exception
+                    com.Encoding = System.Text.Encoding.ASCII
                     ComRespuestaMethod(kNACK)
                 End Try
             Else
