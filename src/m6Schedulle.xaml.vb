@@ -391,7 +391,7 @@ Public Class m6Schedulle
 
             If Not value = "m6Schedulle····················" Then
                 Calendario = aParams(eParámetros.ShowCalendar) = "S"
-                If aParams(eParámetros.ZoomEnabled) = "S" Then
+                If aParams(eParámetros.ZoomEnabled) <> "S" Then
                     btnZoomMas.Visibility = Windows.Visibility.Collapsed
                     btnZoomMenos.Visibility = Windows.Visibility.Collapsed
                 End If
@@ -421,7 +421,7 @@ Public Class m6Schedulle
             ElseIf value <> _LinkForm Then
                 _LinkForm = value
 
-                AccionesClick.Add(New m6Acción("M6LNK", ""), "M6LNK")
+                If Not AccionesClick.Contains("M6LNK") Then AccionesClick.Add(New m6Acción("M6LNK", ""), "M6LNK")
             End If
         End Set
     End Property
