@@ -257,7 +257,7 @@ Public Class m6Text
         If AccionesClick.Contains("M6LNK") Then AccionesClick.Remove("M6LNK")
       ElseIf value <> _LinkForm Then
         _LinkForm = value
-        AccionesClick.Add(New m6Acción("M6LNK", ""), "M6LNK")
+        If Not AccionesClick.Contains("M6LNK") Then AccionesClick.Add(New m6Acción("M6LNK", ""), "M6LNK")
       End If
       HabilitarClick()
     End Set
@@ -813,6 +813,7 @@ Public Class m6Text
           Else
             Texto = sTmp
           End If
+        Case "5"
         Case Else
           Texto = _Texto
       End Select
@@ -964,7 +965,7 @@ Public Class m6Text
   End Sub
   Private Sub txt_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles tb.TextChanged, pb.PasswordChanged
     If Not _InFormat Then
-      If Not String.IsNullOrEmpty(Params(2)) Then tbkD.Text = ""
+      If Not String.IsNullOrEmpty(AParams(eParámetros.LinkDBDesc)) Then tbkD.Text = ""
       If Not IsNothing(CType(sender, Windows.Controls.Control).Background) AndAlso CType(sender, Windows.Controls.Control).Background.Equals(System.Windows.Media.Brushes.LightGray) Then _InFocus = True
       If Not _InFocus Then
         _DataModificado = True
