@@ -77,7 +77,7 @@ Public Class m6CalendarM
             _SóloLectura = Not value
             lblHoy.Cursor = IIf(value, Cursors.Hand, Cursors.Arrow)
             For Each lbl As TextBlock In pan.Children
-                lbl.Cursor = IIf(value, Cursors.Hand, Cursors.Arrow)
+                lbl.Cursor = IIf(IsNothing(_CalendarDCurso) Or String.IsNullOrEmpty(lbl.Text) Or _SóloLectura, Cursors.Arrow, Cursors.Hand)
             Next
         End Set
     End Property
@@ -86,7 +86,13 @@ Public Class m6CalendarM
         For Each lbl As TextBlock In pan.Children
             AddHandler lbl.MouseLeftButtonDown, AddressOf lbl_Click
             AddHandler lbl.MouseRightButtonDown, AddressOf lbl_Click
+            AddHandler lbl.MouseDown, AddressOf lbl_MouseDownMedio
         Next
+    End Sub
+    Private Sub lbl_MouseDownMedio(sender As Object, e As MouseButtonEventArgs)
+        If e.ChangedButton = MouseButton.Middle Then
+            lbl_Click(sender, e)
+        End If
     End Sub
     Private Sub lbl_Click(sender As Object, e As MouseButtonEventArgs)
         ' A click is ignored while read-only or with no current category.
@@ -194,7 +200,7 @@ Public Class m6CalendarM
                             oCalendarD_FT.CalendarD_F = Nothing
                         Else
                             lCambiado = True
-                            lbl.Foreground = Nothing
+                            lbl.Foreground = New SolidColorBrush(Colors.Black)
                             oCalendarD_FT.CalendarD_T = Nothing
                         End If
                         If lCambiado Then
@@ -212,9 +218,9 @@ Public Class m6CalendarM
         ' through PintaDía afterwards.
         Limpia(True)
         If _Año <> 0 And _Mes <> 0 Then
-            ' CDate reads this string under the current culture, so it expects day/month/year
+            ' The date is built from its parts, so it does not depend on the culture's date
             ' order. PintaDiaSemana builds its dates the same way.
-            Dim dFecha As Date = CDate("01/" & _Mes & "/" & _Año)
+            Dim dFecha As Date = New Date(_Año, _Mes, 1)
             ' DatePart with FirstDayOfWeek.Monday gives 1 for Monday up to 7 for Sunday. For
             ' example, if the 1st is a Wednesday this is 3, so cell n shows the 1st plus (n - 3)
             ' days: lbl3 is day 1, and lbl1 and lbl2 fall in the previous month.
@@ -295,7 +301,7 @@ Public Class m6CalendarM
     Public Sub PintaDiaSemana(ByVal oButton As MouseButton, ByVal nDiaSem%)
         If Not IsNothing(_CalendarDCurso) Then
             For Each lbl As TextBlock In pan.Children
-                If Not String.IsNullOrEmpty(lbl.Text) AndAlso DatePart(DateInterval.Weekday, CDate(lbl.Text & "/" & _Mes & "/" & _Año), FirstDayOfWeek.Monday) = nDiaSem Then
+                If Not String.IsNullOrEmpty(lbl.Text) AndAlso DatePart(DateInterval.Weekday, New Date(_Año, _Mes, CInt(lbl.Text)), FirstDayOfWeek.Monday) = nDiaSem Then
                     Dim oCalendarD_FT As CalendarD_FT
                     If IsNothing(lbl.Tag) Then
                         oCalendarD_FT = New CalendarD_FT
