@@ -329,4 +329,26 @@ Public Class m6DTimeN
         If d IsNot Nothing Then d.AddValueChanged(cc, AddressOf SelectedIntervalChanged)
 
     End Sub
+
+    Private Sub QuitarHandlers()
+        Dim d As System.ComponentModel.DependencyPropertyDescriptor
+
+        d = DependencyPropertyDescriptor.FromProperty(RangeControl.SelectionRangeStartProperty, GetType(RangeControl))
+        If d IsNot Nothing Then d.RemoveValueChanged(tn, AddressOf SelectedRangeChanged)
+
+        d = DependencyPropertyDescriptor.FromProperty(RangeControl.SelectionRangeEndProperty, GetType(RangeControl))
+        If d IsNot Nothing Then d.RemoveValueChanged(tn, AddressOf SelectedRangeChanged)
+
+        d = DependencyPropertyDescriptor.FromProperty(CalendarClient.ItemIntervalFactoryProperty, GetType(CalendarClient))
+        If d IsNot Nothing Then d.RemoveValueChanged(cc, AddressOf SelectedIntervalChanged)
+    End Sub
+
+    Private Sub m6DTimeN_Loaded(sender As Object, e As RoutedEventArgs) Handles MyBase.Loaded
+        QuitarHandlers()
+        SurroundingSub()
+    End Sub
+
+    Private Sub m6DTimeN_Unloaded(sender As Object, e As RoutedEventArgs) Handles MyBase.Unloaded
+        QuitarHandlers()
+    End Sub
 End Class
