@@ -15,7 +15,7 @@ Public Class m6GridDoc
     End Sub
 
     Public Shared Function GetDoc(ByVal element As DependencyObject) As Integer
-        Return element.GetValue(DocProperty)
+        Return CInt(TipoDoc(CStr(element.GetValue(DocProperty))))
     End Function
 
     ''' <summary>
