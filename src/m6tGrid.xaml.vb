@@ -126,14 +126,14 @@ Public Class m6TGrid
                                 Case GetType(m6Check)
                                     Dim ctCheck As m6Check = oTextBox
                                     Columna(ctCheck.LinkDB)
-                                    sColText = IIf(.SelectedItem(ctCheck.LinkDB), "1", "0")
+                                    sColText = IIf(Not IsDBNull(.SelectedItem(ctCheck.LinkDB)) AndAlso CBool(.SelectedItem(ctCheck.LinkDB)), "1", "0")
                                     iColLen = 1
                                     lVisible = (ctCheck.Visibility = Visibility.Visible)
 
                                 Case GetType(m6Link)
                                     Dim ctLink As m6Link = oTextBox
                                     Columna(ctLink.LinkDB)
-                                    sColText = .SelectedItem(ctLink.LinkDB)
+                                    If Not IsDBNull(.SelectedItem(ctLink.LinkDB)) Then sColText = .SelectedItem(ctLink.LinkDB)
 
                                     iColLen = sColText.Length
 
@@ -168,13 +168,12 @@ Public Class m6TGrid
                                     lVisible = (ctPicture.Visibility = Visibility.Visible)
 
                                 Case GetType(m6Doc)
-                                    Dim ctPicture As m6Picture = oTextBox
+                                    Dim ctPicture As m6Doc = oTextBox
                                     Columna(ctPicture.LinkDB)
                                     sColText = ""
                                     If Not IsDBNull(.SelectedItem(ctPicture.LinkDB)) Then
                                         Try
-                                            ctPicture.Imagen = New IO.MemoryStream(CType(.SelectedItem(ctPicture.LinkDB), Byte()))
-                                            imgSource = BitmapFrame.Create(CType(ctPicture.Imagen, IO.Stream))
+                                            imgSource = BitmapFrame.Create(New IO.MemoryStream(CType(.SelectedItem(ctPicture.LinkDB), Byte())))
                                         Catch ex As Exception
 
                                         End Try
@@ -188,10 +187,10 @@ Public Class m6TGrid
 
                             ' Empty texts and zero widths add nothing, so m6Doc columns only give
                             ' the image. m6Link uses its own length and is never cut. Code parts
-                            ' are trimmed and joined with "·"; visible non-code texts are joined
-                            ' with vbCr. A code of size 3 holding "A0123" adds "A01".
+                            ' are kept whole, as Código reads them, trimmed and joined with "·";
+                            ' visible non-code texts are cut to their size and joined with vbCr.
                             If String.IsNullOrEmpty(sColText) = False And iColLen <> 0 Then
-                                If sColText.Length > iColLen Then sColText = sColText.Substring(0, iColLen)
+                                If sColText.Length > iColLen And Not isCod Then sColText = sColText.Substring(0, iColLen)
                                 If isCod Then
                                     If String.IsNullOrEmpty(CódigoDtg) = False Then CódigoDtg &= "·"
                                     CódigoDtg &= sColText.Trim
@@ -311,7 +310,7 @@ Public Class m6TGrid
                                         Select Case True
                                             Case TypeOf ct Is m6Text
                                                 Dim Col As m6Text = ct
-                                                iColumna = Columna(Col.LinkDB)
+                                                iColumna = CInt(Col.Tag)
                                                 Dim oCelda As Object = .SelectedItem(Col.LinkDB)
                                                 If IsDBNull(oCelda) Then
                                                     Col.Texto = ""
@@ -348,10 +347,9 @@ Public Class m6TGrid
                                         oText = oText.Substring(0, oLen)
 
                                     ElseIf oText.Length < oLen Then
-                                        ' Columna gives the index in _Table and it is used here as
-                                        ' an index into dtg.Columns, so the two column orders must
-                                        ' line up. The multi-selection check column at grid index
-                                        ' 0 moves every later grid column by one. Formats starting
+                                        ' The column's Tag, set by Mostrar, gives its index in
+                                        ' dtg.Columns, so neither the multi-selection check column
+                                        ' nor the table's column order shifts it. Formats starting
                                         ' with N, M or % are aligned right, so "12,5" in width 8
                                         ' becomes "    12,5"; all others are padded on the right.
                                         If DirectCast(Me.dtg.Columns(iColumna), DataGridBoundColumn).Binding.StringFormat.StartsWith("N") Or DirectCast(Me.dtg.Columns(iColumna), DataGridBoundColumn).Binding.StringFormat.StartsWith("M") Or DirectCast(Me.dtg.Columns(iColumna), DataGridBoundColumn).Binding.StringFormat.StartsWith("%") Then
@@ -510,7 +508,7 @@ Public Class m6TGrid
                                         Select Case True
                                             Case TypeOf ct Is m6Text
                                                 Dim Col As m6Text = ct
-                                                iColumna = Columna(Col.LinkDB)
+                                                iColumna = CInt(Col.Tag)
                                                 Dim oCelda As Object = .SelectedItem(Col.LinkDB)
                                                 If IsDBNull(oCelda) Then
                                                     Col.Texto = ""
@@ -653,7 +651,7 @@ Public Class m6TGrid
         Dim sFilter As String = ""
         Dim tDefaultView As DataView
         ' When a filter is already active, the new one is joined to it. An existing "A=1" and a
-        ' new "B=2" give "B=2 AND A=1".
+        ' new "B=2" give "(B=2) AND (A=1)".
         If dtg.Tag = "Table" Then
             ' The unfiltered case sets the filter on _Table.DefaultView itself. The two-argument
             ' overload instead builds a separate view.
@@ -661,7 +659,7 @@ Public Class m6TGrid
 
         Else
             tDefaultView = CType(dtg.ItemsSource, DataView)
-            sFilter = " AND " & tDefaultView.RowFilter
+            sFilter = " AND (" & tDefaultView.RowFilter & ")"
 
         End If
 
@@ -682,7 +680,7 @@ Public Class m6TGrid
             ' An invalid filter expression is swallowed. The grid keeps its previous source and
             ' the row count is still refreshed.
             Try
-                tDefaultView.RowFilter = sFiltro & sFilter
+                tDefaultView.RowFilter = "(" & sFiltro & ")" & sFilter
                 dtg.ItemsSource = tDefaultView
                 dtg.Tag = "View"
 
@@ -723,7 +721,7 @@ Public Class m6TGrid
 
         Else
             tDefaultView = CType(dtg.ItemsSource, DataView)
-            sFilter = " AND " & tDefaultView.RowFilter
+            sFilter = " AND (" & tDefaultView.RowFilter & ")"
 
         End If
 
@@ -753,9 +751,9 @@ Public Class m6TGrid
         ElseIf "<>=".IndexOf(sValor.Substring(0, 1).ToUpper) <> -1 Then
             If _Table.Columns.Item(sColumna).DataType.Equals(GetType(Date)) Then
                 Try
-                    ' For date columns only "<>" is read as a two-character operator; otherwise
-                    ' only the first character is taken as the operator.
-                    If sValor.StartsWith("<>") Then
+                    ' For date columns "<>", ">=" and "<=" are read as two-character operators;
+                    ' otherwise only the first character is taken as the operator.
+                    If sValor.StartsWith("<>") Or sValor.StartsWith(">=") Or sValor.StartsWith("<=") Then
                         tDefaultView.RowFilter = sColumna & sValor.Substring(0, 2) & "convert('" & sValor.Substring(2) & "','System.DateTime')" & sFilter
 
                     Else
@@ -831,7 +829,7 @@ Public Class m6TGrid
 
             Else
                 Try
-                    tDefaultView.RowFilter = sColumna & " like '" & sValor & "'" & sFilter
+                    tDefaultView.RowFilter = sColumna & " like '" & sValor.Replace("'", "''") & "'" & sFilter
                     dtg.ItemsSource = tDefaultView
                     dtg.Tag = "View"
 
@@ -839,7 +837,7 @@ Public Class m6TGrid
                     ' LIKE fails on non-text columns, so this retries on the column converted to a
                     ' trimmed string.
                     Try
-                        tDefaultView.RowFilter = "trim(convert(" & sColumna & ",'System.String')) like '" & sValor & "'" & sFilter
+                        tDefaultView.RowFilter = "trim(convert(" & sColumna & ",'System.String')) like '" & sValor.Replace("'", "''") & "'" & sFilter
                         dtg.ItemsSource = tDefaultView
                         dtg.Tag = "View"
 
@@ -1335,7 +1333,7 @@ Public Class m6TGrid
 
     Public ReadOnly Property Row() As Integer
         Get
-            Return _Row
+            Return dtg.SelectedIndex
         End Get
 
     End Property
@@ -1544,7 +1542,7 @@ Public Class m6TGrid
                             Return Nothing
 
                         Else
-                            Return dtg.CurrentItem
+                            Return CType(dtg.CurrentItem, DataRowView).Row
 
                         End If
 
