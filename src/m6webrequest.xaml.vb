@@ -192,9 +192,12 @@ Public Partial Class m6WebRequest
 				End With
 			End With
 
-			RaiseEvent m6WebRequest_Changed(Me, Opera(sResp), False)
+			sResp = Opera(sResp)
 
 		Catch ex As Net.WebException
+			sError = ex.Message
+
+		Catch ex As Exception
 			sError = ex.Message
 		End Try
 		' FIN Envío
