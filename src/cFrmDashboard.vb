@@ -321,7 +321,7 @@ Friend Class cFrmDashboard
             Valor = .ToString.Remove(0, i + 1)
           End If
           Dim Executat As Boolean = False
-          If s1.StartsWith("m6") Then
+          If s1.StartsWith("m6") Or s1 = "_m6Box" Then
             Dim tbButtonName As String = ""
             If s1.StartsWith("m6ToolBar(") Then
               ' Turns "m6ToolBar(Btn(1))" into the button name "Btn(1)": the final "))" is kept as
@@ -339,12 +339,12 @@ Friend Class cFrmDashboard
             Select Case s1
               Case "m6ToolBar"
                 Select Case Propietat
-                  ' Enabled and Visible both call ButtonVisible on both toolbars. Buttons with no
-                  ' matching action are left alone, but the command still counts as handled.
+                  ' Buttons with no matching action are left alone, but the command still counts
+                  ' as handled.
                   Case "Enabled"
                     If HiHaAcció(tbButtonName) Then
-                      Mdi.tbh.ButtonVisible(tbButtonName, CType(Valor, Boolean), Nothing)
-                      Mdi.tbv.ButtonVisible(tbButtonName, CType(Valor, Boolean), Nothing)
+                      Mdi.tbh.ButtonEnabled(tbButtonName, CType(Valor, Boolean))
+                      Mdi.tbv.ButtonEnabled(tbButtonName, CType(Valor, Boolean))
                     End If
                     Executat = True
                   Case "Visible"

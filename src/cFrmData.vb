@@ -839,6 +839,7 @@ Partial Friend Class cFrmData
         ' nContador on the way out.
         _CT = True
         nContador += 1
+        Try
         If "ZGW".IndexOf(Tipus) <> -1 Then _m6.Conexión.M6 = False
         ' For form types Z, G or W, the connection's M6 flag is off only while the result table is
         ' read. Commands are applied after the flag is back on.
@@ -915,8 +916,8 @@ Partial Friend Class cFrmData
                                         ' Toolbar commands are ignored for buttons this form has
                                         ' no action for.
                                         If HiHaAcció(sLink) Then
-                                            Mdi.tbh.ButtonVisible(sLink, CBool(sData))
-                                            Mdi.tbv.ButtonVisible(sLink, CBool(sData))
+                                            Mdi.tbh.ButtonEnabled(sLink, CBool(sData))
+                                            Mdi.tbv.ButtonEnabled(sLink, CBool(sData))
                                         End If
                                         lFocus = True
                                     Case "Visible"
@@ -1282,6 +1283,7 @@ Partial Friend Class cFrmData
                 _CnFocus.Focus()
             End If
         End If
+        Finally
         nContador -= 1
         _CT = nContador > 0
         ' Guards the counter against going below zero, so the next call again starts as the
@@ -1295,6 +1297,7 @@ Partial Friend Class cFrmData
             _CnFocusCT = Nothing
             oCnDefecte = Nothing
         End If
+        End Try
     End Sub
     ''' <summary>
     ''' Copies each sub-link variable, separated by "·", from the global variables into this

@@ -144,13 +144,13 @@ Partial Friend Class cFrmMantenimiento
                         Case "m6ToolBar"
                             Select Case Propietat
                                 Case "Enabled"
-                                    ' Both Enabled and Visible call ButtonVisible on tbh and tbv,
-                                    ' and only for actions this form has. The statement counts as
-                                    ' consumed even when the action is absent, so unknown buttons
-                                    ' are ignored without a message.
+                                    ' Enabled and Visible act on tbh and tbv only for actions this
+                                    ' form has. The statement counts as consumed even when the
+                                    ' action is absent, so unknown buttons are ignored without a
+                                    ' message.
                                     If HiHaAcció(sParamètre) Then
-                                        Mdi.tbh.ButtonVisible(sParamètre, CBool(Valor), Nothing)
-                                        Mdi.tbv.ButtonVisible(sParamètre, CBool(Valor), Nothing)
+                                        Mdi.tbh.ButtonEnabled(sParamètre, CBool(Valor))
+                                        Mdi.tbv.ButtonEnabled(sParamètre, CBool(Valor))
                                     End If
                                     Moda = True
                                 Case "Visible"
