@@ -621,7 +621,7 @@ Partial Friend Class cFrmReport
                                 ' This reuses s, so the Text value replaces the step description
                                 ' used in error messages.
                                 If DtReports.Columns.Contains("Text") Then s = drRpt("Text")
-                                If DtReports.Columns.Contains("HtmlBody") Then sBody = drRpt("HtmlBody")
+                                If DtReports.Columns.Contains("HtmlBody") Then sBody = drRpt("HtmlBody").ToString
                                 If DtReports.Columns.Contains("SMTP_Secure") Then lSMTP_Secure = CBool(drRpt("SMTP_Secure"))
 
 
