@@ -480,6 +480,7 @@ Class cFrmConsulta
                         .LinkDB = con.LinkDB
                         .Visibility = CType(IIf(con.Visible, Visibility.Visible, Visibility.Collapsed), Visibility)
                         .M6Enabled = con.Enabled
+                        .VarSet = con.VarSet
                         i += 1
                         .TabIndex = i
                         _frm.m6Grid.Columns.Add(mchk)
@@ -495,6 +496,7 @@ Class cFrmConsulta
                         .Visibility = CType(IIf(con.Visible, Visibility.Visible, Visibility.Collapsed), Visibility)
                         .M6Enabled = con.Enabled
                         .Tamaño = con.Tamano
+                        .VarSet = con.VarSet
                         i += 1
                         .TabIndex = i
                         _frm.m6Grid.Columns.Add(mpic)
