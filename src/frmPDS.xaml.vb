@@ -475,7 +475,7 @@ Public Class frmPDS
                 ' strips the quotes.
                 Dim sValor As String = sTextoAux.Substring(nIndexEspacio + 1)
                 If TipoFiltro("Operador", sValor) = "Like" Then sValor = sValor.Replace("%", "*").Replace("_", "?")
-                strBody += "      <FilterValue>" & TipoFiltro("Valor", sValor) & "</FilterValue>" & vbCrLf
+                strBody += "      <FilterValue>" & System.Security.SecurityElement.Escape(TipoFiltro("Valor", sValor)) & "</FilterValue>" & vbCrLf
                 strBody += "    </FilterValues>" & vbCrLf
                 strBody += "  </Filter>" & vbCrLf
             Next
