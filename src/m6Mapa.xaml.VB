@@ -117,7 +117,9 @@ Public Class m6Mapa
             Else
                 If value <> _LinkForm Then
                     _LinkForm = value
-                    AccionesClick.Add(New m6Acción("M6LNK", ""), "M6LNK")
+                    If Not AccionesClick.Contains("M6LNK") Then
+                        AccionesClick.Add(New m6Acción("M6LNK", ""), "M6LNK")
+                    End If
                 End If
             End If
         End Set
