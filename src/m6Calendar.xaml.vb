@@ -502,9 +502,7 @@ Public Class m6Calendar
                 borAM.Visibility = Visibility.Visible
                 For x As Integer = 1 To 12
                     Dim txt As TextBlock = LblAM(x)
-                    ' Month names come from a day-first date string, so the current culture must
-                    ' read dd/MM/yyyy.
-                    txt.Text = Format(CDate("01/" & Format(x, "00") & "/" & Format(Year(_Fecha), "0000")), "MMM")
+                    txt.Text = Format(New Date(Year(_Fecha), x, 1), "MMM")
                     txt.Visibility = Visibility.Visible
                     If x = Month(_Fecha) Then
                         Grid.SetColumn(borAM, Grid.GetColumn(txt))
@@ -659,7 +657,7 @@ Public Class m6Calendar
                 btnMP.IsEnabled = True
             Case eVista.Hora
                 ' Hidden cells take no mouse input in WPF, so txt.Text is an hour from 00 to 23.
-                SetDate(CDate(Format(Day(_Fecha), "00") & "/" & Format(Month(_Fecha), "00") & "/" & Format(Year(_Fecha), "0000") & " " & txt.Text & ":" & Format(Minute(_Fecha), "00")))
+                SetDate(New Date(Year(_Fecha), Month(_Fecha), Day(_Fecha), CInt(txt.Text), Minute(_Fecha), 0))
                 _Vista = eVista.Dia
                 panAM.Visibility = Visibility.Hidden
                 pan.Visibility = Visibility.Visible
@@ -667,7 +665,7 @@ Public Class m6Calendar
                 btnMP.IsEnabled = True
             Case eVista.Minuto
                 ' As with hours, only visible cells holding 00 to 59 reach here.
-                SetDate(CDate(Format(Day(_Fecha), "00") & "/" & Format(Month(_Fecha), "00") & "/" & Format(Year(_Fecha), "0000") & " " & Format(Hour(_Fecha), "00") & ":" & txt.Text))
+                SetDate(New Date(Year(_Fecha), Month(_Fecha), Day(_Fecha), Hour(_Fecha), CInt(txt.Text), 0))
                 _Vista = eVista.Dia
                 panAM.Visibility = Visibility.Hidden
                 pan.Visibility = Visibility.Visible
@@ -678,7 +676,7 @@ Public Class m6Calendar
 #End Region
 #Region "Funciones"
     ''' <summary>
-    ''' Año and Mes return text for building day-first date strings.
+    ''' Año and Mes return the year and month of _Fecha as text.
     ''' </summary>
     Private Function Año() As String
         Return Year(_Fecha)
@@ -690,7 +688,7 @@ Public Class m6Calendar
         'sColores paso N-Negro, R-Rojo, A-Azul, V-Verde, P-Gris
         Dim nAño As Integer = DatePart(DateInterval.Year, _Fecha, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
         Dim nMes = DatePart(DateInterval.Month, _Fecha, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
-        Dim Fecha As Date = CDate("01/" & nMes & "/" & nAño)
+        Dim Fecha As Date = New Date(nAño, nMes, 1)
         _DiaSem1 = DatePart(DateInterval.Weekday, Fecha, FirstDayOfWeek.Monday, FirstWeekOfYear.Jan1)
         For n As Integer = 1 To 42
             Dim f As Date = DateAdd(DateInterval.Day, n - _DiaSem1, Fecha)
@@ -779,7 +777,7 @@ Public Class m6Calendar
     End Sub
     Private Sub MostrarMes(ByVal dDate As Date)
         Dim nMes As Integer = DatePart(DateInterval.Month, dDate, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
-        Dim Fecha As Date = CDate("01/" & nMes & "/" & Year(dDate))
+        Dim Fecha As Date = New Date(Year(dDate), nMes, 1)
         Dim n As Integer = 1
         ' Weekday of the 1st with Monday = 1, so cell 1 is the Monday on or before the 1st. The 42
         ' cells cover six full weeks; a 31-day month starting on Sunday ends in cell 37.
@@ -845,8 +843,7 @@ Public Class m6Calendar
                     ' weekday headers and the week number labels.
                     If Not String.IsNullOrEmpty(tbSem.Text) And Not tbSem.Name.Contains("Sem") Then
                         Dim ell As Shapes.Ellipse = Me.FindName("ell" & tbSem.Name.Replace("lbl", ""))
-                        ' Day-first date string, as elsewhere in this control.
-                        Dim dDate As Date = CDate(tbSem.Text & "/" & Mes() & "/" & Año())
+                        Dim dDate As Date = New Date(CInt(Año()), CInt(Mes()), CInt(tbSem.Text))
                         If DatePart(DateInterval.Weekday, dDate, FirstDayOfWeek.Monday, FirstWeekOfYear.Jan1) = nDiaSem Then
                             Dim CalFT As CalendarD_FT
                             If IsNothing(tbSem.Tag) Then
@@ -902,7 +899,7 @@ Public Class m6Calendar
                     Dim lblDía As TextBlock = CType(uie, TextBlock)
                     If Not String.IsNullOrEmpty(lblDía.Text) And Not lblDía.Name.Contains("Sem") Then
                         Dim ell As Shapes.Ellipse = Me.FindName("ell" & lblDía.Name.Replace("lbl", ""))
-                        Dim dDate As Date = CDate(lblDía.Text & "/" & Mes() & "/" & Año())
+                        Dim dDate As Date = New Date(CInt(Año()), CInt(Mes()), CInt(lblDía.Text))
                         ' Uses the same week rule as the labels in MostrarMes, so a row and its
                         ' number agree.
                         If DatePart(DateInterval.WeekOfYear, dDate, FirstDayOfWeek.Monday, FirstWeekOfYear.FirstFullWeek) = nSem Then

@@ -910,10 +910,8 @@ Public Class m6Gantt
         Call Dibujar(True)
     End Sub
     Private Function DiasMes(ByVal d As Date) As Integer
-        ' Returns the last day of d's month: the first of the following month minus one day. That
-        ' first is built as "01/MM/yy" text, so the current culture must read it day first. Any
-        ' date in February 2024 gives 29.
-        Return DatePart(DateInterval.Day, DateAdd(DateInterval.Day, -1, CDate("01/" & Format(DateAdd(DateInterval.Month, 1, d), "MM/yy"))))
+        ' Returns the last day of d's month. Any date in February 2024 gives 29.
+        Return Date.DaysInMonth(Year(d), Month(d))
     End Function
     Private Sub Dibujar(_Dibujar_value As Boolean)
         _Dibujar = False
