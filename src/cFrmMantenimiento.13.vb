@@ -877,7 +877,7 @@ Partial Friend Class cFrmMantenimiento
                     mPan.panG.RowDefinitions(2).Height = New GridLength(n * TF, GridUnitType.Pixel)
                     _frm.pan.UpdateLayout()
                 End While
-                While _frm.scroll.ComputedVerticalScrollBarVisibility = Visibility.Visible And n >= mPan.Rows0
+                While _frm.scroll.ComputedVerticalScrollBarVisibility = Visibility.Visible And n > mPan.Rows0
                     n -= 1
                     mPan.panG.RowDefinitions(2).Height = New GridLength(n * TF, GridUnitType.Pixel)
                     _frm.pan.UpdateLayout()

@@ -1734,9 +1734,8 @@ Friend Class cFrmPatro
                     mPan.panG.RowDefinitions(2).Height = New GridLength(n * TF, GridUnitType.Pixel)
                     _frm.pan.UpdateLayout()
                 End While
-                ' The "n >= Rows0" test ends the shrink loop. The step taken just before it ends
-                ' can leave n at Rows0 - 1.
-                While _frm.scroll.ComputedVerticalScrollBarVisibility = Visibility.Visible And n >= mPan.Rows0
+                ' The "n > Rows0" test ends the shrink loop, so n never goes below Rows0.
+                While _frm.scroll.ComputedVerticalScrollBarVisibility = Visibility.Visible And n > mPan.Rows0
                     n -= 1
                     mPan.panG.RowDefinitions(2).Height = New GridLength(n * TF, GridUnitType.Pixel)
                     _frm.pan.UpdateLayout()
