@@ -419,8 +419,8 @@ Class cFrmConsulta
                     blk.Params = sParámetros2
                     mtxt.Descripción = sSoloAlta & con.Label & sLabel
                     ' The block's text takes index 6 of the "m6Block·…" split, which is the sixth
-                    ' field of con.Parametros. Fewer fields there throws.
-                    mtxt.Params = "m6Text·" & CType(sParámetros2.Split("·"c), String())(6)
+                    ' field of con.Parametros. Fewer fields there give an empty one.
+                    mtxt.Params = "m6Text·" & sParámetros2.Split("·"c).ElementAtOrDefault(6)
                     mtxt.LinkDB = con.LinkDB
                     mtxt.Tamaño = con.Tamano
                     mtxt.Visibility = CType(IIf(con.Visible, Visibility.Visible, Visibility.Collapsed), Visibility)
