@@ -431,7 +431,7 @@ Partial Class cFrmMantenimiento
     Private Sub Panel_IsVisibleChange(sender As Object)
         Dim m6PanelMov As Panel = sender
 
-        For Each g As Grid In _frm.pan.Children
+        For Each g As Grid In _frm.pan.Children.OfType(Of Grid)()
             For Each c As UIElement In g.Children
                 If TypeOf (c) Is Panel Then
                     Dim m6 As Panel = c

@@ -190,8 +190,8 @@ Partial Friend Class cFrmMantenimiento
 
                 If Not Mdi.tbh.IsButtonEnabled(s) Then Exit Sub
 
-                ' Every child of pan must be a Grid, or the loop throws InvalidCastException.
-                For Each c As Grid In _frm.pan.Children
+                ' Only the Grid children of pan hold panels; the pop-up calendar is skipped.
+                For Each c As Grid In _frm.pan.Children.OfType(Of Grid)()
 
                     For Each b As UIElement In c.Children
 
@@ -210,7 +210,7 @@ Partial Friend Class cFrmMantenimiento
 
                 If Not Mdi.tbh.IsButtonEnabled(s) Then Exit Sub
 
-                For Each c As Grid In _frm.pan.Children
+                For Each c As Grid In _frm.pan.Children.OfType(Of Grid)()
 
                     For Each b As UIElement In c.Children
 
