@@ -459,14 +459,17 @@ Class m6ConexiónDB
     End Function
     Friend Function LeerFormOpciones(ByVal nForm As Integer) As List(Of Datos.Datos.Opcion)
         RaiseEvent Esperar(True)
-        If Rutinas.Cloud Then
-            Rutinas.WCFOpen()
-            LeerFormOpciones = ToDatosOpciones(Rutinas.WCF.LeerFormOpciones2(_M6Global.m6ServerSQL, _M6Global.m6Failover, _M6Global.m6BDD, nForm, _M6Global.m6Idioma, _M6Global.m6Perfil, _M6Global.m6Modelo, _M6Global.m6User, VariableGet("Empresa")))
-            Rutinas.WCF.Close()
-        Else
-            LeerFormOpciones = Datos.Datos.LeerFormOpciones2(_M6Global.m6ServerSQL, _M6Global.m6Failover, _M6Global.m6BDD, nForm, _M6Global.m6Idioma, _M6Global.m6Perfil, _M6Global.m6Modelo, _M6Global.m6User, VariableGet("Empresa"))
-        End If
-        RaiseEvent Esperar(False)
+        Try
+            If Rutinas.Cloud Then
+                Rutinas.WCFOpen()
+                LeerFormOpciones = ToDatosOpciones(Rutinas.WCF.LeerFormOpciones2(_M6Global.m6ServerSQL, _M6Global.m6Failover, _M6Global.m6BDD, nForm, _M6Global.m6Idioma, _M6Global.m6Perfil, _M6Global.m6Modelo, _M6Global.m6User, VariableGet("Empresa")))
+                Rutinas.WCF.Close()
+            Else
+                LeerFormOpciones = Datos.Datos.LeerFormOpciones2(_M6Global.m6ServerSQL, _M6Global.m6Failover, _M6Global.m6BDD, nForm, _M6Global.m6Idioma, _M6Global.m6Perfil, _M6Global.m6Modelo, _M6Global.m6User, VariableGet("Empresa"))
+            End If
+        Finally
+            RaiseEvent Esperar(False)
+        End Try
     End Function
 
     ''' <summary>
