@@ -1246,10 +1246,9 @@ Public Class m6EditGrid
                 Case "Standard"
                     Select Case .TipoMáscara
                         Case "%"
-                            ' CDec follows the current culture, so "." is turned into "," first.
-                            ' "12.5" becomes "12,5", which reads as 12.5 where the comma is the
-                            ' decimal separator.
-                            v = CDec(sValor.Replace(".", ","))
+                            ' "." is turned into "," and read with "," as the decimal separator
+                            ' in any culture, so "12.5" and "12,5" both give 12.5.
+                            v = Decimal.Parse(sValor.Replace(".", ","), Globalization.NumberStyles.Float, New Globalization.NumberFormatInfo With {.NumberDecimalSeparator = ","})
                         Case "0"
                             v = CInt(sValor)
                         Case "9"
@@ -1257,7 +1256,7 @@ Public Class m6EditGrid
                         Case "D", "G"
                             v = CDate(sValor)
                         Case "N", "M"
-                            v = CDec(sValor.Replace(".", ","))
+                            v = Decimal.Parse(sValor.Replace(".", ","), Globalization.NumberStyles.Float, New Globalization.NumberFormatInfo With {.NumberDecimalSeparator = ","})
                         Case Else
                             v = sValor
                     End Select
