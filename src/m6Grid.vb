@@ -820,7 +820,7 @@ Public Class m6Grid
         Dim nLast As Integer
         Dim nSelectedItem As Integer
         ' Nothing is written unless a row is selected and the table has rows.
-        If dtg.SelectedIndex = -1 Or _Table.Rows.Count = 0 Then Exit Sub
+        If dtg.SelectedIndex = -1 OrElse _Table.Rows.Count = 0 Then Exit Sub
         ' An empty name reuses the existing FileTxt, so repeated calls keep appending to one file.
         If Not String.IsNullOrEmpty(sFile) Then
             If sFile.ToLower.EndsWith(".txt") Then
@@ -834,11 +834,11 @@ Public Class m6Grid
                 sFile = sFile.Substring(0, sFile.Length - 4)
                 ' XML output is always written as UTF-8, whatever Encode held.
                 _Encode = eEncoding.UTF8
-            ElseIf sFile.Contains(".") Then
+            ElseIf IO.Path.HasExtension(sFile) Then
                 ' Any other extension is kept uppercased: "data.dat" becomes "data" and "DAT",
                 ' giving "data.DAT".
-                sExt = sFile.Split(Chr(46))(1).ToUpper
-                sFile = sFile.Split(Chr(46))(0)
+                sExt = IO.Path.GetExtension(sFile).Substring(1).ToUpper
+                sFile = sFile.Substring(0, sFile.Length - IO.Path.GetExtension(sFile).Length)
             End If
             Fichero(sFile, sExt)
         End If
@@ -1119,9 +1119,10 @@ Public Class m6Grid
     End Function
     Public Sub CreateText(Optional sFile As String = "")
         Dim sExt As String = "TXT"
+        Dim nEncode As Integer = _Encode
         Dim nLast As Integer
         Dim nSelectedItem As Integer
-        If dtg.SelectedIndex = -1 Or _Table.Rows.Count = 0 Then Exit Sub
+        If dtg.SelectedIndex = -1 OrElse _Table.Rows.Count = 0 Then Exit Sub
         If sFile.ToLower.EndsWith(".txt") Then
             sExt = "txt"
             sFile = sFile.Substring(0, sFile.Length - 4)
@@ -1132,12 +1133,12 @@ Public Class m6Grid
             sExt = "xml"
             sFile = sFile.Substring(0, sFile.Length - 4)
             _Encode = eEncoding.UTF8
-        ElseIf sFile.Contains(".") Then
-            sExt = sFile.Split(Chr(46))(1).ToUpper
-            sFile = sFile.Split(Chr(46))(0)
+        ElseIf IO.Path.HasExtension(sFile) Then
+            sExt = IO.Path.GetExtension(sFile).Substring(1).ToUpper
+            sFile = sFile.Substring(0, sFile.Length - IO.Path.GetExtension(sFile).Length)
         End If
         Fichero(sFile, sExt)
-        If String.IsNullOrEmpty(_FileTxt) Then Exit Sub
+        If String.IsNullOrEmpty(_FileTxt) Then _Encode = nEncode : Exit Sub
         Try
             nLast = 0
             nSelectedItem = dtg.SelectedIndex
@@ -1154,6 +1155,7 @@ Public Class m6Grid
                 Case eEncoding.UTF8
                     MyEncode = System.Text.Encoding.UTF8
             End Select
+            _Encode = nEncode
             Using sWrite As New StreamWriter(_FileTxt, False, MyEncode)
                 With dtg
                     _Txt = True
@@ -1168,7 +1170,7 @@ Public Class m6Grid
                             If ctl.Visibility = Visibility.Visible Then
                                 If TypeOf ctl Is m6Text Then
                                     Dim m6Text As m6Text = CType(ctl, m6Text)
-                                    nColum = Me.Columna(m6Text.LinkDB)
+                                    nColum = ColumnaLink(m6Text.LinkDB)
                                     Dim oText As Object = CType(.SelectedItem, DataRowView).Item(m6Text.LinkDB)
                                     If IsDBNull(oText) Then
                                         m6Text.Texto = ""
@@ -1179,12 +1181,12 @@ Public Class m6Grid
                                     nLarg = m6Text.Tamaño
                                 ElseIf TypeOf ctl Is m6Check Then
                                     Dim m6Check As m6Check = CType(ctl, m6Check)
-                                    nColum = Me.Columna(m6Check.LinkDB)
+                                    nColum = ColumnaLink(m6Check.LinkDB)
                                     sCtl = CStr(IIf(CBool(CType(.SelectedItem, DataRowView).Item(m6Check.LinkDB)), "1", "0"))
                                     nLarg = 1
                                 ElseIf TypeOf ctl Is m6Link Then
                                     Dim m6Link As m6Link = CType(ctl, m6Link)
-                                    nColum = Me.Columna(m6Link.LinkDB)
+                                    nColum = ColumnaLink(m6Link.LinkDB)
                                     sCtl = CType(.SelectedItem, DataRowView).Item(m6Link.LinkDB).ToString
                                     nLarg = sCtl.Length
                                 End If
@@ -1300,7 +1302,7 @@ Public Class m6Grid
             Do
                 lFounded = False
                 Try
-                    For Each dtgCol As DataGridBoundColumn In dtg.Columns
+                    For Each dtgCol As DataGridColumn In dtg.Columns
                         If Not String.IsNullOrEmpty(dtgCol.SortMemberPath) Then
                             ' Example: list "B·A" with columns A, B. At position 0, A is not B, so
                             ' B moves to 0 and the columns are rebuilt. The next pass matches B
@@ -1368,7 +1370,6 @@ Public Class m6Grid
             Case "XML"
                 _Sfd.Filter = "*.xml|*.xml"
                 _Sfd.DefaultExt = "xml"
-                _Encode = eEncoding.UTF8
             Case "CSV"
                 _Sfd.Filter = "*.csv|*.csv"
                 _Sfd.DefaultExt = "csv"
@@ -1582,6 +1583,14 @@ Public Class m6Grid
                     MostrarRows()
                 End Try
             End Try
+        End If
+        If IsNothing(dtg.ItemsSource) Then
+            ' The value was not accepted, so the view and mode in place before are restored.
+            _Filtro = sFAct
+            dtg.Tag = sTagAnt
+            dv.RowFilter = sRowFilterAnt
+            If sTagAnt = "Table" Then dtg.ItemsSource = _Table.DefaultView Else dtg.ItemsSource = dv
+            MostrarRows()
         End If
         If dtg.SelectedIndex = -1 Then
             If CStr(dtg.Tag) = "Table" Then
@@ -2270,7 +2279,7 @@ Public Class m6Grid
     End Sub
 
     Public Sub XML_Write(sFile As String)
-        If dtg.SelectedIndex = -1 Or _Table.Rows.Count = 0 Then Exit Sub
+        If dtg.SelectedIndex = -1 OrElse _Table.Rows.Count = 0 Then Exit Sub
         Fichero(sFile, "XML")
         If String.IsNullOrEmpty(_FileTxt) Then Exit Sub
         Using nDtSet As New DataSet()
