@@ -119,8 +119,9 @@ Partial Public Class m6Grid2
 
 	Sub AppendText(Optional sFile As String = "")
 		Dim sExt As String = "TXT"
+		Dim nEncode As Integer = _Encode
 
-		If IsNothing(dtg.SelectedItem) Or _Table.Rows.Count = 0 Then Return
+		If IsNothing(dtg.SelectedItem) OrElse _Table.Rows.Count = 0 Then Return
 
 		If Not String.IsNullOrEmpty(sFile) Then
 
@@ -135,16 +136,17 @@ Partial Public Class m6Grid2
 				sExt = "xml"
 				sFile = sFile.Substring(0, sFile.Length - 4)
 				_Encode = 3
-			ElseIf sFile.Contains(".") Then
-				' For an unknown extension only the first two dot-separated parts are used, so
-				' "a.b.c" gives file "a" with extension "B".
-				sExt = sFile.Split("."c)(1).ToUpper
-				sFile = sFile.Split("."c)(0)
+			ElseIf IO.Path.HasExtension(sFile) Then
+				' For an unknown extension the last one is used, so "a.b.c" gives file "a.b" with
+				' extension "C".
+				sExt = IO.Path.GetExtension(sFile).Substring(1).ToUpper
+				sFile = sFile.Substring(0, sFile.Length - IO.Path.GetExtension(sFile).Length)
 			End If
 			Fichero(sFile, sExt)
 		End If
 
 		MakeText(True)
+		_Encode = nEncode
 	End Sub
 
 	Public Sub Arriba()
@@ -205,7 +207,11 @@ Partial Public Class m6Grid2
 	End Sub
 
 	Private Function Columna(sLinkDB_value As String) As Integer
-		Return _Table.Columns.IndexOf(sLinkDB_value)
+		' Gives the index of the grid column for the field, or -1 when the grid has no such column.
+		For i As Integer = 0 To dtg.Columns.Count - 1
+			If dtg.Columns(i).Name = sLinkDB_value Then Return i
+		Next
+		Return -1
 	End Function
 
 	Private Function ColumnaCabecera(sCabecera As String) As String
@@ -219,8 +225,9 @@ Partial Public Class m6Grid2
 
 	Sub CreateText(Optional sFile As String = "")
 		Dim sExt = "TXT"
+		Dim nEncode As Integer = _Encode
 
-		If IsNothing(dtg.SelectedItem) Or _Table.Rows.Count = 0 Then Return
+		If IsNothing(dtg.SelectedItem) OrElse _Table.Rows.Count = 0 Then Return
 
 		'Comprobamos que no haya extensión en sFile
 		If sFile.ToLower.EndsWith(".txt") Then
@@ -233,13 +240,14 @@ Partial Public Class m6Grid2
 			sExt = "xml"
 			sFile = sFile.Substring(0, sFile.Length - 4)
 			_Encode = 3
-		ElseIf sFile.Contains(".") Then
-			sExt = sFile.Split("."c)(1).ToUpper
-			sFile = sFile.Split("."c)(0)
+		ElseIf IO.Path.HasExtension(sFile) Then
+			sExt = IO.Path.GetExtension(sFile).Substring(1).ToUpper
+			sFile = sFile.Substring(0, sFile.Length - IO.Path.GetExtension(sFile).Length)
 		End If
 		Fichero(sFile, sExt)
 
 		MakeText(False)
+		_Encode = nEncode
 	End Sub
 
 	Private Sub Fichero(sFile As String)
@@ -266,7 +274,6 @@ Partial Public Class m6Grid2
 			Case "XML"
 				_sfd.Filter = "*.xml|*.xml"
 				_sfd.DefaultExt = "xml"
-				_Encode = 3
 			Case "CSV"
 				_sfd.Filter = "*.csv|*.csv"
 				_sfd.DefaultExt = "csv"
@@ -475,7 +482,8 @@ Partial Public Class m6Grid2
 										If sValor.Length > nTamaño Then
 											sValor = sValor.Substring(0, nTamaño)
 										ElseIf sValor.Length < nTamaño Then
-											If .Columns(Col).Binding.StringFormat.StartsWith("N") Or .Columns(Col).Binding.StringFormat.StartsWith("M") Or .Columns(Col).Binding.StringFormat.StartsWith("%") Then
+											Dim sFormat As String = If(IsNothing(.Columns(Col).Binding), "", If(.Columns(Col).Binding.StringFormat, ""))
+											If sFormat.StartsWith("N") Or sFormat.StartsWith("M") Or sFormat.StartsWith("%") Then
 												sValor = sValor.PadLeft(nTamaño)
 											Else
 												sValor = sValor.PadRight(nTamaño)
@@ -510,6 +518,7 @@ Partial Public Class m6Grid2
 				If Not IsNothing(dtg.CurrentItem) Then dtg.SelectedItem = dtg.CurrentItem
 				_LTxt = False
 			Catch ex As Exception
+				_LTxt = False
 				MsgBox(ex.Message)
 			End Try
 		End If
