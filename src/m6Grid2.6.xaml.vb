@@ -281,11 +281,10 @@ Partial Public Class m6Grid2
         Fichero(sFile, "XML")
         If Not String.IsNullOrEmpty(_FileTxt) Then
             Using ds As New DataSet
-                ds.Tables.Add(_Table)
+                ' A DataTable can belong to only one DataSet, and _Table may still belong to the one
+                ' it was read or loaded with (XML_Read, DS), so a copy is written.
+                ds.Tables.Add(_Table.Copy())
                 ds.WriteXml(_FileTxt)
-                ' A DataTable can belong to only one DataSet, so it is detached again before the
-                ' DataSet is disposed.
-                ds.Tables.Remove(_Table)
             End Using
             Dim cXml As String = File.ReadAllText(_FileTxt)
             cXml = cXml.Replace("standalone=""yes""", "encoding=""UTF-8""")
