@@ -102,9 +102,8 @@ Public Class m6Picture
                 pic.ToolTip = ""
                 panPic.Background = New SolidColorBrush(ColorFromARGB(&H80000000))
             Else
-                ' Uri needs an absolute path or URI. A relative path throws here, before anything
-                ' changes.
-                Dim uriSource As New Uri(value)
+                ' A file name, relative or absolute, is turned into a full path before building the URI.
+                Dim uriSource As New Uri(If(value.ToLower.StartsWith("http"), value, IO.Path.GetFullPath(value)))
                 Dim btmp As New BitmapImage
                 ' http and https addresses skip the existence check. A missing local file clears the picture
                 ' but still raises Changed and marks the data modified.
