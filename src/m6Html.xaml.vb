@@ -241,6 +241,7 @@ Public Class m6Html
 
     Private Sub btRedo_Button1_Click(sender As Object) Handles btRedo.Button1_Click
         ' Redo goes straight to the document, so the selection is kept and focus is not reset.
+        If IsNothing(wb.Document) Then Exit Sub
         CType(wb.Document, mshtml.HTMLDocument).execCommand("redo", False, Reflection.Missing.Value)
     End Sub
 
@@ -254,6 +255,7 @@ Public Class m6Html
 
     Private Sub btUndo_Button1_Click(sender As Object) Handles btUndo.Button1_Click
         ' Undo goes straight to the document, so the selection is kept and focus is not reset.
+        If IsNothing(wb.Document) Then Exit Sub
         CType(wb.Document, mshtml.HTMLDocument).execCommand("undo", False, Reflection.Missing.Value)
     End Sub
 
