@@ -325,12 +325,11 @@ Public Class m6Doc
             If ".xls|.xlsx|.doc|.docx|.pdf|.txt|.ppt|.pptx|.vsd|.vsdx|.bmp|.emf|.gif|.jpg|.jpeg|.png|.tif|.wmf|.htm|.html|.msg|.msgx|.wmv|.avi|.zip|.rar|.csv|.xml|.odg|.ods|.odp|.odt".IndexOf(System.IO.Path.GetExtension(Fichero).ToLower) <> -1 Then
                 Dim gPermitir = True
                 ' Size is a limit in kB, and Size must parse as an integer. Empty or "0" means no
-                ' limit. With Size "500", a 600,000-byte file gives CInt(585.9) = 586 and is
-                ' refused; a 512,500-byte file gives CInt(500.49) = 500 and is kept.
+                ' limit. With Size "500", a file over 512,000 bytes is refused.
                 If Not String.IsNullOrEmpty(aParams(eParámetros.Size)) And aParams(eParámetros.Size) <> "0" Then
                     Dim oFile As New IO.FileInfo(Fichero)
                     Dim iSize = CInt(aParams(eParámetros.Size))
-                    If CInt(oFile.Length / 1024) > iSize Then
+                    If oFile.Length > CLng(iSize) * 1024 Then
                         gPermitir = False
                         MsgBox("Size > " & iSize.ToString & " kB", MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, Fichero)
                     End If
@@ -409,7 +408,7 @@ Public Class m6Doc
                     If Not String.IsNullOrEmpty(aParams(eParámetros.Size)) And aParams(eParámetros.Size) <> "0" Then
                         Dim oFile As New IO.FileInfo(Fichero)
                         Dim iSize = CInt(aParams(eParámetros.Size))
-                        If CInt(oFile.Length / 1024) > iSize Then
+                        If oFile.Length > CLng(iSize) * 1024 Then
                             gPermitir = False
                             MsgBox("Size > " & iSize.ToString & " kB", MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, Fichero)
                         End If
@@ -454,7 +453,7 @@ Public Class m6Doc
                     If Not String.IsNullOrEmpty(aParams(eParámetros.Size)) And aParams(eParámetros.Size) <> "0" Then
                         Dim oFile As New IO.FileInfo(Fichero)
                         Dim iSize = CInt(aParams(eParámetros.Size))
-                        If CInt(oFile.Length / 1024) > iSize Then
+                        If oFile.Length > CLng(iSize) * 1024 Then
                             gPermitir = False
                             MsgBox("Size > " & iSize.ToString & " kB", MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, Fichero)
                         End If
@@ -674,7 +673,7 @@ Public Class m6Doc
         If Not String.IsNullOrEmpty(aParams(eParámetros.Size)) And aParams(eParámetros.Size) <> "0" Then
             Dim oFile As New IO.FileInfo(sFile)
             Dim iSize = CInt(aParams(eParámetros.Size))
-            If CInt(oFile.Length / 1024) > iSize Then
+            If oFile.Length > CLng(iSize) * 1024 Then
                 gPermitir = False
                 MsgBox("Size > " & iSize.ToString & " kB", MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, sFile)
             End If

@@ -19,9 +19,9 @@ Partial Public Class m6GridImageFile
 #End Region
 
     ''' <summary>
-    ''' An empty or null name clears the picture. Only a value starting with "http:" in any letter
-    ''' case is loaded without a check; any other value must name an existing file, or the picture
-    ''' is cleared.
+    ''' An empty or null name clears the picture. Only a value starting with "http:" or "https:" in
+    ''' any letter case is loaded without a check; any other value must name an existing file, or the
+    ''' picture is cleared.
     ''' </summary>
     Private Shared Sub FileChangedCallback(sender As DependencyObject, e As DependencyPropertyChangedEventArgs)
         Dim obj As m6GridImageFile = CType(sender, m6GridImageFile)
@@ -31,12 +31,12 @@ Partial Public Class m6GridImageFile
             Exit Sub
         End If
         Dim img As BitmapImage = New BitmapImage
-        If Not (nom.ToLower.StartsWith("http:") OrElse System.IO.File.Exists(nom)) Then
+        If Not (nom.ToLower.StartsWith("http:") OrElse nom.ToLower.StartsWith("https:") OrElse System.IO.File.Exists(nom)) Then
             obj.pic.Source = Nothing
             Exit Sub
         End If
         ' A file name, relative or absolute, is turned into a full path before building the URI.
-        Dim uri As New System.Uri(If(nom.ToLower.StartsWith("http:"), nom, System.IO.Path.GetFullPath(nom)))
+        Dim uri As New System.Uri(If(nom.ToLower.StartsWith("http:") OrElse nom.ToLower.StartsWith("https:"), nom, System.IO.Path.GetFullPath(nom)))
         With img
             ' UriSource must be set between BeginInit and EndInit; a BitmapImage does not accept
             ' property changes after EndInit.
