@@ -704,7 +704,7 @@ Friend Class cFrmDashboard
               .LinkDB = ctl.LinkDB
               .M6Enabled = ctl.Enabled
               ' A non-empty parameter 6 sets the parent chart's SeriePath.
-              If Not String.IsNullOrEmpty(CType(mSR.Params(6), String)) Then mCH.SeriePath = mSR(m6DSerie.eParámetros.SeriePath)
+              If Not String.IsNullOrEmpty(mSR(m6DSerie.eParámetros.SeriePath)) Then mCH.SeriePath = mSR(m6DSerie.eParámetros.SeriePath)
               Select Case mSR(m6DSerie.eParámetros.Tipo)
                 ' Type 10 series build into the chart's tree map; all other types are added as
                 ' chart series.
