@@ -897,7 +897,7 @@ Public Class m6Grid
                                     Dim m6Check As m6Check = CType(ctl, m6Check)
                                     nColum = ColumnaLink(m6Check.LinkDB)
                                     ' A check field is always one character, "1" or "0".
-                                    sCtl = CStr(IIf(CBool(CType(.SelectedItem, DataRowView).Item(m6Check.LinkDB)), "1", "0"))
+                                    sCtl = CStr(IIf(Not IsDBNull(CType(.SelectedItem, DataRowView).Item(m6Check.LinkDB)) AndAlso CBool(CType(.SelectedItem, DataRowView).Item(m6Check.LinkDB)), "1", "0"))
                                     nLarg = 1
                                 ElseIf TypeOf ctl Is m6Link Then
                                     Dim m6Link As m6Link = CType(ctl, m6Link)
@@ -1182,7 +1182,7 @@ Public Class m6Grid
                                 ElseIf TypeOf ctl Is m6Check Then
                                     Dim m6Check As m6Check = CType(ctl, m6Check)
                                     nColum = ColumnaLink(m6Check.LinkDB)
-                                    sCtl = CStr(IIf(CBool(CType(.SelectedItem, DataRowView).Item(m6Check.LinkDB)), "1", "0"))
+                                    sCtl = CStr(IIf(Not IsDBNull(CType(.SelectedItem, DataRowView).Item(m6Check.LinkDB)) AndAlso CBool(CType(.SelectedItem, DataRowView).Item(m6Check.LinkDB)), "1", "0"))
                                     nLarg = 1
                                 ElseIf TypeOf ctl Is m6Link Then
                                     Dim m6Link As m6Link = CType(ctl, m6Link)
@@ -1500,7 +1500,7 @@ Public Class m6Grid
                 Try
                     dtg.Tag = "View"
                     Dim sValor2 As String
-                    If sValor.StartsWith("<>") Then
+                    If sValor.StartsWith("<>") Or sValor.StartsWith(">=") Or sValor.StartsWith("<=") Then
                         sValor2 = sValor.Substring(2)
                         _Filtro = sColumna & sValor.Substring(0, 2) & "convert('" & sValor2 & "','System.DateTime')" & _Filtro
                     Else
@@ -1562,7 +1562,7 @@ Public Class m6Grid
             ' throws, the same pattern is tried against the column converted to trimmed text.
             Try
                 dtg.Tag = "View"
-                _Filtro = sColumna & " like " & "'" & sValor & "'" & _Filtro
+                _Filtro = sColumna & " like " & "'" & sValor.Replace("'", "''") & "'" & _Filtro
                 dv.RowFilter = _Filtro
                 dtg.ItemsSource = dv
                 MostrarRows()
@@ -1570,7 +1570,7 @@ Public Class m6Grid
                 _Filtro = sFAct
                 Try
                     dtg.Tag = "View"
-                    _Filtro = "trim(convert(" & sColumna & ",'System.String')) like '" & sValor & "'" & _Filtro
+                    _Filtro = "trim(convert(" & sColumna & ",'System.String')) like '" & sValor.Replace("'", "''") & "'" & _Filtro
                     dv.RowFilter = _Filtro
                     dtg.ItemsSource = dv
                     MostrarRows()

@@ -328,7 +328,7 @@ Public Class m6TGrid
                                             Case TypeOf ct Is m6Check
                                                 Dim Col As m6Check = ct
                                                 iColumna = Columna(Col.LinkDB)
-                                                oText = IIf(.SelectedItem(Col.LinkDB), "1", "0")
+                                                oText = IIf(Not IsDBNull(.SelectedItem(Col.LinkDB)) AndAlso CBool(.SelectedItem(Col.LinkDB)), "1", "0")
                                                 oLen = 1
 
                                             Case TypeOf ct Is m6Link
@@ -524,7 +524,7 @@ Public Class m6TGrid
                                             Case TypeOf ct Is m6Check
                                                 Dim Col As m6Check = ct
                                                 iColumna = Columna(Col.LinkDB)
-                                                oText = IIf(.SelectedItem(Col.LinkDB), "1", "0")
+                                                oText = IIf(Not IsDBNull(.SelectedItem(Col.LinkDB)) AndAlso CBool(.SelectedItem(Col.LinkDB)), "1", "0")
                                                 oLen = 1
 
                                             Case TypeOf ct Is m6Link
