@@ -714,12 +714,12 @@ Partial Friend Class cFrmReport
                                         .From = mailFrom
                                         ' Addresses are separated by ";". The CCO addresses are
                                         ' added as blind copies.
-                                        Dim PCorreus() As String = sExportTo.Split(";"c)
+                                        Dim PCorreus() As String = sExportTo.Split(New Char() {";"c}, StringSplitOptions.RemoveEmptyEntries)
                                         For iC As Integer = 0 To PCorreus.Count - 1
                                             .To.Add(PCorreus(iC))
                                         Next
                                         If Not String.IsNullOrEmpty(sExportCC) Then
-                                            Dim PCorreusCC() As String = sExportCC.Split(";"c)
+                                            Dim PCorreusCC() As String = sExportCC.Split(New Char() {";"c}, StringSplitOptions.RemoveEmptyEntries)
                                             For iC As Integer = 0 To PCorreusCC.Count - 1
                                                 .Bcc.Add(PCorreusCC(iC))
                                             Next
