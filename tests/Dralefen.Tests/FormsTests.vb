@@ -41,4 +41,39 @@ Public Class FormsTests
         Assert.That(CInt(Rutinas.eEstatData.Escriure), [Is].EqualTo(CInt(DataRowState.Modified)))
         Assert.That(CInt(Rutinas.eEstatData.Actiu), [Is].EqualTo(CInt(DataRowState.Unchanged)))
     End Sub
+
+    ' cFrmPatro computes its formula fields through Patrón.Evaluar. A "-" right after another
+    ' operator negates the operand that follows, also inside brackets; a stray ")" gives the
+    ' error mark "!" instead of throwing.
+    <Test>
+    Public Sub FormulaNegatesAnOperandAfterAnOperator()
+        Dim m6 As New Patrón(Nothing)
+        Assert.That(m6.Evaluar("2*-3"), [Is].EqualTo("-6"))
+        Assert.That(m6.Evaluar("2*(-3)"), [Is].EqualTo("-6"))
+        Assert.That(m6.Evaluar("10-2"), [Is].EqualTo("8"))
+        Assert.That(m6.Evaluar("2)-3"), [Is].EqualTo("!"))
+    End Sub
+
+    ' A field's default "FN ULTIMO_DIA_AÑO" is the 31st of December whatever the culture.
+    <Test>
+    Public Sub LastDayOfTheYearDoesNotDependOnTheCulture()
+        Dim ci = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+        Try
+            Dim sDía As String = New Mantenimiento(Nothing).ValorDefecto("FN ULTIMO_DIA_AÑO")
+            Assert.That(CDate(sDía), [Is].EqualTo(New Date(Year(Now), 12, 31)))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = ci
+        End Try
+    End Sub
+
+    ' An edit grid's column reads its decimals from the mask: the digit after the type letter,
+    ' before any currency symbol.
+    <Test>
+    Public Sub MaskGivesItsDecimals()
+        For Each sMáscara As String In {"N2", "M2€"}
+            Dim oc As New Dralefen.Datos.Datos.Control With {.Parametros = "Standard·" & sMáscara & "·0·0···"}
+            Assert.That(New m6DataColumn(oc).DecimalesMáscara, [Is].EqualTo(2), sMáscara)
+        Next
+    End Sub
 End Class
