@@ -321,7 +321,7 @@ Friend Class cFrmDashboard
             Valor = .ToString.Remove(0, i + 1)
           End If
           Dim Executat As Boolean = False
-          If s1.StartsWith("m6") Then
+          If s1.StartsWith("m6") Or s1 = "_m6Box" Then
             Dim tbButtonName As String = ""
             If s1.StartsWith("m6ToolBar(") Then
               ' Turns "m6ToolBar(Btn(1))" into the button name "Btn(1)": the final "))" is kept as
@@ -339,12 +339,12 @@ Friend Class cFrmDashboard
             Select Case s1
               Case "m6ToolBar"
                 Select Case Propietat
-                  ' Enabled and Visible both call ButtonVisible on both toolbars. Buttons with no
-                  ' matching action are left alone, but the command still counts as handled.
+                  ' Buttons with no matching action are left alone, but the command still counts
+                  ' as handled.
                   Case "Enabled"
                     If HiHaAcció(tbButtonName) Then
-                      Mdi.tbh.ButtonVisible(tbButtonName, CType(Valor, Boolean), Nothing)
-                      Mdi.tbv.ButtonVisible(tbButtonName, CType(Valor, Boolean), Nothing)
+                      Mdi.tbh.ButtonEnabled(tbButtonName, CType(Valor, Boolean))
+                      Mdi.tbv.ButtonEnabled(tbButtonName, CType(Valor, Boolean))
                     End If
                     Executat = True
                   Case "Visible"
@@ -704,7 +704,7 @@ Friend Class cFrmDashboard
               .LinkDB = ctl.LinkDB
               .M6Enabled = ctl.Enabled
               ' A non-empty parameter 6 sets the parent chart's SeriePath.
-              If Not String.IsNullOrEmpty(CType(mSR.Params(6), String)) Then mCH.SeriePath = mSR(m6DSerie.eParámetros.SeriePath)
+              If Not String.IsNullOrEmpty(mSR(m6DSerie.eParámetros.SeriePath)) Then mCH.SeriePath = mSR(m6DSerie.eParámetros.SeriePath)
               Select Case mSR(m6DSerie.eParámetros.Tipo)
                 ' Type 10 series build into the chart's tree map; all other types are added as
                 ' chart series.
@@ -815,12 +815,12 @@ Friend Class cFrmDashboard
             ' ascending date order.
             If dt.Rows.Count > 0 Then
               rTN.Mostrar()
-              If Not IsDBNull(dt.Rows(0)(cTC(m6DChart.eParámetros.XPath))) Then
+              If Not IsDBNull(dt.Rows(0)(cTC(m6DChart.eParámetros.XPath).Replace("[", "").Replace("]", ""))) Then
                 ' The XPath column name may be written in brackets; they are removed for the row
                 ' lookup.
                 rTN.Inicio = CType(dt.Rows(0)(cTC(m6DChart.eParámetros.XPath).Replace("[", "").Replace("]", "")), Date)
               End If
-              If Not IsDBNull(dt.Rows(dt.Rows.Count - 1)(cTC(m6DChart.eParámetros.XPath))) Then rTN.Fin = CType(dt.Rows(dt.Rows.Count - 1)(cTC(m6DChart.eParámetros.XPath).Replace("[", "").Replace("]", "")), Date)
+              If Not IsDBNull(dt.Rows(dt.Rows.Count - 1)(cTC(m6DChart.eParámetros.XPath).Replace("[", "").Replace("]", ""))) Then rTN.Fin = CType(dt.Rows(dt.Rows.Count - 1)(cTC(m6DChart.eParámetros.XPath).Replace("[", "").Replace("]", "")), Date)
             End If
           End If
         End If

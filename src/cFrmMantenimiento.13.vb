@@ -832,7 +832,7 @@ Partial Friend Class cFrmMantenimiento
         _InPanels = True
         _frm.bdrPanels.Height = 0
         _frm.panLabels.Children.Clear()
-        For Each g As Grid In _frm.pan.Children
+        For Each g As Grid In _frm.pan.Children.OfType(Of Grid)()
             For Each oPanel As Panel In g.Children.OfType(Of Panel)()
                 Dim iRow As Integer = Grid.GetRow(oPanel)
                 If oPanel.Visible And (oPanel.IsActivo Or Not oPanel.IsVertical) Then
@@ -877,7 +877,7 @@ Partial Friend Class cFrmMantenimiento
                     mPan.panG.RowDefinitions(2).Height = New GridLength(n * TF, GridUnitType.Pixel)
                     _frm.pan.UpdateLayout()
                 End While
-                While _frm.scroll.ComputedVerticalScrollBarVisibility = Visibility.Visible And n >= mPan.Rows0
+                While _frm.scroll.ComputedVerticalScrollBarVisibility = Visibility.Visible And n > mPan.Rows0
                     n -= 1
                     mPan.panG.RowDefinitions(2).Height = New GridLength(n * TF, GridUnitType.Pixel)
                     _frm.pan.UpdateLayout()

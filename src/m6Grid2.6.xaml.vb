@@ -277,18 +277,17 @@ Partial Public Class m6Grid2
 
     Public Sub XML_Write(sFile As String)
         ' Nothing is written unless a row is selected and the table has rows.
-        If IsNothing(dtg.SelectedItem) Or _Table.Rows.Count = 0 Then Return
+        If IsNothing(dtg.SelectedItem) OrElse _Table.Rows.Count = 0 Then Return
         Fichero(sFile, "XML")
         If Not String.IsNullOrEmpty(_FileTxt) Then
             Using ds As New DataSet
-                ds.Tables.Add(_Table)
+                ' A DataTable can belong to only one DataSet, and _Table may still belong to the one
+                ' it was read or loaded with (XML_Read, DS), so a copy is written.
+                ds.Tables.Add(_Table.Copy())
                 ds.WriteXml(_FileTxt)
-                ' A DataTable can belong to only one DataSet, so it is detached again before the
-                ' DataSet is disposed.
-                ds.Tables.Remove(_Table)
             End Using
             Dim cXml As String = File.ReadAllText(_FileTxt)
-            cXml = cXml.Replace("standalone='yes'", "encoding='UTF-8'")
+            cXml = cXml.Replace("standalone=""yes""", "encoding=""UTF-8""")
             If Not String.IsNullOrEmpty(_DocumentXML) Then
                 ' NewDataSet is the DataSet's default root name. It is renamed, and the
                 ' _DocumentXML attributes are placed in the opening tag.

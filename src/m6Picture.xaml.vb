@@ -102,13 +102,12 @@ Public Class m6Picture
                 pic.ToolTip = ""
                 panPic.Background = New SolidColorBrush(ColorFromARGB(&H80000000))
             Else
-                ' Uri needs an absolute path or URI. A relative path throws here, before anything
-                ' changes.
-                Dim uriSource As New Uri(value)
+                ' A file name, relative or absolute, is turned into a full path before building the URI.
+                Dim uriSource As New Uri(If(value.ToLower.StartsWith("http"), value, IO.Path.GetFullPath(value)))
                 Dim btmp As New BitmapImage
-                ' http addresses skip the existence check. A missing local file clears the picture
+                ' http and https addresses skip the existence check. A missing local file clears the picture
                 ' but still raises Changed and marks the data modified.
-                If Not value.ToLower.StartsWith("http:") Then
+                If Not value.ToLower.StartsWith("http:") AndAlso Not value.ToLower.StartsWith("https:") Then
                     If Not IO.File.Exists(value) Then
                         pic.Source = Nothing
                         pic.ToolTip = ""
@@ -266,9 +265,8 @@ Public Class m6Picture
                         Dim _Fi As New FileInfo(dlg.FileName)
                         ' The Size field must be numeric, or this implicit conversion throws.
                         Dim _len As Integer = AParams(eParámetros.Size)
-                        ' CInt rounds half to even. A 2560-byte file gives 2.5, which rounds to 2
-                        ' and passes a limit of 2. A 3584-byte file gives 3.5, which rounds to 4.
-                        If CInt(_Fi.Length / 1024) > _len Then
+                        ' The file length in bytes is compared with the limit in kB times 1024.
+                        If _Fi.Length > CLng(_len) * 1024 Then
                             _Ok = False
                             MsgBox("Size > " & _len.ToString & " kB", vbExclamation, dlg.FileName)
                         End If
