@@ -4,7 +4,7 @@ Imports DevExpress.Data
 Imports DevExpress.Xpf.Grid
 
 ''' <summary>
-''' The handlers that m6Grid2.2.xaml names: hover and focus frame, keys, the header's sort and
+''' The handlers that m6Grid2.xaml names: hover and focus frame, keys, the header's sort and
 ''' filter marks, the up/down button's right click and the copy of a cell.
 ''' </summary>
 Partial Public Class m6Grid2
