@@ -101,7 +101,6 @@ Module Rutinas
     Friend LOG As LGIN.LoginClient = New LGIN.LoginClient("BasicHttpBinding_ILogin")
 
     '************************* COLORES
-    Friend ClassColor As New SurroundingClass
     Friend ColorB1 As New Color
     Friend ColorB2 As New Color
     Friend ColorB3 As New Color
@@ -258,7 +257,7 @@ Module Rutinas
     End Function
 
     Private Function ColorFromString(ByVal sColor As String) As Windows.Media.Color
-        Return SurroundingClass.FromName(sColor)
+        Return CType(System.Windows.Media.ColorConverter.ConvertFromString(sColor), Windows.Media.Color)
     End Function
 
     Friend Function DbToStrng(ByVal o As Object) As String
