@@ -1771,9 +1771,8 @@ Partial Friend Class cFrmData
                         .Name = sDesc
                         .Params = sCtrlTipus
                         .LinkDB = oc.LinkDB
-                        ' 1 is Visibility.Hidden. The message control keeps its place in the
-                        ' layout but is never shown.
-                        .Visibility = 1
+                        ' The message control keeps its place in the layout but is never shown.
+                        .Visibility = Visibility.Hidden
                         .IsEnabled = oc.Enabled
                         .Tag = oc.Columna.ToString & "·" & CInt(oc.NewLine).ToString
                         nTamanyCol += 1

@@ -258,8 +258,7 @@ Partial Friend Class cFrmMantenimiento
 
             If Not IsNothing(Multiform) Then
                 _frm.Multiform = Multiform
-                ' 0 is Visibility.Visible.
-                _frm.panTitle.Visibility = 0 'Mostrem el label amb el nom del form.
+                _frm.panTitle.Visibility = Visibility.Visible 'Mostrem el label amb el nom del form.
                 _frm.lbl.Content = Connexió.DatosForm.Form.Titulo  '5.0.741
 
             End If

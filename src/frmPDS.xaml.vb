@@ -121,7 +121,7 @@ Public Class frmPDS
                 ' DataColumnCollection returns Nothing for an unknown name, so controls bound to a
                 ' column missing from the table are skipped. Visibility 0 is Visible, so hidden
                 ' controls are left out too.
-                If Not IsNothing(_Tabla.Columns.Item(sColumn)) AndAlso cnx.Visibility = 0 Then
+                If Not IsNothing(_Tabla.Columns.Item(sColumn)) AndAlso cnx.Visibility = Visibility.Visible Then
                     Dim Descripc As String = Column_Título(cnx, sColumn)
                     Dim IsCodePrimary As Boolean = Column_IsCódigo(cnx)
 
@@ -132,7 +132,7 @@ Public Class frmPDS
                 End If
             Else
                 Dim sColumn As String = Column_LinkDB(cnx)
-                If Not IsNothing(_Tabla.Columns.Item(sColumn)) AndAlso cnx.Visibility = 0 Then
+                If Not IsNothing(_Tabla.Columns.Item(sColumn)) AndAlso cnx.Visibility = Visibility.Visible Then
                     Dim Descripc As String = Column_Título(cnx, sColumn)
                     Dim IsCodePrimary As Boolean = Column_IsCódigo(cnx)
 

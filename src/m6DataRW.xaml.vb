@@ -496,7 +496,7 @@ Public Class m6DataRW
         If IsNothing(_Primer) Then
             panData.Focus()
         Else
-            CType(_Primer, UserControl).Focus()
+            _Primer.Focus()
         End If
 
         ' The loop ends when Abajo no longer changes Row, that is, on the last row, or on the
@@ -519,7 +519,7 @@ Public Class m6DataRW
                                 If (.Descripción.EndsWith("*") Or .Código) AndAlso String.IsNullOrEmpty(.Texto) Then
                                     sMessage = .Descripción.Replace("*"c, " "c) & sMissatge
                                     Me.m6Grid.Visualizar()
-                                    CType(uc, UserControl).Focus()
+                                    uc.Focus()
                                     ' This Exit For leaves the loop over controls, because With is
                                     ' not a loop.
                                     Exit For
@@ -534,7 +534,7 @@ Public Class m6DataRW
                                             If Not String.IsNullOrEmpty(sRetorno) Then
                                                 sMessage = sRetorno
                                                 Me.m6Grid.Visualizar()
-                                                CType(uc, UserControl).Focus()
+                                                uc.Focus()
                                                 ' This Exit For only leaves the actions loop. The
                                                 ' check after End With then stops the loop over
                                                 ' controls.
@@ -554,7 +554,7 @@ Public Class m6DataRW
                                         If Not String.IsNullOrEmpty(sRetorno) Then
                                             sMessage = sRetorno
                                             Me.m6Grid.Visualizar()
-                                            CType(uc, UserControl).Focus()
+                                            uc.Focus()
                                             Exit For
                                         End If
                                     End If
@@ -1081,18 +1081,18 @@ Public Class m6DataRW
                         End Select
 
                         If IsNothing(_Primer) AndAlso
-                        CType(uc, UserControl).Visibility = Windows.Visibility.Visible And
+                        uc.Visibility = Windows.Visibility.Visible And
                         .M6Enabled And
                         .Editable And
-                        CType(uc, UserControl).IsTabStop Then
-                            _Primer = CType(uc, UserControl)
+                        uc.IsTabStop Then
+                            _Primer = uc
                         End If
 
                         If IsNothing(_CnPrimerInsert) AndAlso
-                        CType(uc, UserControl).Visibility = Windows.Visibility.Visible And
+                        uc.Visibility = Windows.Visibility.Visible And
                         .M6Enabled And
-                        CType(uc, UserControl).IsTabStop Then
-                            _CnPrimerInsert = CType(uc, UserControl)
+                        uc.IsTabStop Then
+                            _CnPrimerInsert = uc
                         End If
                     End With
                 ElseIf TypeOf uc Is m6Picture Then
@@ -1294,19 +1294,19 @@ Public Class m6DataRW
                         End Select
 
                         If IsNothing(_Primer) AndAlso
-                        CType(uc, UserControl).Visibility = Windows.Visibility.Visible And
+                        uc.Visibility = Windows.Visibility.Visible And
                         .M6Enabled And
                         .Editable And
-                        CType(uc, UserControl).IsTabStop Then
-                            _Primer = CType(uc, UserControl)
+                        uc.IsTabStop Then
+                            _Primer = uc
                         End If
 
                         If IsNothing(_CnPrimerInsert) AndAlso
-                        CType(uc, UserControl).Visibility = Windows.Visibility.Visible And
+                        uc.Visibility = Windows.Visibility.Visible And
                         .M6Enabled And
                         .Editable And
-                        CType(uc, UserControl).IsTabStop Then
-                            _CnPrimerInsert = CType(uc, UserControl)
+                        uc.IsTabStop Then
+                            _CnPrimerInsert = uc
                         End If
                     End With
                 ElseIf TypeOf uc Is m6Link Then

@@ -165,7 +165,7 @@ Public Class m6Gauge
 #Region " ToolTip "
     Property ToolTipC() As String
         Get
-            If btnTT.Visibility = 0 Then
+            If btnTT.Visibility = Visibility.Visible Then
                 Return btnTT.ToolTip.ToString
             Else
                 Return ""
@@ -176,7 +176,7 @@ Public Class m6Gauge
             ' because this setter never hides it.
             If Not String.IsNullOrEmpty(value) Then
                 btnTT.ToolTip = value
-                btnTT.Visibility = 0
+                btnTT.Visibility = Visibility.Visible
             End If
         End Set
     End Property
@@ -220,9 +220,9 @@ Public Class m6Gauge
                 For Each ctl In Me.grVermell.Children
                     If TypeOf (ctl) Is Border And Grid.GetRow(ctl) = 0 Then
                         If n = 0 Then
-                            ctl.Visibility = 0
+                            ctl.Visibility = Visibility.Visible
                         Else
-                            If Grid.GetColumn(ctl) = n - 1 Then ctl.Visibility = 0 : Return 'AL SALIR
+                            If Grid.GetColumn(ctl) = n - 1 Then ctl.Visibility = Visibility.Visible : Return 'AL SALIR
                         End If
                     End If
                 Next
@@ -230,9 +230,9 @@ Public Class m6Gauge
                 For Each ctl In Me.grAmbar.Children
                     If TypeOf (ctl) Is Border And Grid.GetRow(ctl) = 0 Then
                         If n = 0 Then
-                            ctl.Visibility = 0
+                            ctl.Visibility = Visibility.Visible
                         Else
-                            If Grid.GetColumn(ctl) = n - 1 Then ctl.Visibility = 0 : Return 'AL SALIR
+                            If Grid.GetColumn(ctl) = n - 1 Then ctl.Visibility = Visibility.Visible : Return 'AL SALIR
                         End If
                     End If
                 Next
@@ -240,9 +240,9 @@ Public Class m6Gauge
                 For Each ctl In Me.grVerd.Children
                     If TypeOf (ctl) Is Border And Grid.GetRow(ctl) = 0 Then
                         If n = 0 Then
-                            ctl.Visibility = 0
+                            ctl.Visibility = Visibility.Visible
                         Else
-                            If Grid.GetColumn(ctl) = n - 1 Then ctl.Visibility = 0 : Return 'AL SALIR
+                            If Grid.GetColumn(ctl) = n - 1 Then ctl.Visibility = Visibility.Visible : Return 'AL SALIR
                         End If
                     End If
                 Next
@@ -294,17 +294,17 @@ Public Class m6Gauge
         Dim ctl As UIElement
         For Each ctl In Me.grVermell.Children
             If Grid.GetRow(ctl) = 0 AndAlso TypeOf (ctl) Is Border Then
-                ctl.Visibility = 1
+                ctl.Visibility = Visibility.Hidden
             End If
         Next
         For Each ctl In Me.grVerd.Children
             If Grid.GetRow(ctl) = 0 AndAlso TypeOf (ctl) Is Border Then
-                ctl.Visibility = 1
+                ctl.Visibility = Visibility.Hidden
             End If
         Next
         For Each ctl In Me.grAmbar.Children
             If Grid.GetRow(ctl) = 0 AndAlso TypeOf (ctl) Is Border Then
-                ctl.Visibility = 1
+                ctl.Visibility = Visibility.Hidden
             End If
         Next
     End Sub

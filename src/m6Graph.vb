@@ -129,7 +129,7 @@ Public Class m6Graph
   Public Property ToolTipC As String
     Get
       ' Visibility 0 is Visible. The getter returns the tooltip only while the info icon is shown.
-      If btnTT.Visibility = 0 Then
+      If btnTT.Visibility = Visibility.Visible Then
         Return btnTT.ToolTip.ToString
       Else
         Return ""
@@ -140,7 +140,7 @@ Public Class m6Graph
       ' icon.
       If Not String.IsNullOrEmpty(value) Then
         btnTT.ToolTip = value
-        btnTT.Visibility = 0
+        btnTT.Visibility = Visibility.Visible
       End If
     End Set
   End Property
@@ -250,9 +250,9 @@ Public Class m6Graph
   Public Sub HabilitarClick()
     If AccionesClick.Count > 0 Then
       ' 0 shows the magnifier and 2 collapses it. The XAML starts it Hidden until this runs.
-      btnLupa.Visibility = 0
+      btnLupa.Visibility = Visibility.Visible
     Else
-      btnLupa.Visibility = 2
+      btnLupa.Visibility = Visibility.Collapsed
     End If
   End Sub
   Private Sub Leer()
