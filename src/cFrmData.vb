@@ -453,7 +453,7 @@ Partial Friend Class cFrmData
             If sW <> "OK" And sW <> "CANCEL" Then
                 ' Pictures store either a color or an image, depending on the Color parameter.
                 ' Only the color case can trigger Código_Changed.
-                If Not .DataRW.Mostrant Then .DataRW.EstatData = 1
+                If Not .DataRW.Mostrant Then .DataRW.EstatData = eEstatData.Llegir
             End If
             If Not String.IsNullOrEmpty(.LinkDB) Then
                 If .AParams(m6Picture.eParámetros.Color) = "S" Then

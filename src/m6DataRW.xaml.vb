@@ -54,7 +54,7 @@ Public Class m6DataRW
         ' The first part is the control name and the remaining parts are empty, so every AParams
         ' lookup returns "" until Params is replaced.
         Params = "m6DataRW····················"
-        EstatData = 1
+        EstatData = eEstatData.Llegir
         m6Grid.DataRW = Me
     End Sub
     Private Sub Me_GotFocus(sender As Object, e As RoutedEventArgs) Handles Me.GotFocus
@@ -296,7 +296,7 @@ Public Class m6DataRW
         ' An empty code always passes this test. Moving between rows whose code is empty (e.g. new
         ' rows) still raises Activated and CódigoChanged, which a plain inequality would miss.
         If sCódigo <> _CódigoDtr Or (String.IsNullOrEmpty(sCódigo) And String.IsNullOrEmpty(_CódigoDtr)) Then
-            If _EstatData = eEstatData.NoDefinit Then EstatData = 1
+            If _EstatData = eEstatData.NoDefinit Then EstatData = eEstatData.Llegir
             RaiseEvent m6DataRW_Activated(Me)
 
             _CódigoDtr = sCódigo
@@ -326,7 +326,7 @@ Public Class m6DataRW
         If Not _Posicionant Then Call MostrarData()
 
         If sCódigo <> _CódigoDtr Or (String.IsNullOrEmpty(sCódigo) And String.IsNullOrEmpty(_CódigoDtr)) Then
-            If _EstatData = eEstatData.NoDefinit Then EstatData = 1
+            If _EstatData = eEstatData.NoDefinit Then EstatData = eEstatData.Llegir
             RaiseEvent m6DataRW_Activated(Me)
 
             _CódigoDtr = sCódigo
@@ -354,7 +354,7 @@ Public Class m6DataRW
         'Control danys pels UserControl interns
         lPrimer = True
 
-        If _EstatData = eEstatData.NoDefinit Then EstatData = 1
+        If _EstatData = eEstatData.NoDefinit Then EstatData = eEstatData.Llegir
         ' Activated is raised only when focus arrives from outside any element, not when it moves
         ' between fields.
         If IsNothing(e.OldFocus) And Not IsNothing(e.NewFocus) Then RaiseEvent m6DataRW_Activated(Me)
@@ -625,7 +625,7 @@ Public Class m6DataRW
 
                     If Not IsDBNull(dr("m6DataRWEstado")) Then nEstat = CInt(dr("m6DataRWEstado"))
 
-                    If nEstat <> 8 And Not IsDBNull(dr(sCamp)) Then
+                    If nEstat <> eEstatData.Borrar And Not IsDBNull(dr(sCamp)) Then
                         Select Case sFunció
                             Case "Sum", "Avg"
                                 If IsNumeric(CStr(dr(sCamp))) Then
@@ -1008,7 +1008,7 @@ Public Class m6DataRW
             btnNew.Focusable = False
             Me.panData.IsEnabled = _M6Enabled
             EstatData = m6Grid.EstatDataRW
-            If _EstatData = eEstatData.NoDefinit Then EstatData = 1
+            If _EstatData = eEstatData.NoDefinit Then EstatData = eEstatData.Llegir
 
             For ic As Integer = 0 To _m6cns.Count - 1
                 Dim uc As UserControl = _m6cns.Item(ic)

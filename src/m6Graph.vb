@@ -149,7 +149,7 @@ Public Class m6Graph
 
     ' The default fills _AParams with many empty fields after "m6Graph", so aParams lookups return
     ' "" instead of failing. A later Params value needs at least two "·" fields, because Leer
-    ' reads _AParams(1).
+    ' reads _AParams(eParámetros.Tipo).
     Params = "m6Graph····················"
   End Sub
   Friend Sub btnLupa_Click(sender As Object, e As EventArgs) Handles btnLupa.Click
@@ -287,7 +287,7 @@ Public Class m6Graph
     ' The second Params field selects the chart: H bars, V columns, P line, T pie. Any other value
     ' draws nothing.
     If Not String.IsNullOrEmpty(_Params) Then
-      _TipusA = _AParams(1)
+      _TipusA = _AParams(eParámetros.Tipo)
     Else
       _TipusA = ""
     End If

@@ -33,7 +33,7 @@ Partial Public Class m6Grid2
     Private Sub MostrarGroups()
         Dim bGroup As Boolean = False
         dtg.GroupSummary.Clear()
-        For Each cGroup As String In _AParams(7).Split(CChar(":"))
+        For Each cGroup As String In _AParams(eParámetros.Groups).Split(CChar(":"))
             If Not String.IsNullOrEmpty(cGroup) Then
                 bGroup = True
                 dtg.GroupBy("RowData.Row." & cGroup)

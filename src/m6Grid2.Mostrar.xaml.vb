@@ -53,10 +53,11 @@ Partial Public Class m6Grid2
             End If
         End With
 
-        ' _AParams(7) and _AParams(8) switch grouping and totals on when not empty. The array
-        ' needs at least nine entries, and _AParams(6) is also read below.
-        chkGroups.IsChecked = Not String.IsNullOrEmpty(_AParams(7))
-        chkSumC.IsChecked = Not String.IsNullOrEmpty(_AParams(8))
+        ' _AParams(eParámetros.Groups) and _AParams(eParámetros.Totals) switch grouping and totals
+        ' on when not empty. The array needs at least nine entries, and _AParams(eParámetros.UpdAll)
+        ' is also read below.
+        chkGroups.IsChecked = Not String.IsNullOrEmpty(_AParams(eParámetros.Groups))
+        chkSumC.IsChecked = Not String.IsNullOrEmpty(_AParams(eParámetros.Totals))
 
         If IsNothing(_Table) = False Then
             If _MultiSelección = True Then
@@ -70,9 +71,9 @@ Partial Public Class m6Grid2
                     .Binding = bindCheck
                     .AllowEditing = DefaultBoolean.True
                     .UnboundType = DevExpress.Data.UnboundColumnType.Boolean
-                    ' Empty _AParams(6) uses the "NoAll" header template, otherwise "All"; both
+                    ' Empty _AParams(eParámetros.UpdAll) uses the "NoAll" header template, otherwise "All"; both
                     ' keys must exist in Resources.
-                    If String.IsNullOrEmpty(_AParams(6)) Then
+                    If String.IsNullOrEmpty(_AParams(eParámetros.UpdAll)) Then
                         .HeaderTemplate = Resources.Item("NoAll")
                     Else
                         .HeaderTemplate = Resources.Item("All")

@@ -5,7 +5,7 @@ Partial Public Class m6Grid2
 
     Private Sub MostrarCheck()
       ' When the seventh parameter is empty, the header template is left unchanged.
-      If String.IsNullOrEmpty(_AParams(6)) Then Exit Sub
+      If String.IsNullOrEmpty(_AParams(eParámetros.UpdAll)) Then Exit Sub
         If IsNothing(_Table) Then dtg.Columns(0).HeaderTemplate = Resources("NoAll") : Exit Sub
         Dim SinTodos As Boolean = True
         If _Table.Rows.Count = 0 Then dtg.Columns(0).HeaderTemplate = Resources("NoAll") : Exit Sub

@@ -83,8 +83,8 @@ Partial Public Class m6Grid2
             view.AllowMasterDetail = True
             ' The toggles are reset above and set here from parameters 7 and 8, so _AParams needs
             ' at least nine entries.
-            Me.chkGroups.IsChecked = Not String.IsNullOrEmpty(_AParams(7))
-            Me.chkSumC.IsChecked = Not String.IsNullOrEmpty(_AParams(8))
+            Me.chkGroups.IsChecked = Not String.IsNullOrEmpty(_AParams(eParámetros.Groups))
+            Me.chkSumC.IsChecked = Not String.IsNullOrEmpty(_AParams(eParámetros.Totals))
 
             If IsNothing(_DS) = False Then
 

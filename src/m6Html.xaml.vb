@@ -387,7 +387,7 @@ Public Class m6Html
     Private Sub wb_LoadCompleted(sender As Object, e As Navigation.NavigationEventArgs) Handles wb.LoadCompleted
         ' Editing is turned on only when the Edit field is "S". This reads field 3 directly,
         ' so Params must have at least four fields.
-        If Me._AParams(3) = "S" AndAlso Not IsNothing(wb.Document) Then DirectCast(wb.Document, mshtml.HTMLDocument).designMode = "on"
+        If Me._AParams(eParámetros.Edit) = "S" AndAlso Not IsNothing(wb.Document) Then DirectCast(wb.Document, mshtml.HTMLDocument).designMode = "on"
         SetFocus()
     End Sub
 
@@ -397,7 +397,7 @@ Public Class m6Html
                 ' Enter runs insertParagraph through Comando, so the selection is cleared
                 ' afterwards.
                 Comando("insertParagraph", False)
-                If Me._AParams(3) = "S" Then e.Handled = True
+                If Me._AParams(eParámetros.Edit) = "S" Then e.Handled = True
         End Select
     End Sub
 
@@ -433,7 +433,7 @@ Public Class m6Html
     End Sub
     Private Sub FocusCN()
         ' Focus is given to the document only in edit mode and once a document exists.
-        If Me._AParams(3) = "S" And Not IsNothing(wb.Document) Then
+        If Me._AParams(eParámetros.Edit) = "S" And Not IsNothing(wb.Document) Then
             Dim htDoc As HTMLDocument = wb.Document
             If Not IsNothing(htDoc.activeElement) Then htDoc.activeElement.focus()
         End If
