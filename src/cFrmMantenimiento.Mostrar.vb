@@ -67,27 +67,27 @@ Partial Friend Class cFrmMantenimiento
                 ' Only a record column sets the image. With no matching column the earlier image
                 ' is kept; there is no variable or default fallback here.
                 If TypeOf Ctl Is m6Button Then '1
-                    Dim b1 As m6Button = CType(Ctl, m6Button)
-                    If Not String.IsNullOrEmpty(b1.LinkDB) Then
-                        If oTable.Columns.Contains(b1.LinkDB) Then
-                            If IsDBNull(dRow(b1.LinkDB)) Then
-                                b1.Imagen = Nothing
+                    Dim oButton As m6Button = CType(Ctl, m6Button)
+                    If Not String.IsNullOrEmpty(oButton.LinkDB) Then
+                        If oTable.Columns.Contains(oButton.LinkDB) Then
+                            If IsDBNull(dRow(oButton.LinkDB)) Then
+                                oButton.Imagen = Nothing
                             Else
-                                Dim x1() As Byte = CType(dRow(b1.LinkDB), Byte())
-                                b1.Imagen = New MemoryStream(x1)
+                                Dim aImagen() As Byte = CType(dRow(oButton.LinkDB), Byte())
+                                oButton.Imagen = New MemoryStream(aImagen)
                             End If
                         End If
                     End If
-                    b1 = Nothing
+                    oButton = Nothing
                 ElseIf TypeOf Ctl Is m6Calendar Then '2
-                    Dim b2 As m6Calendar = CType(Ctl, m6Calendar)
-                    If Not String.IsNullOrEmpty(b2.LinkDB) Then
-                        If oTable.Columns.Contains(b2.LinkDB) Then 'existeix
-                            If Not IsDBNull(dRow(b2.LinkDB)) Then
+                    Dim oCalendar As m6Calendar = CType(Ctl, m6Calendar)
+                    If Not String.IsNullOrEmpty(oCalendar.LinkDB) Then
+                        If oTable.Columns.Contains(oCalendar.LinkDB) Then 'existeix
+                            If Not IsDBNull(dRow(oCalendar.LinkDB)) Then
                                 ' A value that is not a date leaves Fecha unchanged rather than
                                 ' clearing it.
-                                If IsDate(dRow(b2.LinkDB)) Then
-                                    b2.Fecha = CDate(dRow(b2.LinkDB))
+                                If IsDate(dRow(oCalendar.LinkDB)) Then
+                                    oCalendar.Fecha = CDate(dRow(oCalendar.LinkDB))
                                 End If
                             End If
                         Else 'no existeix
@@ -95,45 +95,45 @@ Partial Friend Class cFrmMantenimiento
                             ' default is used only when it did not. For example, a variable
                             ' holding "abc" with a Defecto set ends with the default date.
                             Dim bDif As Boolean = False
-                            If b2.VarSet Then
-                                Dim sDat As String = _m6.Conexión.M6Global.VariableGet(b2.LinkDB)
+                            If oCalendar.VarSet Then
+                                Dim sDat As String = _m6.Conexión.M6Global.VariableGet(oCalendar.LinkDB)
                                 If IsDate(sDat) Then
                                     bDif = True
-                                    b2.Fecha = CDate(sDat)
+                                    oCalendar.Fecha = CDate(sDat)
                                 End If
                             End If
-                            If Not String.IsNullOrEmpty(b2.Defecto) And Not bDif Then
-                                Dim data As String = _m6.ValorDefecto(b2.Defecto)
+                            If Not String.IsNullOrEmpty(oCalendar.Defecto) And Not bDif Then
+                                Dim data As String = _m6.ValorDefecto(oCalendar.Defecto)
                                 If IsDate(data) Then
-                                    b2.Fecha = CDate(data)
+                                    oCalendar.Fecha = CDate(data)
                                 End If
                             End If
                         End If
                     End If
-                    b2 = Nothing
+                    oCalendar = Nothing
                 ElseIf TypeOf Ctl Is m6CalendarA Then '10
-                    Dim b10 As m6CalendarA = CType(Ctl, m6CalendarA)
-                    If Not String.IsNullOrEmpty(b10.LinkDB) Then
-                        If oTable.Columns.Contains(b10.LinkDB) Then 'existeix
-                            If Not IsDBNull(dRow(b10.LinkDB)) Then
-                                b10.Año = CStr(dRow(b10.LinkDB))
+                    Dim oCalendarA As m6CalendarA = CType(Ctl, m6CalendarA)
+                    If Not String.IsNullOrEmpty(oCalendarA.LinkDB) Then
+                        If oTable.Columns.Contains(oCalendarA.LinkDB) Then 'existeix
+                            If Not IsDBNull(dRow(oCalendarA.LinkDB)) Then
+                                oCalendarA.Año = CStr(dRow(oCalendarA.LinkDB))
                             End If
                         Else 'no existeix
-                            If b10.VarSet Then
-                                b10.Año = _m6.Conexión.M6Global.VariableGet(b10.LinkDB)
+                            If oCalendarA.VarSet Then
+                                oCalendarA.Año = _m6.Conexión.M6Global.VariableGet(oCalendarA.LinkDB)
                             End If
                             ' The default fills Año only if Año is still empty after the variable
                             ' step. Any non-empty variable text, even one that is not a year,
                             ' blocks the default.
-                            If Not String.IsNullOrEmpty(b10.Defecto) And String.IsNullOrEmpty(b10.Año) Then
-                                b10.Año = _m6.ValorDefecto(b10.Defecto)
+                            If Not String.IsNullOrEmpty(oCalendarA.Defecto) And String.IsNullOrEmpty(oCalendarA.Año) Then
+                                oCalendarA.Año = _m6.ValorDefecto(oCalendarA.Defecto)
                             End If
                         End If
                     End If
-                    b10 = Nothing
+                    oCalendarA = Nothing
                 ElseIf TypeOf Ctl Is m6Check Then '3
-                    Dim b3 As m6Check = CType(Ctl, m6Check)
-                    With b3
+                    Dim oCheck As m6Check = CType(Ctl, m6Check)
+                    With oCheck
                         If Not String.IsNullOrEmpty(.LinkDB) Then
                             If oTable.Columns.Contains(.LinkDB) Then
                                 If IsDBNull(dRow(.LinkDB)) Then
@@ -169,29 +169,29 @@ Partial Friend Class cFrmMantenimiento
                         End If 'LinkDB
                         ' A Descripción starting with "#" ignores _Acció; the field is editable
                         ' only under bEditablePerDef.
-                        If b3.Descripción.StartsWith("#") Then
+                        If oCheck.Descripción.StartsWith("#") Then
                             .Editable = bEditablePerDef
                         Else
                             .Editable = Not String.IsNullOrEmpty(_Acció) Or bEditablePerDef
                         End If
 
-                    End With 'b3
+                    End With 'oCheck
 
                     ' _CnPrimer takes the first control that is visible, M6Enabled and Editable.
                     ' Editable must therefore be decided above, before this test.
-                    If IsNothing(_CnPrimer) AndAlso b3.Visibility = Visibility.Visible And b3.M6Enabled And b3.Editable Then
-                        _CnPrimer = b3
+                    If IsNothing(_CnPrimer) AndAlso oCheck.Visibility = Visibility.Visible And oCheck.M6Enabled And oCheck.Editable Then
+                        _CnPrimer = oCheck
                     End If
                     ' CnTmp is the fallback. It does not require Editable, and with Tipus "B" not
                     ' even M6Enabled.
-                    If IsNothing(CnTmp) AndAlso b3.Visibility = Visibility.Visible And (b3.M6Enabled Or Tipus = "B"c) Then
-                        CnTmp = b3
+                    If IsNothing(CnTmp) AndAlso oCheck.Visibility = Visibility.Visible And (oCheck.M6Enabled Or Tipus = "B"c) Then
+                        CnTmp = oCheck
                     End If
 
-                    b3 = Nothing
+                    oCheck = Nothing
                 ElseIf TypeOf Ctl Is m6CheckList Then '4
-                    Dim b4 As m6CheckList = CType(Ctl, m6CheckList)
-                    With b4
+                    Dim oCheckList As m6CheckList = CType(Ctl, m6CheckList)
+                    With oCheckList
                         If Not String.IsNullOrEmpty(.LinkDB) Then 'Hi ha contingut
                             If oTable.Columns.Contains(.LinkDB) Then 'existeix
                                 ' The record value goes into a connection variable named by
@@ -203,8 +203,8 @@ Partial Friend Class cFrmMantenimiento
                                     VariableSetGlobal(.LinkDB, If(IsDBNull(dRow(.LinkDB)), "", CStr(dRow(.LinkDB))))
                                 End If
                             Else 'no existeix
-                                If Not String.IsNullOrEmpty(b4.Defecto) Then
-                                    b4.Value = _m6.ValorDefecto(b4.Defecto)
+                                If Not String.IsNullOrEmpty(oCheckList.Defecto) Then
+                                    oCheckList.Value = _m6.ValorDefecto(oCheckList.Defecto)
                                 End If
                             End If
                         End If
@@ -213,7 +213,7 @@ Partial Friend Class cFrmMantenimiento
                         If _Acció <> "Editar" Then .ClearSel()
                         ' Elementos is fetched through the same connection after the variable
                         ' above has been set there. Keep that order.
-                        .Elementos = _m6.Conexión.DeSPaTable(b4(m6CheckList.eParámetros.LinkDBSel))
+                        .Elementos = _m6.Conexión.DeSPaTable(oCheckList(m6CheckList.eParámetros.LinkDBSel))
                         ' Every DeSPaTable call in this method is followed by this check. An
                         ' expiry ends Mostrar at once: controls already filled keep their new
                         ' values, later ones are untouched and the scroll area is not made
@@ -223,141 +223,141 @@ Partial Friend Class cFrmMantenimiento
                             Exit Sub
                         End If
 
-                        If b4.Descripción.StartsWith("#") Then
+                        If oCheckList.Descripción.StartsWith("#") Then
                             .Editable = bEditablePerDef
                         Else
                             .Editable = Not String.IsNullOrEmpty(_Acció) Or bEditablePerDef
                         End If
 
-                    End With 'b4
+                    End With 'oCheckList
 
-                    If IsNothing(_CnPrimer) AndAlso b4.Visibility = Visibility.Visible And b4.M6Enabled And b4.Editable Then
-                        _CnPrimer = b4
+                    If IsNothing(_CnPrimer) AndAlso oCheckList.Visibility = Visibility.Visible And oCheckList.M6Enabled And oCheckList.Editable Then
+                        _CnPrimer = oCheckList
                     End If
-                    If IsNothing(CnTmp) AndAlso b4.Visibility = Visibility.Visible And (b4.M6Enabled Or Tipus = "B"c) Then
-                        CnTmp = b4
+                    If IsNothing(CnTmp) AndAlso oCheckList.Visibility = Visibility.Visible And (oCheckList.M6Enabled Or Tipus = "B"c) Then
+                        CnTmp = oCheckList
                     End If
 
-                    b4 = Nothing
+                    oCheckList = Nothing
                 ElseIf TypeOf Ctl Is m6CrossGrid Then '15
-                    Dim b5 As m6CrossGrid = CType(Ctl, m6CrossGrid)
-                    With b5
+                    Dim oCrossGrid As m6CrossGrid = CType(Ctl, m6CrossGrid)
+                    With oCrossGrid
                         ' The token is checked once, after Cols. Rows, Elements and Menú are
                         ' loaded only if it was still valid then.
-                        .Cols = _m6.Conexión.DeSPaTable(b5(m6CrossGrid.eParámetros.TableCols))
+                        .Cols = _m6.Conexión.DeSPaTable(oCrossGrid(m6CrossGrid.eParámetros.TableCols))
                         If _m6.Conexión.M6Global.VariableGet("m6LoginResult") <> "0" Then
                             Acció("LogOutToken")
                             Exit Sub
                         End If
-                        .Rows = _m6.Conexión.DeSPaTable(b5(m6CrossGrid.eParámetros.TableRows))
-                        .Elements = _m6.Conexión.DeSPaTable(b5(m6CrossGrid.eParámetros.TableElements))
-                        .Menú = _m6.Conexión.DeSPaTable(b5(m6CrossGrid.eParámetros.TableMenú))
-                    End With 'b5
-                    b5 = Nothing
+                        .Rows = _m6.Conexión.DeSPaTable(oCrossGrid(m6CrossGrid.eParámetros.TableRows))
+                        .Elements = _m6.Conexión.DeSPaTable(oCrossGrid(m6CrossGrid.eParámetros.TableElements))
+                        .Menú = _m6.Conexión.DeSPaTable(oCrossGrid(m6CrossGrid.eParámetros.TableMenú))
+                    End With 'oCrossGrid
+                    oCrossGrid = Nothing
                 ElseIf TypeOf Ctl Is m6DataRW Then '17
-                    Dim b7 As m6DataRW = CType(Ctl, m6DataRW)
+                    Dim oDataRW As m6DataRW = CType(Ctl, m6DataRW)
                     ' Actions of the linked form are applied in list order. M6LEC loads the table
                     ' and shows the object name as Descripción; M6INS and M6DEL switch on insert
                     ' and delete; M6UPD changes nothing. The flags are only ever set to True here,
                     ' so a form without M6INS keeps whatever ValidInsert held before.
-                    Dim acciones As List(Of Datos.Accion) = _m6.Conexión.LeerFormAcciones(b7.LinkForm)
+                    Dim acciones As List(Of Datos.Accion) = _m6.Conexión.LeerFormAcciones(oDataRW.LinkForm)
 
                     For Each A As Datos.Accion In acciones
                         Select Case A.Accion
                             Case "M6LEC"
                                 Dim obj As String = A.ObjetoDB
-                                b7.Descripción = obj
-                                b7.Table = _m6.Conexión.DeSPaTable(obj)
+                                oDataRW.Descripción = obj
+                                oDataRW.Table = _m6.Conexión.DeSPaTable(obj)
                                 If _m6.Conexión.M6Global.VariableGet("m6LoginResult") <> "0" Then
                                     Acció("LogOutToken")
                                     Exit Sub
                                 End If
                             Case "M6INS"
-                                b7.ValidInsert = True
+                                oDataRW.ValidInsert = True
                             Case "M6DEL"
-                                b7.ValidDelete = True
+                                oDataRW.ValidDelete = True
                             Case "M6UPD"
                         End Select
                     Next
 
                     ' Data grids compete only for CnTmp, never for _CnPrimer, and need only be
                     ' visible.
-                    If IsNothing(CnTmp) AndAlso b7.Visibility = Visibility.Visible Then
-                        CnTmp = b7
+                    If IsNothing(CnTmp) AndAlso oDataRW.Visibility = Visibility.Visible Then
+                        CnTmp = oDataRW
                     End If
 
                 ElseIf TypeOf Ctl Is m6Doc Then '17
-                    Dim b7 As m6Doc = CType(Ctl, m6Doc)
-                    If Not String.IsNullOrEmpty(b7.LinkDB) Then
+                    Dim oDoc As m6Doc = CType(Ctl, m6Doc)
+                    If Not String.IsNullOrEmpty(oDoc.LinkDB) Then
                         ' The document is read from a column named LinkDB plus "$": for LinkDB
                         ' "Nota" the column is "Nota$". Imagen is always cleared; only Documento
                         ' carries the value. A missing column leaves Documento unchanged.
-                        If oTable.Columns.Contains(b7.LinkDB & "$") Then
-                            If IsDBNull(dRow(b7.LinkDB & "$")) Then
-                                b7.Imagen = Nothing
-                                b7.Documento = ""
+                        If oTable.Columns.Contains(oDoc.LinkDB & "$") Then
+                            If IsDBNull(dRow(oDoc.LinkDB & "$")) Then
+                                oDoc.Imagen = Nothing
+                                oDoc.Documento = ""
                             Else
-                                b7.Imagen = Nothing
-                                b7.Documento = CStr(dRow(b7.LinkDB & "$"))
+                                oDoc.Imagen = Nothing
+                                oDoc.Documento = CStr(dRow(oDoc.LinkDB & "$"))
                             End If
                         End If
                     Else
-                        b7.Imagen = Nothing
-                        b7.Documento = ""
+                        oDoc.Imagen = Nothing
+                        oDoc.Documento = ""
                     End If
                     ' Set after Documento so the load itself leaves the flag False.
-                    b7.DataModificado = False
+                    oDoc.DataModificado = False
 
-                    With b7
-                        If b7.Descripción.StartsWith("#") Then
+                    With oDoc
+                        If oDoc.Descripción.StartsWith("#") Then
                             .Editable = bEditablePerDef
                         Else
                             .Editable = Not String.IsNullOrEmpty(_Acció) Or bEditablePerDef
                         End If
-                    End With 'b7
+                    End With 'oDoc
 
-                    b7 = Nothing
+                    oDoc = Nothing
                 ElseIf TypeOf Ctl Is m6Draw Then '18
-                    Dim b8 As m6Draw = CType(Ctl, m6Draw)
-                    If Not String.IsNullOrEmpty(b8.LinkDB) Then
-                        If oTable.Columns.Contains(b8.LinkDB) Then 'existeix
-                            If IsDBNull(dRow(b8.LinkDB)) Then
-                                b8.Imagen = Nothing
+                    Dim oDraw As m6Draw = CType(Ctl, m6Draw)
+                    If Not String.IsNullOrEmpty(oDraw.LinkDB) Then
+                        If oTable.Columns.Contains(oDraw.LinkDB) Then 'existeix
+                            If IsDBNull(dRow(oDraw.LinkDB)) Then
+                                oDraw.Imagen = Nothing
                             Else
                                 ' A value that is not a byte array is dropped without notice, and
                                 ' Imagen is cleared.
                                 Try
-                                    Dim x8() As Byte = CType(dRow(b8.LinkDB), Byte())
-                                    b8.Imagen = New MemoryStream(x8)
+                                    Dim aImagen() As Byte = CType(dRow(oDraw.LinkDB), Byte())
+                                    oDraw.Imagen = New MemoryStream(aImagen)
                                 Catch ex As Exception
-                                    b8.Imagen = Nothing
+                                    oDraw.Imagen = Nothing
                                 End Try
                             End If
                         Else 'no existeix
-                            If b8.VarSet Then
-                                b8.Imagen = _m6.Conexión.M6Global.ImageGet(b8.LinkDB)
+                            If oDraw.VarSet Then
+                                oDraw.Imagen = _m6.Conexión.M6Global.ImageGet(oDraw.LinkDB)
                             End If
                         End If
                     End If
 
-                    With b8
-                        If b8.Descripción.StartsWith("#") Then
+                    With oDraw
+                        If oDraw.Descripción.StartsWith("#") Then
                             .Editable = bEditablePerDef
                         Else
                             .Editable = Not String.IsNullOrEmpty(_Acció) Or bEditablePerDef
                         End If
-                    End With 'b8
+                    End With 'oDraw
 
-                    b8 = Nothing
+                    oDraw = Nothing
                 ElseIf TypeOf Ctl Is m6DropPanel Then '18
-                    Dim b8 As m6DropPanel = CType(Ctl, m6DropPanel)
-                    b8.Table = _m6.Conexión.DeSPaTable(b8(m6DropPanel.eParámetros.LinkDBColumns))
+                    Dim oDropPanel As m6DropPanel = CType(Ctl, m6DropPanel)
+                    oDropPanel.Table = _m6.Conexión.DeSPaTable(oDropPanel(m6DropPanel.eParámetros.LinkDBColumns))
                     If _m6.Conexión.M6Global.VariableGet("m6LoginResult") <> "0" Then
                         Acció("LogOutToken")
                         Exit Sub
                     End If
                     ' Runs only after Table is assigned and the token is still valid.
-                    LlegirColumnsDropPanel(b8)
+                    LlegirColumnsDropPanel(oDropPanel)
                 ElseIf TypeOf Ctl Is m6EditGrid Then '17
                     Dim g1 As m6EditGrid = CType(Ctl, m6EditGrid)
                     ' One lookup table is built per column with a BDD, named by that column's
@@ -391,47 +391,47 @@ Partial Friend Class cFrmMantenimiento
 
                 ElseIf TypeOf Ctl Is m6FreeGrid Then '23
                 ElseIf TypeOf Ctl Is m6Gadget Then '26
-                    Dim b26 As m6Gadget = CType(Ctl, m6Gadget)
-                    b26.Table = _m6.Conexión.DeSPaTable(b26(m6Gadget.eParámetros.BDD))
+                    Dim oGadget As m6Gadget = CType(Ctl, m6Gadget)
+                    oGadget.Table = _m6.Conexión.DeSPaTable(oGadget(m6Gadget.eParámetros.BDD))
                     If _m6.Conexión.M6Global.VariableGet("m6LoginResult") <> "0" Then
                         Acció("LogOutToken")
                         Exit Sub
                     End If
 
                 ElseIf TypeOf Ctl Is m6Gantt Then '27
-                    Dim b27 As m6Gantt = CType(Ctl, m6Gantt)
-                    b27.Table = _m6.Conexión.DeSPaTable(b27(m6Gantt.eParámetros.LinkDBSel))
+                    Dim oGantt As m6Gantt = CType(Ctl, m6Gantt)
+                    oGantt.Table = _m6.Conexión.DeSPaTable(oGantt(m6Gantt.eParámetros.LinkDBSel))
                     If _m6.Conexión.M6Global.VariableGet("m6LoginResult") <> "0" Then
                         Acció("LogOutToken")
                         Exit Sub
                     End If
                 ElseIf TypeOf Ctl Is m6Gauge Then '28
-                    Dim b28 As m6Gauge = CType(Ctl, m6Gauge)
-                    If Not String.IsNullOrEmpty(b28.LinkDB) Then
-                        If oTable.Columns.Contains(b28.LinkDB) Then 'existeix
-                            If IsDBNull(dRow(b28.LinkDB)) Then
+                    Dim oGauge As m6Gauge = CType(Ctl, m6Gauge)
+                    If Not String.IsNullOrEmpty(oGauge.LinkDB) Then
+                        If oTable.Columns.Contains(oGauge.LinkDB) Then 'existeix
+                            If IsDBNull(dRow(oGauge.LinkDB)) Then
                                 ' A null column shows "0"; other values are shown as trimmed text.
                                 ' A missing column leaves Value unchanged.
-                                b28.Value = "0"
+                                oGauge.Value = "0"
                             Else
-                                b28.Value = Trim(CStr(dRow(b28.LinkDB)))
+                                oGauge.Value = Trim(CStr(dRow(oGauge.LinkDB)))
                             End If
                         End If
                     End If
-                    b28 = Nothing
+                    oGauge = Nothing
                 ElseIf TypeOf Ctl Is m6GPS Then '31
                 ElseIf TypeOf Ctl Is m6Graph Then '30
-                    Dim b30 As m6Graph = CType(Ctl, m6Graph)
-                    b30.Table = _m6.Conexión.DeSPaTable(b30(m6Graph.eParámetros.LinkDBLec))
+                    Dim oGraph As m6Graph = CType(Ctl, m6Graph)
+                    oGraph.Table = _m6.Conexión.DeSPaTable(oGraph(m6Graph.eParámetros.LinkDBLec))
                     If _m6.Conexión.M6Global.VariableGet("m6LoginResult") <> "0" Then
                         Acció("LogOutToken")
                         Exit Sub
                     End If
 
                 ElseIf TypeOf Ctl Is m6Html Then '33
-                    Dim b33 As m6Html = CType(Ctl, m6Html)
+                    Dim oHtml As m6Html = CType(Ctl, m6Html)
 
-                    With b33
+                    With oHtml
                         ' Set again below, where the "#" test decides the final value.
                         .Editable = Not String.IsNullOrEmpty(_Acció) Or bEditablePerDef
 
@@ -445,31 +445,31 @@ Partial Friend Class cFrmMantenimiento
                             Else 'no existeix
                                 ' The default applies only if the control is still empty, so text
                                 ' already on it is kept when the column is missing.
-                                If Not String.IsNullOrEmpty(b33.Defecto) AndAlso String.IsNullOrEmpty(.Texto) Then
-                                    .Texto = _m6.ValorDefecto(b33.Defecto)
+                                If Not String.IsNullOrEmpty(oHtml.Defecto) AndAlso String.IsNullOrEmpty(.Texto) Then
+                                    .Texto = _m6.ValorDefecto(oHtml.Defecto)
                                 End If
                             End If 'OK o ko
                         End If 'Hi ha contingut
 
-                        If b33.Descripción.StartsWith("#") Then
+                        If oHtml.Descripción.StartsWith("#") Then
                             .Editable = bEditablePerDef
                         Else
                             .Editable = Not String.IsNullOrEmpty(_Acció) Or bEditablePerDef
                         End If
 
-                    End With 'b33
+                    End With 'oHtml
 
-                    If IsNothing(_CnPrimer) AndAlso b33.Visibility = Visibility.Visible And b33.M6Enabled And b33.Editable Then
-                        _CnPrimer = b33
+                    If IsNothing(_CnPrimer) AndAlso oHtml.Visibility = Visibility.Visible And oHtml.M6Enabled And oHtml.Editable Then
+                        _CnPrimer = oHtml
                     End If
-                    If IsNothing(CnTmp) AndAlso b33.Visibility = Visibility.Visible And (b33.M6Enabled Or Tipus = "B"c) Then
-                        CnTmp = b33
+                    If IsNothing(CnTmp) AndAlso oHtml.Visibility = Visibility.Visible And (oHtml.M6Enabled Or Tipus = "B"c) Then
+                        CnTmp = oHtml
                     End If
 
-                    b33 = Nothing
+                    oHtml = Nothing
                 ElseIf TypeOf Ctl Is m6Grid2 Then '35
-                    Dim b35 As m6Grid2 = CType(Ctl, m6Grid2)
-                    Dim acciones As List(Of Datos.Accion) = _m6.Conexión.LeerFormAcciones(b35.LinkForm)
+                    Dim oGrid2 As m6Grid2 = CType(Ctl, m6Grid2)
+                    Dim acciones As List(Of Datos.Accion) = _m6.Conexión.LeerFormAcciones(oGrid2.LinkForm)
                     ' Find returns Nothing when the form has no M6LEC action. Then no data is
                     ' loaded, no token check runs, and the grid keeps its earlier data.
                     Dim A As Datos.Accion = acciones.Find(Function(x As Datos.Accion) x.Accion = "M6LEC")
@@ -477,10 +477,10 @@ Partial Friend Class cFrmMantenimiento
                         Dim obj As String = A.ObjetoDB
                         ' Master-detail grids get the whole DataSet from DeSPaDataset; others get
                         ' a single table.
-                        If b35.IsMasterDetail Then
-                            b35.DS = _m6.Conexión.DeSPaDataset(obj)
+                        If oGrid2.IsMasterDetail Then
+                            oGrid2.DS = _m6.Conexión.DeSPaDataset(obj)
                         Else
-                            b35.Table = _m6.Conexión.DeSPaTable(obj)
+                            oGrid2.Table = _m6.Conexión.DeSPaTable(obj)
                         End If
 
                         If _m6.Conexión.M6Global.VariableGet("m6LoginResult") <> "0" Then
@@ -489,17 +489,17 @@ Partial Friend Class cFrmMantenimiento
                         End If
                     End If
 
-                    If IsNothing(CnTmp) AndAlso b35.Visibility = Visibility.Visible Then
-                        CnTmp = b35
+                    If IsNothing(CnTmp) AndAlso oGrid2.Visibility = Visibility.Visible Then
+                        CnTmp = oGrid2
                     End If
 
                 ElseIf TypeOf Ctl Is m6Grid2Card Then '40
-                    Dim b40 As m6Grid2Card = CType(Ctl, m6Grid2Card)
-                    Dim acciones As List(Of Datos.Accion) = _m6.Conexión.LeerFormAcciones(b40.LinkForm)
+                    Dim oGrid2Card As m6Grid2Card = CType(Ctl, m6Grid2Card)
+                    Dim acciones As List(Of Datos.Accion) = _m6.Conexión.LeerFormAcciones(oGrid2Card.LinkForm)
                     Dim A As Datos.Accion = acciones.Find(Function(x As Datos.Accion) x.Accion = "M6LEC")
                     If Not IsNothing(A) Then
                         Dim obj As String = A.ObjetoDB
-                        b40.Table = _m6.Conexión.DeSPaTable(obj)
+                        oGrid2Card.Table = _m6.Conexión.DeSPaTable(obj)
 
                         If _m6.Conexión.M6Global.VariableGet("m6LoginResult") <> "0" Then
                             Acció("LogOutToken")
@@ -507,54 +507,54 @@ Partial Friend Class cFrmMantenimiento
                         End If
                     End If
 
-                    If IsNothing(CnTmp) AndAlso b40.Visibility = Visibility.Visible Then
-                        CnTmp = b40
+                    If IsNothing(CnTmp) AndAlso oGrid2Card.Visibility = Visibility.Visible Then
+                        CnTmp = oGrid2Card
                     End If
 
                 ElseIf TypeOf Ctl Is m6TGrid Then '47
-                    Dim b47 As m6TGrid = CType(Ctl, m6TGrid)
-                    Dim acciones As List(Of Datos.Accion) = _m6.Conexión.LeerFormAcciones(b47.LinkForm)
+                    Dim oTGrid As m6TGrid = CType(Ctl, m6TGrid)
+                    Dim acciones As List(Of Datos.Accion) = _m6.Conexión.LeerFormAcciones(oTGrid.LinkForm)
                     Dim A As Datos.Accion = acciones.Find(Function(x As Datos.Accion) x.Accion = "M6LEC")
                     If Not IsNothing(A) Then
                         Dim obj As String = A.ObjetoDB
                         ' Filtro is read before Table is replaced and applied again afterwards
                         ' when it is not empty.
-                        Dim filtro As String = b47.Filtro
-                        b47.Table = _m6.Conexión.DeSPaTable(obj)
+                        Dim filtro As String = oTGrid.Filtro
+                        oTGrid.Table = _m6.Conexión.DeSPaTable(obj)
                         If _m6.Conexión.M6Global.VariableGet("m6LoginResult") <> "0" Then
                             Acció("LogOutToken")
                             Exit Sub
                         End If
 
                         If Not String.IsNullOrEmpty(filtro) Then
-                            b47.Filtrar(filtro)
+                            oTGrid.Filtrar(filtro)
                         End If
 
                     End If
 
-                    If IsNothing(CnTmp) AndAlso b47.Visibility = Visibility.Visible Then
-                        CnTmp = b47
+                    If IsNothing(CnTmp) AndAlso oTGrid.Visibility = Visibility.Visible Then
+                        CnTmp = oTGrid
                     End If
 
                 ElseIf TypeOf Ctl Is m6Link Then '48
-                    Dim b48 As m6Link = CType(Ctl, m6Link)
-                    If Not String.IsNullOrEmpty(b48.LinkDB) AndAlso oTable.Columns.Contains(b48.LinkDB) Then
+                    Dim oLink As m6Link = CType(Ctl, m6Link)
+                    If Not String.IsNullOrEmpty(oLink.LinkDB) AndAlso oTable.Columns.Contains(oLink.LinkDB) Then
                         ' IsNumeric is False for DBNull, so a null column does nothing. CInt
                         ' rounds half to even ("2.5" becomes 2, "3.5" becomes 4). A value outside
                         ' Integer range throws and is ignored, as is any failure inside Estado.
-                        If IsNumeric(dRow(b48.LinkDB)) Then
+                        If IsNumeric(dRow(oLink.LinkDB)) Then
                             Try
-                                Dim estado As Integer = CInt(dRow(b48.LinkDB))
-                                b48.Estado(estado)
+                                Dim estado As Integer = CInt(dRow(oLink.LinkDB))
+                                oLink.Estado(estado)
                             Catch ex As Exception
                             End Try
                         End If
                     End If
 
-                    b48 = Nothing
+                    oLink = Nothing
                 ElseIf TypeOf Ctl Is m6Mapa Then '49
-                    Dim b49 As m6Mapa = CType(Ctl, m6Mapa)
-                    With b49
+                    Dim oMapa As m6Mapa = CType(Ctl, m6Mapa)
+                    With oMapa
                         ' The column value (empty text for null) is stored as a connection
                         ' variable named LinkDB before the map table is read through the same
                         ' connection.
@@ -566,7 +566,7 @@ Partial Friend Class cFrmMantenimiento
                             End If
                         End If
 
-                        .Table = _m6.Conexión.DeSPaTable(b49(m6Mapa.eParámetros.LinkDBLec))
+                        .Table = _m6.Conexión.DeSPaTable(oMapa(m6Mapa.eParámetros.LinkDBLec))
                         If _m6.Conexión.M6Global.VariableGet("m6LoginResult") <> "0" Then
                             Acció("LogOutToken")
                             Exit Sub
@@ -575,72 +575,72 @@ Partial Friend Class cFrmMantenimiento
 
                 ElseIf TypeOf Ctl Is m6MensajeM6 Then '51
                 ElseIf TypeOf Ctl Is m6Picture Then '53
-                    Dim b53 As m6Picture = CType(Ctl, m6Picture)
-                    If Not String.IsNullOrEmpty(b53.LinkDB) Then
-                        If oTable.Columns.Contains(b53.LinkDB) Then 'existeix
-                            If IsDBNull(dRow(b53.LinkDB)) Then
+                    Dim oPicture As m6Picture = CType(Ctl, m6Picture)
+                    If Not String.IsNullOrEmpty(oPicture.LinkDB) Then
+                        If oTable.Columns.Contains(oPicture.LinkDB) Then 'existeix
+                            If IsDBNull(dRow(oPicture.LinkDB)) Then
                                 ' Parameter Color "S" takes precedence over File "S". With neither
                                 ' set, the column is treated as image bytes. A null column resets
                                 ' the matching property: colour 0, no file, or no image.
-                                If b53(m6Picture.eParámetros.Color) = "S" Then
-                                    b53.ColorImagen = 0
-                                ElseIf b53(m6Picture.eParámetros.File) = "S" Then
-                                    b53.FileImagen = Nothing
+                                If oPicture(m6Picture.eParámetros.Color) = "S" Then
+                                    oPicture.ColorImagen = 0
+                                ElseIf oPicture(m6Picture.eParámetros.File) = "S" Then
+                                    oPicture.FileImagen = Nothing
                                 Else
-                                    b53.Imagen = Nothing
+                                    oPicture.Imagen = Nothing
                                 End If
                             Else
-                                If b53(m6Picture.eParámetros.Color) = "S" Then
+                                If oPicture(m6Picture.eParámetros.Color) = "S" Then
                                     ' A non-numeric column value makes CInt throw and ends
                                     ' Mostrar.
-                                    b53.ColorImagen = CInt(dRow(b53.LinkDB))
-                                ElseIf b53(m6Picture.eParámetros.File) = "S" Then
-                                    b53.FileImagen = CStr(dRow(b53.LinkDB))
+                                    oPicture.ColorImagen = CInt(dRow(oPicture.LinkDB))
+                                ElseIf oPicture(m6Picture.eParámetros.File) = "S" Then
+                                    oPicture.FileImagen = CStr(dRow(oPicture.LinkDB))
                                 Else
                                     Try
-                                        Dim x53() As Byte = CType(dRow(b53.LinkDB), Byte())
-                                        b53.Imagen = New MemoryStream(x53)
+                                        Dim aImagen() As Byte = CType(dRow(oPicture.LinkDB), Byte())
+                                        oPicture.Imagen = New MemoryStream(aImagen)
                                     Catch ex As Exception
-                                        b53.Imagen = Nothing
+                                        oPicture.Imagen = Nothing
                                     End Try
                                 End If
                             End If
                         Else 'no existeix
-                            If b53.VarSet Then
-                                If b53(m6Picture.eParámetros.Color) = "S" Then
-                                    If String.IsNullOrEmpty(_m6.Conexión.M6Global.VariableGet(b53.LinkDB)) Then
-                                        b53.ColorImagen = 0
+                            If oPicture.VarSet Then
+                                If oPicture(m6Picture.eParámetros.Color) = "S" Then
+                                    If String.IsNullOrEmpty(_m6.Conexión.M6Global.VariableGet(oPicture.LinkDB)) Then
+                                        oPicture.ColorImagen = 0
                                     Else
-                                        b53.ColorImagen = CInt(_m6.Conexión.M6Global.VariableGet(b53.LinkDB))
+                                        oPicture.ColorImagen = CInt(_m6.Conexión.M6Global.VariableGet(oPicture.LinkDB))
                                     End If
-                                ElseIf b53(m6Picture.eParámetros.File) = "S" Then
-                                    If String.IsNullOrEmpty(_m6.Conexión.M6Global.VariableGet(b53.LinkDB)) Then
-                                        b53.FileImagen = Nothing
+                                ElseIf oPicture(m6Picture.eParámetros.File) = "S" Then
+                                    If String.IsNullOrEmpty(_m6.Conexión.M6Global.VariableGet(oPicture.LinkDB)) Then
+                                        oPicture.FileImagen = Nothing
                                     Else
-                                        b53.FileImagen = CStr(_m6.Conexión.M6Global.VariableGet(b53.LinkDB))
+                                        oPicture.FileImagen = CStr(_m6.Conexión.M6Global.VariableGet(oPicture.LinkDB))
                                     End If
                                 Else
-                                    b53.Imagen = _m6.Conexión.M6Global.ImageGet(b53.LinkDB)
+                                    oPicture.Imagen = _m6.Conexión.M6Global.ImageGet(oPicture.LinkDB)
                                 End If
                             End If
                         End If
                     End If
 
-                    With b53
-                        If b53.Descripción.StartsWith("#") Then
+                    With oPicture
+                        If oPicture.Descripción.StartsWith("#") Then
                             .Editable = bEditablePerDef
                         Else
                             .Editable = Not String.IsNullOrEmpty(_Acció) Or bEditablePerDef
                         End If
-                    End With 'b53
+                    End With 'oPicture
 
-                    b53 = Nothing
+                    oPicture = Nothing
                 ElseIf TypeOf Ctl Is m6Pdf Then '38
-                    Dim b38 As m6Pdf = CType(Ctl, m6Pdf)
-                    b38.Documento = b38(m6Pdf.eParámetros.Documento)
+                    Dim oPdf As m6Pdf = CType(Ctl, m6Pdf)
+                    oPdf.Documento = oPdf(m6Pdf.eParámetros.Documento)
                 ElseIf TypeOf Ctl Is m6PortCom Then '66
-                    Dim b66 As m6PortCom = CType(Ctl, m6PortCom)
-                    With b66
+                    Dim oPortCom As m6PortCom = CType(Ctl, m6PortCom)
+                    With oPortCom
                         If Not String.IsNullOrEmpty(.LinkDB) Then
                             If oTable.Columns.Contains(.LinkDB) Then 'existeix
                                 If IsDBNull(dRow(.LinkDB)) Then
@@ -664,37 +664,37 @@ Partial Friend Class cFrmMantenimiento
                                 End If
                             End If
                         End If
-                    End With 'b66
-                    b66 = Nothing
+                    End With 'oPortCom
+                    oPortCom = Nothing
                 ElseIf TypeOf Ctl Is m6Schedulle Then '67
-                    Dim b67 As m6Schedulle = CType(Ctl, m6Schedulle)
+                    Dim oSchedulle As m6Schedulle = CType(Ctl, m6Schedulle)
                     ' The four schedule tables load in this order, each followed by a token check.
                     ' An expiry stops at the first failing one and leaves the later tables
                     ' unloaded.
-                    b67.TableTipos = _m6.Conexión.DeSPaTable(b67(m6Schedulle.eParámetros.LinkBDTypes))
+                    oSchedulle.TableTipos = _m6.Conexión.DeSPaTable(oSchedulle(m6Schedulle.eParámetros.LinkBDTypes))
                     If _m6.Conexión.M6Global.VariableGet("m6LoginResult") <> "0" Then
                         Acció("LogOutToken")
                         Exit Sub
                     End If
-                    b67.TableEstados = _m6.Conexión.DeSPaTable(b67(m6Schedulle.eParámetros.LinkBDStatus))
+                    oSchedulle.TableEstados = _m6.Conexión.DeSPaTable(oSchedulle(m6Schedulle.eParámetros.LinkBDStatus))
                     If _m6.Conexión.M6Global.VariableGet("m6LoginResult") <> "0" Then
                         Acció("LogOutToken")
                         Exit Sub
                     End If
-                    b67.TableRecursos = _m6.Conexión.DeSPaTable(b67(m6Schedulle.eParámetros.LinkBDResources))
+                    oSchedulle.TableRecursos = _m6.Conexión.DeSPaTable(oSchedulle(m6Schedulle.eParámetros.LinkBDResources))
                     If _m6.Conexión.M6Global.VariableGet("m6LoginResult") <> "0" Then
                         Acció("LogOutToken")
                         Exit Sub
                     End If
-                    b67.Table = _m6.Conexión.DeSPaTable(b67(m6Schedulle.eParámetros.LinkDBSel))
+                    oSchedulle.Table = _m6.Conexión.DeSPaTable(oSchedulle(m6Schedulle.eParámetros.LinkDBSel))
                     If _m6.Conexión.M6Global.VariableGet("m6LoginResult") <> "0" Then
                         Acció("LogOutToken")
                         Exit Sub
                     End If
 
                 ElseIf TypeOf Ctl Is m6Text Then '46
-                    Dim b46 As m6Text = CType(Ctl, m6Text)
-                    With b46
+                    Dim oText As m6Text = CType(Ctl, m6Text)
+                    With oText
                         .Editable = Not String.IsNullOrEmpty(_Acció) Or bEditablePerDef
 
                         If Not String.IsNullOrEmpty(.LinkDB) Then 'Hi ha contingut
@@ -732,7 +732,7 @@ Partial Friend Class cFrmMantenimiento
                             End If 'OK o ko
                         End If 'Hi ha contingut
                         ' Código fields, like "#" fields, ignore _Acció.
-                        If .Código Or b46.Descripción.StartsWith("#") Then
+                        If .Código Or oText.Descripción.StartsWith("#") Then
                             .Editable = bEditablePerDef
                         Else
                             .Editable = Not String.IsNullOrEmpty(_Acció) Or bEditablePerDef
@@ -743,16 +743,16 @@ Partial Friend Class cFrmMantenimiento
                         If Tipus = "I"c Then
                             CType(.tbkD, ButtonEdit).Buttons.Clear()
                         End If
-                    End With 'b46
+                    End With 'oText
 
-                    If IsNothing(_CnPrimer) AndAlso b46.Visibility = Visibility.Visible And b46.M6Enabled And b46.Editable Then
-                        _CnPrimer = b46
+                    If IsNothing(_CnPrimer) AndAlso oText.Visibility = Visibility.Visible And oText.M6Enabled And oText.Editable Then
+                        _CnPrimer = oText
                     End If
-                    If IsNothing(CnTmp) AndAlso b46.Visibility = Visibility.Visible And (b46.M6Enabled Or Tipus = "B"c) Then
-                        CnTmp = b46
+                    If IsNothing(CnTmp) AndAlso oText.Visibility = Visibility.Visible And (oText.M6Enabled Or Tipus = "B"c) Then
+                        CnTmp = oText
                     End If
 
-                    b46 = Nothing
+                    oText = Nothing
                 ElseIf TypeOf Ctl Is m6Timer Then '50
                 End If
             Next Ctl
@@ -766,34 +766,34 @@ Partial Friend Class cFrmMantenimiento
             For Each Ctrl As UserControl In _m6cns
                 If TypeOf Ctrl Is m6Button Then '1
                 ElseIf TypeOf Ctrl Is m6Calendar Then '2
-                    Dim b2 As m6Calendar = CType(Ctrl, m6Calendar)
+                    Dim oCalendar As m6Calendar = CType(Ctrl, m6Calendar)
                     Dim bDif As Boolean = False
-                    If b2.VarSet Then
-                        Dim sDat As String = _m6.Conexión.M6Global.VariableGet(b2.LinkDB)
+                    If oCalendar.VarSet Then
+                        Dim sDat As String = _m6.Conexión.M6Global.VariableGet(oCalendar.LinkDB)
                         If IsDate(sDat) Then
                             bDif = True
-                            b2.Fecha = CDate(sDat)
+                            oCalendar.Fecha = CDate(sDat)
                         End If
                     End If
-                    If Not String.IsNullOrEmpty(b2.Defecto) And Not bDif Then
-                        Dim data As String = _m6.ValorDefecto(b2.Defecto)
+                    If Not String.IsNullOrEmpty(oCalendar.Defecto) And Not bDif Then
+                        Dim data As String = _m6.ValorDefecto(oCalendar.Defecto)
                         If IsDate(data) Then
-                            b2.Fecha = CDate(data)
+                            oCalendar.Fecha = CDate(data)
                         End If
                     End If
-                    b2 = Nothing
+                    oCalendar = Nothing
                 ElseIf TypeOf Ctrl Is m6CalendarA Then '10
-                    Dim b10 As m6CalendarA = CType(Ctrl, m6CalendarA)
-                    If b10.VarSet Then
-                        b10.Año = _m6.Conexión.M6Global.VariableGet(b10.LinkDB)
+                    Dim oCalendarA As m6CalendarA = CType(Ctrl, m6CalendarA)
+                    If oCalendarA.VarSet Then
+                        oCalendarA.Año = _m6.Conexión.M6Global.VariableGet(oCalendarA.LinkDB)
                     End If
-                    If Not String.IsNullOrEmpty(b10.Defecto) And String.IsNullOrEmpty(b10.Año) Then
-                        b10.Año = _m6.ValorDefecto(b10.Defecto)
+                    If Not String.IsNullOrEmpty(oCalendarA.Defecto) And String.IsNullOrEmpty(oCalendarA.Año) Then
+                        oCalendarA.Año = _m6.ValorDefecto(oCalendarA.Defecto)
                     End If
-                    b10 = Nothing
+                    oCalendarA = Nothing
                 ElseIf TypeOf Ctrl Is m6Check Then '3
-                    Dim b3 As m6Check = CType(Ctrl, m6Check)
-                    With b3
+                    Dim oCheck As m6Check = CType(Ctrl, m6Check)
+                    With oCheck
                         ' In this branch Editable does not look at the "#" prefix.
                         .Editable = Not String.IsNullOrEmpty(_Acció) Or bEditablePerDef
                         If Not String.IsNullOrEmpty(.LinkDB) Then
@@ -821,92 +821,92 @@ Partial Friend Class cFrmMantenimiento
                                 End Select
                             End If
                         End If
-                    End With 'b3
+                    End With 'oCheck
 
-                    If IsNothing(_CnPrimer) AndAlso b3.Visibility = Visibility.Visible And b3.M6Enabled And b3.Editable Then
-                        _CnPrimer = b3
+                    If IsNothing(_CnPrimer) AndAlso oCheck.Visibility = Visibility.Visible And oCheck.M6Enabled And oCheck.Editable Then
+                        _CnPrimer = oCheck
                     End If
-                    If IsNothing(CnTmp) AndAlso b3.Visibility = Visibility.Visible And (b3.M6Enabled Or Tipus = "B"c) Then
-                        CnTmp = b3
+                    If IsNothing(CnTmp) AndAlso oCheck.Visibility = Visibility.Visible And (oCheck.M6Enabled Or Tipus = "B"c) Then
+                        CnTmp = oCheck
                     End If
 
-                    b3 = Nothing
+                    oCheck = Nothing
                 ElseIf TypeOf Ctrl Is m6CheckList Then '4
-                    Dim b4 As m6CheckList = CType(Ctrl, m6CheckList)
+                    Dim oCheckList As m6CheckList = CType(Ctrl, m6CheckList)
                     Dim x As String = ""
-                    With b4
+                    With oCheckList
                         ' The variable is read before Elementos loads but applied after it. It
                         ' wins over the default whenever it is non-empty.
-                        If b4.VarSet Then
-                            x = _m6.Conexión.M6Global.VariableGet(b4.LinkDB)
+                        If oCheckList.VarSet Then
+                            x = _m6.Conexión.M6Global.VariableGet(oCheckList.LinkDB)
                         End If
                         .Editable = Not String.IsNullOrEmpty(_Acció) Or bEditablePerDef
 
-                        .Elementos = _m6.Conexión.DeSPaTable(b4(m6CheckList.eParámetros.LinkDBSel))
+                        .Elementos = _m6.Conexión.DeSPaTable(oCheckList(m6CheckList.eParámetros.LinkDBSel))
                         If _m6.Conexión.M6Global.VariableGet("m6LoginResult") <> "0" Then 'Token caducat, refer el login
                             Acció("LogOutToken")
                             Exit Sub
                         End If
                         If String.IsNullOrEmpty(x) Then
                             If Not String.IsNullOrEmpty(.Defecto) Then
-                                .Value = _m6.ValorDefecto(b4.Defecto)
+                                .Value = _m6.ValorDefecto(oCheckList.Defecto)
                             End If
                         Else
                             .Value = x
                         End If
 
-                    End With 'b4
+                    End With 'oCheckList
 
-                    If IsNothing(_CnPrimer) AndAlso b4.Visibility = Visibility.Visible And b4.M6Enabled And b4.Editable Then
-                        _CnPrimer = b4
+                    If IsNothing(_CnPrimer) AndAlso oCheckList.Visibility = Visibility.Visible And oCheckList.M6Enabled And oCheckList.Editable Then
+                        _CnPrimer = oCheckList
                     End If
-                    If IsNothing(CnTmp) AndAlso b4.Visibility = Visibility.Visible And (b4.M6Enabled Or Tipus = "B"c) Then
-                        CnTmp = b4
+                    If IsNothing(CnTmp) AndAlso oCheckList.Visibility = Visibility.Visible And (oCheckList.M6Enabled Or Tipus = "B"c) Then
+                        CnTmp = oCheckList
                     End If
 
-                    b4 = Nothing
+                    oCheckList = Nothing
                 ElseIf TypeOf Ctrl Is m6CrossGrid Then '15
-                    Dim b5 As m6CrossGrid = CType(Ctrl, m6CrossGrid)
-                    With b5
-                        .Cols = _m6.Conexión.DeSPaTable(b5(m6CrossGrid.eParámetros.TableCols))
+                    Dim oCrossGrid As m6CrossGrid = CType(Ctrl, m6CrossGrid)
+                    With oCrossGrid
+                        .Cols = _m6.Conexión.DeSPaTable(oCrossGrid(m6CrossGrid.eParámetros.TableCols))
                         If _m6.Conexión.M6Global.VariableGet("m6LoginResult") <> "0" Then
                             Acció("LogOutToken")
                             Exit Sub
                         End If
-                        .Rows = _m6.Conexión.DeSPaTable(b5(m6CrossGrid.eParámetros.TableRows))
-                        .Elements = _m6.Conexión.DeSPaTable(b5(m6CrossGrid.eParámetros.TableElements))
-                        .Menú = _m6.Conexión.DeSPaTable(b5(m6CrossGrid.eParámetros.TableMenú))
-                    End With 'b5
-                    b5 = Nothing
+                        .Rows = _m6.Conexión.DeSPaTable(oCrossGrid(m6CrossGrid.eParámetros.TableRows))
+                        .Elements = _m6.Conexión.DeSPaTable(oCrossGrid(m6CrossGrid.eParámetros.TableElements))
+                        .Menú = _m6.Conexión.DeSPaTable(oCrossGrid(m6CrossGrid.eParámetros.TableMenú))
+                    End With 'oCrossGrid
+                    oCrossGrid = Nothing
                 ElseIf TypeOf Ctrl Is m6DataRW Then '17
-                    Dim b7 As m6DataRW = CType(Ctrl, m6DataRW)
-                    Dim acciones As List(Of Datos.Accion) = _m6.Conexión.LeerFormAcciones(b7.LinkForm)
+                    Dim oDataRW As m6DataRW = CType(Ctrl, m6DataRW)
+                    Dim acciones As List(Of Datos.Accion) = _m6.Conexión.LeerFormAcciones(oDataRW.LinkForm)
 
                     For Each A As Datos.Accion In acciones
                         Select Case A.Accion
                             Case "M6LEC"
                                 Dim obj As String = A.ObjetoDB
-                                b7.Descripción = obj
-                                b7.Table = _m6.Conexión.DeSPaTable(obj)
+                                oDataRW.Descripción = obj
+                                oDataRW.Table = _m6.Conexión.DeSPaTable(obj)
                                 If _m6.Conexión.M6Global.VariableGet("m6LoginResult") <> "0" Then
                                     Acció("LogOutToken")
                                     Exit Sub
                                 End If
                             Case "M6INS"
-                                b7.ValidInsert = True
+                                oDataRW.ValidInsert = True
                             Case "M6DEL"
-                                b7.ValidDelete = True
+                                oDataRW.ValidDelete = True
                             Case "M6UPD"
                         End Select
                     Next
 
-                    If IsNothing(CnTmp) AndAlso b7.Visibility = Visibility.Visible Then
-                        CnTmp = b7
+                    If IsNothing(CnTmp) AndAlso oDataRW.Visibility = Visibility.Visible Then
+                        CnTmp = oDataRW
                     End If
 
                 ElseIf TypeOf Ctrl Is m6Doc Then '17
-                    Dim b7 As m6Doc = CType(Ctrl, m6Doc)
-                    With b7
+                    Dim oDoc As m6Doc = CType(Ctrl, m6Doc)
+                    With oDoc
                         .Editable = Not String.IsNullOrEmpty(_Acció) Or bEditablePerDef
                         ' Clearing happens only when LinkDB is set, and DataModificado is reset
                         ' along with it.
@@ -915,11 +915,11 @@ Partial Friend Class cFrmMantenimiento
                             .Documento = ""
                             .DataModificado = False
                         End If
-                    End With 'b7
-                    b7 = Nothing
+                    End With 'oDoc
+                    oDoc = Nothing
                 ElseIf TypeOf Ctrl Is m6Draw Then '18
-                    Dim b8 As m6Draw = CType(Ctrl, m6Draw)
-                    With b8
+                    Dim oDraw As m6Draw = CType(Ctrl, m6Draw)
+                    With oDraw
                         .Editable = Not String.IsNullOrEmpty(_Acció) Or bEditablePerDef
                         ' With VarSet the image comes from ImageGet even when LinkDB is empty.
                         If .VarSet Then
@@ -929,16 +929,16 @@ Partial Friend Class cFrmMantenimiento
                                 .Imagen = Nothing
                             End If
                         End If
-                    End With 'b8
-                    b8 = Nothing
+                    End With 'oDraw
+                    oDraw = Nothing
                 ElseIf TypeOf Ctrl Is m6DropPanel Then '18
-                    Dim b8 As m6DropPanel = CType(Ctrl, m6DropPanel)
-                    b8.Table = _m6.Conexión.DeSPaTable(b8(m6DropPanel.eParámetros.LinkDBColumns))
+                    Dim oDropPanel As m6DropPanel = CType(Ctrl, m6DropPanel)
+                    oDropPanel.Table = _m6.Conexión.DeSPaTable(oDropPanel(m6DropPanel.eParámetros.LinkDBColumns))
                     If _m6.Conexión.M6Global.VariableGet("m6LoginResult") <> "0" Then
                         Acció("LogOutToken")
                         Exit Sub
                     End If
-                    LlegirColumnsDropPanel(b8)
+                    LlegirColumnsDropPanel(oDropPanel)
                 ElseIf TypeOf Ctrl Is m6EditGrid Then '17
                     Dim g1 As m6EditGrid = CType(Ctrl, m6EditGrid)
                     Dim DS As New DataSet
@@ -968,37 +968,37 @@ Partial Friend Class cFrmMantenimiento
 
                 ElseIf TypeOf Ctrl Is m6FreeGrid Then '23
                 ElseIf TypeOf Ctrl Is m6Gadget Then '26
-                    Dim b26 As m6Gadget = CType(Ctrl, m6Gadget)
-                    b26.Table = _m6.Conexión.DeSPaTable(b26(m6Gadget.eParámetros.BDD))
+                    Dim oGadget As m6Gadget = CType(Ctrl, m6Gadget)
+                    oGadget.Table = _m6.Conexión.DeSPaTable(oGadget(m6Gadget.eParámetros.BDD))
                     If _m6.Conexión.M6Global.VariableGet("m6LoginResult") <> "0" Then
                         Acció("LogOutToken")
                         Exit Sub
                     End If
 
                 ElseIf TypeOf Ctrl Is m6Gantt Then '27
-                    Dim b27 As m6Gantt = CType(Ctrl, m6Gantt)
-                    b27.Table = _m6.Conexión.DeSPaTable(b27(m6Gantt.eParámetros.LinkDBSel))
+                    Dim oGantt As m6Gantt = CType(Ctrl, m6Gantt)
+                    oGantt.Table = _m6.Conexión.DeSPaTable(oGantt(m6Gantt.eParámetros.LinkDBSel))
                     If _m6.Conexión.M6Global.VariableGet("m6LoginResult") <> "0" Then
                         Acció("LogOutToken")
                         Exit Sub
                     End If
                 ElseIf TypeOf Ctrl Is m6Gauge Then '28
-                    Dim b28 As m6Gauge = CType(Ctrl, m6Gauge)
-                    If Not String.IsNullOrEmpty(b28.LinkDB) Then
-                        b28.Value = "0"
+                    Dim oGauge As m6Gauge = CType(Ctrl, m6Gauge)
+                    If Not String.IsNullOrEmpty(oGauge.LinkDB) Then
+                        oGauge.Value = "0"
                     End If
-                    b28 = Nothing
+                    oGauge = Nothing
                 ElseIf TypeOf Ctrl Is m6GPS Then '31
                 ElseIf TypeOf Ctrl Is m6Graph Then '30
-                    Dim b30 As m6Graph = CType(Ctrl, m6Graph)
-                    b30.Table = _m6.Conexión.DeSPaTable(b30(m6Graph.eParámetros.LinkDBLec))
+                    Dim oGraph As m6Graph = CType(Ctrl, m6Graph)
+                    oGraph.Table = _m6.Conexión.DeSPaTable(oGraph(m6Graph.eParámetros.LinkDBLec))
                     If _m6.Conexión.M6Global.VariableGet("m6LoginResult") <> "0" Then
                         Acció("LogOutToken")
                         Exit Sub
                     End If
                 ElseIf TypeOf Ctrl Is m6Html Then '33
-                    Dim b33 As m6Html = CType(Ctrl, m6Html)
-                    With b33
+                    Dim oHtml As m6Html = CType(Ctrl, m6Html)
+                    With oHtml
                         .Editable = Not String.IsNullOrEmpty(_Acció) Or bEditablePerDef
 
                         If Not String.IsNullOrEmpty(.LinkDB) Then
@@ -1006,30 +1006,30 @@ Partial Friend Class cFrmMantenimiento
                             .Texto = ""
                             ' Texto was just cleared, so the default is always applied when one is
                             ' configured.
-                            If Not String.IsNullOrEmpty(b33.Defecto) AndAlso String.IsNullOrEmpty(.Texto) Then
-                                .Texto = _m6.ValorDefecto(b33.Defecto)
+                            If Not String.IsNullOrEmpty(oHtml.Defecto) AndAlso String.IsNullOrEmpty(.Texto) Then
+                                .Texto = _m6.ValorDefecto(oHtml.Defecto)
                             End If
                         End If 'Hi ha contingut
-                    End With 'b33
+                    End With 'oHtml
 
-                    If IsNothing(_CnPrimer) AndAlso b33.Visibility = Visibility.Visible And b33.M6Enabled And b33.Editable Then
-                        _CnPrimer = b33
+                    If IsNothing(_CnPrimer) AndAlso oHtml.Visibility = Visibility.Visible And oHtml.M6Enabled And oHtml.Editable Then
+                        _CnPrimer = oHtml
                     End If
-                    If IsNothing(CnTmp) AndAlso b33.Visibility = Visibility.Visible And (b33.M6Enabled Or Tipus = "B"c) Then
-                        CnTmp = b33
+                    If IsNothing(CnTmp) AndAlso oHtml.Visibility = Visibility.Visible And (oHtml.M6Enabled Or Tipus = "B"c) Then
+                        CnTmp = oHtml
                     End If
 
-                    b33 = Nothing
+                    oHtml = Nothing
                 ElseIf TypeOf Ctrl Is m6Grid2 Then '35
-                    Dim b35 As m6Grid2 = CType(Ctrl, m6Grid2)
-                    Dim acciones As List(Of Datos.Accion) = _m6.Conexión.LeerFormAcciones(b35.LinkForm)
+                    Dim oGrid2 As m6Grid2 = CType(Ctrl, m6Grid2)
+                    Dim acciones As List(Of Datos.Accion) = _m6.Conexión.LeerFormAcciones(oGrid2.LinkForm)
                     Dim A As Datos.Accion = acciones.Find(Function(x As Datos.Accion) x.Accion = "M6LEC")
                     If Not IsNothing(A) Then
                         Dim obj As String = A.ObjetoDB
-                        If b35.IsMasterDetail Then
-                            b35.DS = _m6.Conexión.DeSPaDataset(obj)
+                        If oGrid2.IsMasterDetail Then
+                            oGrid2.DS = _m6.Conexión.DeSPaDataset(obj)
                         Else
-                            b35.Table = _m6.Conexión.DeSPaTable(obj)
+                            oGrid2.Table = _m6.Conexión.DeSPaTable(obj)
                         End If
 
                         If _m6.Conexión.M6Global.VariableGet("m6LoginResult") <> "0" Then
@@ -1038,56 +1038,56 @@ Partial Friend Class cFrmMantenimiento
                         End If
                     End If
 
-                    If IsNothing(CnTmp) AndAlso b35.Visibility = Visibility.Visible Then
-                        CnTmp = b35
+                    If IsNothing(CnTmp) AndAlso oGrid2.Visibility = Visibility.Visible Then
+                        CnTmp = oGrid2
                     End If
 
                 ElseIf TypeOf Ctrl Is m6Grid2Card Then '40
-                    Dim b40 As m6Grid2Card = CType(Ctrl, m6Grid2Card)
-                    Dim acciones As List(Of Datos.Accion) = _m6.Conexión.LeerFormAcciones(b40.LinkForm)
+                    Dim oGrid2Card As m6Grid2Card = CType(Ctrl, m6Grid2Card)
+                    Dim acciones As List(Of Datos.Accion) = _m6.Conexión.LeerFormAcciones(oGrid2Card.LinkForm)
                     Dim A As Datos.Accion = acciones.Find(Function(x As Datos.Accion) x.Accion = "M6LEC")
                     If Not IsNothing(A) Then
                         Dim obj As String = A.ObjetoDB
-                        b40.Table = _m6.Conexión.DeSPaTable(obj)
+                        oGrid2Card.Table = _m6.Conexión.DeSPaTable(obj)
                         If _m6.Conexión.M6Global.VariableGet("m6LoginResult") <> "0" Then
                             Acció("LogOutToken")
                             Exit Sub
                         End If
                     End If
 
-                    If IsNothing(CnTmp) AndAlso b40.Visibility = Visibility.Visible Then
-                        CnTmp = b40
+                    If IsNothing(CnTmp) AndAlso oGrid2Card.Visibility = Visibility.Visible Then
+                        CnTmp = oGrid2Card
                     End If
 
                 ElseIf TypeOf Ctrl Is m6TGrid Then '47
-                    Dim b47 As m6TGrid = CType(Ctrl, m6TGrid)
-                    Dim acciones As List(Of Datos.Accion) = _m6.Conexión.LeerFormAcciones(b47.LinkForm)
+                    Dim oTGrid As m6TGrid = CType(Ctrl, m6TGrid)
+                    Dim acciones As List(Of Datos.Accion) = _m6.Conexión.LeerFormAcciones(oTGrid.LinkForm)
                     Dim A As Datos.Accion = acciones.Find(Function(x As Datos.Accion) x.Accion = "M6LEC")
                     If Not IsNothing(A) Then
                         Dim obj As String = A.ObjetoDB
-                        Dim filtro As String = b47.Filtro
-                        b47.Table = _m6.Conexión.DeSPaTable(obj)
+                        Dim filtro As String = oTGrid.Filtro
+                        oTGrid.Table = _m6.Conexión.DeSPaTable(obj)
                         If _m6.Conexión.M6Global.VariableGet("m6LoginResult") <> "0" Then
                             Acció("LogOutToken")
                             Exit Sub
                         End If
 
                         If Not String.IsNullOrEmpty(filtro) Then
-                            b47.Filtrar(filtro)
+                            oTGrid.Filtrar(filtro)
                         End If
 
                     End If
 
-                    If IsNothing(CnTmp) AndAlso b47.Visibility = Visibility.Visible Then
-                        CnTmp = b47
+                    If IsNothing(CnTmp) AndAlso oTGrid.Visibility = Visibility.Visible Then
+                        CnTmp = oTGrid
                     End If
 
                 ElseIf TypeOf Ctrl Is m6Link Then '48
                 ElseIf TypeOf Ctrl Is m6Mapa Then '49
-                    Dim b49 As m6Mapa = CType(Ctrl, m6Mapa)
+                    Dim oMapa As m6Mapa = CType(Ctrl, m6Mapa)
                     ' With no record, no connection variable is stored before the map table is
                     ' read.
-                    b49.Table = _m6.Conexión.DeSPaTable(b49(m6Mapa.eParámetros.LinkDBLec))
+                    oMapa.Table = _m6.Conexión.DeSPaTable(oMapa(m6Mapa.eParámetros.LinkDBLec))
                     If _m6.Conexión.M6Global.VariableGet("m6LoginResult") <> "0" Then
                         Acció("LogOutToken")
                         Exit Sub
@@ -1095,45 +1095,45 @@ Partial Friend Class cFrmMantenimiento
 
                 ElseIf TypeOf Ctrl Is m6MensajeM6 Then '51
                 ElseIf TypeOf Ctrl Is m6Picture Then '53
-                    Dim b53 As m6Picture = CType(Ctrl, m6Picture)
-                    With b53
+                    Dim oPicture As m6Picture = CType(Ctrl, m6Picture)
+                    With oPicture
                         .Editable = Not String.IsNullOrEmpty(_Acció) Or bEditablePerDef
                         If .VarSet Then
-                            If b53(m6Picture.eParámetros.Color) = "S" Then
-                                If String.IsNullOrEmpty(_m6.Conexión.M6Global.VariableGet(b53.LinkDB)) Then
-                                    b53.ColorImagen = 0
+                            If oPicture(m6Picture.eParámetros.Color) = "S" Then
+                                If String.IsNullOrEmpty(_m6.Conexión.M6Global.VariableGet(oPicture.LinkDB)) Then
+                                    oPicture.ColorImagen = 0
                                 Else
-                                    b53.ColorImagen = CInt(_m6.Conexión.M6Global.VariableGet(b53.LinkDB))
+                                    oPicture.ColorImagen = CInt(_m6.Conexión.M6Global.VariableGet(oPicture.LinkDB))
                                 End If
-                            ElseIf b53(m6Picture.eParámetros.File) = "S" Then
-                                If String.IsNullOrEmpty(_m6.Conexión.M6Global.VariableGet(b53.LinkDB)) Then
-                                    b53.FileImagen = Nothing
+                            ElseIf oPicture(m6Picture.eParámetros.File) = "S" Then
+                                If String.IsNullOrEmpty(_m6.Conexión.M6Global.VariableGet(oPicture.LinkDB)) Then
+                                    oPicture.FileImagen = Nothing
                                 Else
-                                    b53.FileImagen = CStr(_m6.Conexión.M6Global.VariableGet(b53.LinkDB))
+                                    oPicture.FileImagen = CStr(_m6.Conexión.M6Global.VariableGet(oPicture.LinkDB))
                                 End If
                             Else
-                                b53.Imagen = _m6.Conexión.M6Global.ImageGet(b53.LinkDB)
+                                oPicture.Imagen = _m6.Conexión.M6Global.ImageGet(oPicture.LinkDB)
                             End If
                         Else
-                            If Not String.IsNullOrEmpty(b53.LinkDB) Then
-                                If b53(m6Picture.eParámetros.Color) = "S" Then
-                                    b53.ColorImagen = 0
-                                ElseIf b53(m6Picture.eParámetros.File) = "S" Then
-                                    b53.FileImagen = Nothing
+                            If Not String.IsNullOrEmpty(oPicture.LinkDB) Then
+                                If oPicture(m6Picture.eParámetros.Color) = "S" Then
+                                    oPicture.ColorImagen = 0
+                                ElseIf oPicture(m6Picture.eParámetros.File) = "S" Then
+                                    oPicture.FileImagen = Nothing
                                 Else
-                                    b53.Imagen = Nothing
+                                    oPicture.Imagen = Nothing
                                 End If
                             End If
                         End If
-                    End With 'b53
+                    End With 'oPicture
 
-                    b53 = Nothing
+                    oPicture = Nothing
                 ElseIf TypeOf Ctrl Is m6Pdf Then '38
-                    Dim b38 As m6Pdf = CType(Ctrl, m6Pdf)
-                    b38.Documento = b38(m6Pdf.eParámetros.Documento)
+                    Dim oPdf As m6Pdf = CType(Ctrl, m6Pdf)
+                    oPdf.Documento = oPdf(m6Pdf.eParámetros.Documento)
                 ElseIf TypeOf Ctrl Is m6PortCom Then '66
-                    Dim b66 As m6PortCom = CType(Ctrl, m6PortCom)
-                    With b66
+                    Dim oPortCom As m6PortCom = CType(Ctrl, m6PortCom)
+                    With oPortCom
                         If Not String.IsNullOrEmpty(.LinkDB) Then
                             Dim sKey As String = _m6.Conexión.M6Global.VariableGet(.LinkDB)
                             If .VarSet And Not String.IsNullOrEmpty(sKey) Then
@@ -1147,34 +1147,34 @@ Partial Friend Class cFrmMantenimiento
 
                         End If
 
-                    End With 'b66
-                    b66 = Nothing
+                    End With 'oPortCom
+                    oPortCom = Nothing
 
                 ElseIf TypeOf Ctrl Is m6Schedulle Then '67
-                    Dim b67 As m6Schedulle = CType(Ctrl, m6Schedulle)
-                    b67.TableTipos = _m6.Conexión.DeSPaTable(b67(m6Schedulle.eParámetros.LinkBDTypes))
+                    Dim oSchedulle As m6Schedulle = CType(Ctrl, m6Schedulle)
+                    oSchedulle.TableTipos = _m6.Conexión.DeSPaTable(oSchedulle(m6Schedulle.eParámetros.LinkBDTypes))
                     If _m6.Conexión.M6Global.VariableGet("m6LoginResult") <> "0" Then
                         Acció("LogOutToken")
                         Exit Sub
                     End If
-                    b67.TableEstados = _m6.Conexión.DeSPaTable(b67(m6Schedulle.eParámetros.LinkBDStatus))
+                    oSchedulle.TableEstados = _m6.Conexión.DeSPaTable(oSchedulle(m6Schedulle.eParámetros.LinkBDStatus))
                     If _m6.Conexión.M6Global.VariableGet("m6LoginResult") <> "0" Then
                         Acció("LogOutToken")
                         Exit Sub
                     End If
-                    b67.TableRecursos = _m6.Conexión.DeSPaTable(b67(m6Schedulle.eParámetros.LinkBDResources))
+                    oSchedulle.TableRecursos = _m6.Conexión.DeSPaTable(oSchedulle(m6Schedulle.eParámetros.LinkBDResources))
                     If _m6.Conexión.M6Global.VariableGet("m6LoginResult") <> "0" Then
                         Acció("LogOutToken")
                         Exit Sub
                     End If
-                    b67.Table = _m6.Conexión.DeSPaTable(b67(m6Schedulle.eParámetros.LinkDBSel))
+                    oSchedulle.Table = _m6.Conexión.DeSPaTable(oSchedulle(m6Schedulle.eParámetros.LinkDBSel))
                     If _m6.Conexión.M6Global.VariableGet("m6LoginResult") <> "0" Then
                         Acció("LogOutToken")
                         Exit Sub
                     End If
                 ElseIf TypeOf Ctrl Is m6Text Then '46
-                    Dim b46 As m6Text = CType(Ctrl, m6Text)
-                    With b46
+                    Dim oText As m6Text = CType(Ctrl, m6Text)
+                    With oText
                         .Editable = Not String.IsNullOrEmpty(_Acció) Or bEditablePerDef
                         If Not String.IsNullOrEmpty(.LinkDB) Then
                             ' VarSet picks the global variable. Otherwise Texto is empty, which
@@ -1188,16 +1188,16 @@ Partial Friend Class cFrmMantenimiento
                                 End If
                             End If
                         End If
-                    End With 'b46
+                    End With 'oText
 
-                    If IsNothing(_CnPrimer) AndAlso b46.Visibility = Visibility.Visible And b46.M6Enabled And b46.Editable Then
-                        _CnPrimer = b46
+                    If IsNothing(_CnPrimer) AndAlso oText.Visibility = Visibility.Visible And oText.M6Enabled And oText.Editable Then
+                        _CnPrimer = oText
                     End If
-                    If IsNothing(CnTmp) AndAlso b46.Visibility = Visibility.Visible And (b46.M6Enabled Or Tipus = "B"c) Then
-                        CnTmp = b46
+                    If IsNothing(CnTmp) AndAlso oText.Visibility = Visibility.Visible And (oText.M6Enabled Or Tipus = "B"c) Then
+                        CnTmp = oText
                     End If
 
-                    b46 = Nothing
+                    oText = Nothing
                 ElseIf TypeOf Ctrl Is m6Timer Then '51
                 End If
             Next Ctrl
