@@ -42,7 +42,7 @@ Partial Public Class m6Grid2
         Dim dt As DevExpress.Xpf.Grid.GridControl = dtg
         ' Index into _DS.Tables for the table whose fields are being checked. It starts at the
         ' master table and advances by one on each MasterDetail entry.
-        Dim _Panel = 0
+        Dim nTabla = 0
 
 
         _InMostrar = True
@@ -166,7 +166,7 @@ Partial Public Class m6Grid2
 
                             ' A field absent from the current table gets no column, and its Tag is
                             ' left unchanged.
-                            If _DS.Tables(_Panel).Columns.Contains(oM6Text.LinkDB) Then dt.Columns.Add(Col) : oM6Text.Tag = Col.VisibleIndex
+                            If _DS.Tables(nTabla).Columns.Contains(oM6Text.LinkDB) Then dt.Columns.Add(Col) : oM6Text.Tag = Col.VisibleIndex
 
                         Case TypeOf Obj Is m6Block
 
@@ -222,7 +222,7 @@ Partial Public Class m6Grid2
                                 .AllowSorting = DevExpress.Utils.DefaultBoolean.True
                             End With
 
-                            If _DS.Tables(_Panel).Columns.Contains(oM6Text.LinkDB) Then dt.Columns.Add(Col) : oM6Text.Tag = Col.VisibleIndex
+                            If _DS.Tables(nTabla).Columns.Contains(oM6Text.LinkDB) Then dt.Columns.Add(Col) : oM6Text.Tag = Col.VisibleIndex
 
                         Case TypeOf Obj Is m6Check
 
@@ -240,7 +240,7 @@ Partial Public Class m6Grid2
                                 .AllowSorting = DevExpress.Utils.DefaultBoolean.True
                             End With
 
-                            If _DS.Tables(_Panel).Columns.Contains(oM6Check.LinkDB) Then dt.Columns.Add(Col) : oM6Check.Tag = Col.VisibleIndex
+                            If _DS.Tables(nTabla).Columns.Contains(oM6Check.LinkDB) Then dt.Columns.Add(Col) : oM6Check.Tag = Col.VisibleIndex
 
                         Case TypeOf Obj Is m6Picture
 
@@ -267,7 +267,7 @@ Partial Public Class m6Grid2
                                     .CellTemplate = oTemplate
                                     .SortMode = DevExpress.XtraGrid.ColumnSortMode.Value
                                     .AllowSorting = DevExpress.Utils.DefaultBoolean.True
-                                    If _DS.Tables(_Panel).Columns.Contains(oM6Picture.LinkDB) Then dt.Columns.Add(Col) : oM6Picture.Tag = Col.VisibleIndex
+                                    If _DS.Tables(nTabla).Columns.Contains(oM6Picture.LinkDB) Then dt.Columns.Add(Col) : oM6Picture.Tag = Col.VisibleIndex
                                 End With
 
                             Else
@@ -290,7 +290,7 @@ Partial Public Class m6Grid2
                                     .AllowSorting = DevExpress.Utils.DefaultBoolean.True
                                 End With
 
-                                If _DS.Tables(_Panel).Columns.Contains(oM6Picture.LinkDB) Then dt.Columns.Add(Col) : oM6Picture.Tag = Col.VisibleIndex
+                                If _DS.Tables(nTabla).Columns.Contains(oM6Picture.LinkDB) Then dt.Columns.Add(Col) : oM6Picture.Tag = Col.VisibleIndex
 
                             End If
 
@@ -301,9 +301,9 @@ Partial Public Class m6Grid2
 
                             ' Document fields missing from the table get an empty byte-array
                             ' column, so their grid column is always added.
-                            If Not _DS.Tables(_Panel).Columns.Contains(oM6file.LinkDB) Then
+                            If Not _DS.Tables(nTabla).Columns.Contains(oM6file.LinkDB) Then
                                 Dim oCol As New DataColumn(oM6file.LinkDB, Type.GetType("System.Byte[]")) With {.ReadOnly = False}
-                                _DS.Tables(_Panel).Columns.Add(oCol)
+                                _DS.Tables(nTabla).Columns.Add(oCol)
                             End If
 
                             With Col
@@ -314,7 +314,7 @@ Partial Public Class m6Grid2
                                 .Focusable = False
                                 .AllowSorting = DevExpress.Utils.DefaultBoolean.True
 
-                                If _DS.Tables(_Panel).Columns.Contains(oM6file.LinkDB) Then dt.Columns.Add(Col) : oM6file.Tag = Col.VisibleIndex
+                                If _DS.Tables(nTabla).Columns.Contains(oM6file.LinkDB) Then dt.Columns.Add(Col) : oM6file.Tag = Col.VisibleIndex
 
                             End With
 
@@ -325,7 +325,7 @@ Partial Public Class m6Grid2
 
                             ' Gauge columns are only added when the field exists. No binding is
                             ' set on them.
-                            If _DS.Tables(_Panel).Columns.Contains(oM6Gauge.LinkDB) Then
+                            If _DS.Tables(nTabla).Columns.Contains(oM6Gauge.LinkDB) Then
 
                                 With Col
 
@@ -345,7 +345,7 @@ Partial Public Class m6Grid2
 
                             Dim oM6Link As m6Link = CType(Obj, m6Link)
 
-                            If _DS.Tables(_Panel).Columns.Contains(oM6Link.LinkDB) Then
+                            If _DS.Tables(nTabla).Columns.Contains(oM6Link.LinkDB) Then
 
                                 Dim Col As New GridColumn
 
@@ -363,18 +363,18 @@ Partial Public Class m6Grid2
 
                         Case TypeOf Obj Is MasterDetail
 
-                            _Panel += 1
+                            nTabla += 1
                             Dim oMD As MasterDetail = CType(Obj, MasterDetail)
                             ' The relation name is the master index plus the detail table index.
                             ' For example, with master 0 and the first detail table, the name is
                             ' "0_1". DataRelationCollection.Add throws if that name is already
                             ' present.
-                            Dim Relation As String = oMD.TableMaster.ToString & "_" & _Panel.ToString
+                            Dim Relation As String = oMD.TableMaster.ToString & "_" & nTabla.ToString
                             ' The n-th MasterDetail entry always pairs with _DS.Tables(n). Detail
                             ' tables must therefore appear in the data set in the same order as
                             ' their MasterDetail entries, and TableMaster must refer to an earlier
                             ' table.
-                            _DS.Relations.Add(New DataRelation(Relation, _DS.Tables(oMD.TableMaster).Columns(oMD.MasterColumn), _DS.Tables(_Panel).Columns(oMD.DetailColumn)))
+                            _DS.Relations.Add(New DataRelation(Relation, _DS.Tables(oMD.TableMaster).Columns(oMD.MasterColumn), _DS.Tables(nTabla).Columns(oMD.DetailColumn)))
 
                             ' _GCs is indexed like _DS.Tables: dtg sits at 0 and each detail grid
                             ' is appended in turn. This lookup depends on that alignment.
@@ -395,7 +395,7 @@ Partial Public Class m6Grid2
                                 .ShowDataNavigator = False, .TotalSummaryItemTemplate = CType(Me.Resources("TotalSummaryTemplate1"), DataTemplate), .ShowDragDropHint = False, .AllowDrop = False}
 
                             ' From here dt is the new detail grid. Column entries that follow this
-                            ' MasterDetail are added to it and checked against _DS.Tables(_Panel).
+                            ' MasterDetail are added to it and checked against _DS.Tables(nTabla).
                             dt = New GridControl() With {.View = oView, .ShowLoadingPanel = True, .AutoGenerateColumns = AutoGenerateColumnsMode.AddNew, .EnableSmartColumnsGeneration = True,
                                                            .SelectionMode = MultiSelectMode.Cell, .ImplyNullLikeEmptyStringWhenFiltering = True, .ShowBorder = False, .OpacityMask = New SolidColorBrush(Colors.Black), .Tag = oMD}
 
