@@ -6,7 +6,6 @@ Imports System.Windows.Data
 Imports System.Windows.Input
 Imports System.Xml
 Imports Microsoft.Windows.Themes
-Imports BM = Dralefen.Rutinas
 
 ''' <summary>
 ''' Control DataGrid
@@ -366,12 +365,12 @@ Public Class m6Grid
         Get
             If dtg.SelectedIndex >= 0 Then
                 If IsDBNull(DataRow("m6DataRWEstado")) Then
-                    Return BM.eEstatData.Actiu
+                    Return eEstatData.Actiu
                 Else
                     Return CInt(DataRow("m6DataRWEstado"))
                 End If
             Else
-                Return BM.eEstatData.Inactiu
+                Return eEstatData.Inactiu
             End If
         End Get
     End Property
@@ -1228,23 +1227,23 @@ Public Class m6Grid
         With DataRow
             If IsDBNull(.Item("m6DataRWEstado")) Then
                 .BeginEdit()
-                .Item("m6DataRWEstado") = BM.eEstatData.Borrar
+                .Item("m6DataRWEstado") = eEstatData.Borrar
                 ' AcceptChanges ends the edit and commits it, leaving RowState Unchanged. Pending
                 ' status lives only in m6DataRWEstado, and the commit is not forwarded by
                 ' RowChanged.
                 .AcceptChanges()
             Else
                 Select Case CInt(.Item("m6DataRWEstado"))
-                    Case BM.eEstatData.Bloquejat
+                    Case eEstatData.Bloquejat
                         .Delete()
                         .AcceptChanges()
-                    Case BM.eEstatData.Desfer
+                    Case eEstatData.Desfer
                         .BeginEdit()
-                        .Item("m6DataRWEstado") = BM.eEstatData.NoDefinit
+                        .Item("m6DataRWEstado") = eEstatData.NoDefinit
                         .AcceptChanges()
                     Case Else
                         .BeginEdit()
-                        .Item("m6DataRWEstado") = BM.eEstatData.Borrar
+                        .Item("m6DataRWEstado") = eEstatData.Borrar
                         .AcceptChanges()
                 End Select
             End If
@@ -1260,7 +1259,7 @@ Public Class m6Grid
             With DataRow
                 If IsDBNull(.Item("m6DataRWEstado")) Then
                     .BeginEdit()
-                    .Item("m6DataRWEstado") = BM.eEstatData.Escriure
+                    .Item("m6DataRWEstado") = eEstatData.Escriure
                     .AcceptChanges()
                 End If
             End With
@@ -1338,13 +1337,13 @@ Public Class m6Grid
             lEstat = False
         Else
             Select Case CInt(dr("m6DataRWEstado"))
-                Case BM.eEstatData.NoDefinit, BM.eEstatData.Actiu
+                Case eEstatData.NoDefinit, eEstatData.Actiu
                     lEstat = True
                 Case Else
                     lEstat = False
             End Select
         End If
-        If lEstat Then dr("m6DataRWEstado") = BM.eEstatData.Escriure
+        If lEstat Then dr("m6DataRWEstado") = eEstatData.Escriure
     End Sub
     Private Sub Fichero(sFile As String)
         If sFile.StartsWith("*.") Then
