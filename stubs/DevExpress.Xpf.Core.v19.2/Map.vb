@@ -82,14 +82,6 @@ Namespace DevExpress.Xpf.Map
     End Class
 
     Public Class MapItemAttribute
-        Public Sub New()
-        End Sub
-
-        Public Sub New(attribute As MapItemAttribute)
-            Name = attribute.Name
-            Value = attribute.Value
-        End Sub
-
         Public Property Name As String
         Public Property Value As Object
     End Class
