@@ -832,7 +832,7 @@ Public Class m6Grid
                 sExt = "xml"
                 sFile = sFile.Substring(0, sFile.Length - 4)
                 ' XML output is always written as UTF-8, whatever Encode held.
-                _Encode = eEncoding.UTF8
+                nEncode = eEncoding.UTF8
             ElseIf IO.Path.HasExtension(sFile) Then
                 ' Any other extension is kept uppercased: "data.dat" becomes "data" and "DAT",
                 ' giving "data.DAT".
@@ -841,12 +841,12 @@ Public Class m6Grid
             End If
             Fichero(sFile, sExt)
         End If
-        If String.IsNullOrEmpty(_FileTxt) Then _Encode = nEncode : Exit Sub
+        If String.IsNullOrEmpty(_FileTxt) Then Exit Sub
         Try
             nLast = 0
             nSelectedItem = dtg.SelectedIndex
             Dim MyEncode As System.Text.Encoding = System.Text.Encoding.Default
-            Select Case _Encode
+            Select Case nEncode
                 Case eEncoding.Ascii
                     MyEncode = System.Text.Encoding.ASCII
                 Case eEncoding.Unicode
@@ -858,7 +858,6 @@ Public Class m6Grid
                 Case eEncoding.UTF8
                     MyEncode = System.Text.Encoding.UTF8
             End Select
-            _Encode = nEncode
             ' Append mode. CreateText opens the same file with False and overwrites it.
             Using sWrite As New StreamWriter(_FileTxt, True, MyEncode)
                 With dtg
@@ -1131,18 +1130,18 @@ Public Class m6Grid
         ElseIf sFile.ToLower.EndsWith(".xml") Then
             sExt = "xml"
             sFile = sFile.Substring(0, sFile.Length - 4)
-            _Encode = eEncoding.UTF8
+            nEncode = eEncoding.UTF8
         ElseIf IO.Path.HasExtension(sFile) Then
             sExt = IO.Path.GetExtension(sFile).Substring(1).ToUpper
             sFile = sFile.Substring(0, sFile.Length - IO.Path.GetExtension(sFile).Length)
         End If
         Fichero(sFile, sExt)
-        If String.IsNullOrEmpty(_FileTxt) Then _Encode = nEncode : Exit Sub
+        If String.IsNullOrEmpty(_FileTxt) Then Exit Sub
         Try
             nLast = 0
             nSelectedItem = dtg.SelectedIndex
             Dim MyEncode As System.Text.Encoding = System.Text.Encoding.Default
-            Select Case _Encode
+            Select Case nEncode
                 Case eEncoding.Ascii
                     MyEncode = System.Text.Encoding.ASCII
                 Case eEncoding.Unicode
@@ -1154,7 +1153,6 @@ Public Class m6Grid
                 Case eEncoding.UTF8
                     MyEncode = System.Text.Encoding.UTF8
             End Select
-            _Encode = nEncode
             Using sWrite As New StreamWriter(_FileTxt, False, MyEncode)
                 With dtg
                     _Txt = True
