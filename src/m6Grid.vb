@@ -1573,16 +1573,12 @@ Public Class m6Grid
                     MostrarRows()
                 Catch
                     _Filtro = sFAct
-                    ' Neither form was accepted, so the view and mode in place before are restored.
-                    dtg.Tag = sTagAnt
-                    dv.RowFilter = sRowFilterAnt
-                    If sTagAnt = "Table" Then dtg.ItemsSource = _Table.DefaultView Else dtg.ItemsSource = dv
-                    MostrarRows()
                 End Try
             End Try
         End If
         If IsNothing(dtg.ItemsSource) Then
-            ' The value was not accepted, so the view and mode in place before are restored.
+            ' No form of the value was accepted (Netejar left no source), so the view and mode in
+            ' place before are restored.
             _Filtro = sFAct
             dtg.Tag = sTagAnt
             dv.RowFilter = sRowFilterAnt
