@@ -1338,8 +1338,6 @@ Public Class m6TGrid
 
     End Property
 
-    ReadOnly _Row As Integer
-
     Private Sub Marcar(Optional rb As RButton = Nothing)
         ' This Static local persists between calls on the same instance. It keeps the button last
         ' marked so that only one button shows as selected.
