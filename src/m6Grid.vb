@@ -1086,9 +1086,6 @@ Public Class m6Grid
             End If
         End If
     End Sub
-    Private Function Columna(sLinkDB_value As String) As Integer
-        Return _Table.Columns.IndexOf(sLinkDB_value)
-    End Function
     Private Function ColumnaCabecera(sCabecera As String) As String
         Dim sRet As String = ""
         For Each dtgCol As DataGridColumn In dtg.Columns

@@ -168,12 +168,12 @@ Public Class m6TGrid
                                     lVisible = (ctPicture.Visibility = Visibility.Visible)
 
                                 Case GetType(m6Doc)
-                                    Dim ctPicture As m6Doc = oTextBox
-                                    Columna(ctPicture.LinkDB)
+                                    Dim ctDoc As m6Doc = oTextBox
+                                    Columna(ctDoc.LinkDB)
                                     sColText = ""
-                                    If Not IsDBNull(.SelectedItem(ctPicture.LinkDB)) Then
+                                    If Not IsDBNull(.SelectedItem(ctDoc.LinkDB)) Then
                                         Try
-                                            imgSource = BitmapFrame.Create(New IO.MemoryStream(CType(.SelectedItem(ctPicture.LinkDB), Byte())))
+                                            imgSource = BitmapFrame.Create(New IO.MemoryStream(CType(.SelectedItem(ctDoc.LinkDB), Byte())))
                                         Catch ex As Exception
 
                                         End Try
@@ -181,7 +181,7 @@ Public Class m6TGrid
                                     End If
 
                                     iColLen = 0
-                                    lVisible = (ctPicture.Visibility = Visibility.Visible)
+                                    lVisible = (ctDoc.Visibility = Visibility.Visible)
 
                             End Select
 
