@@ -741,7 +741,6 @@ Partial Friend Class cFrmReport
                                     SmtpMail.EnableSsl = lSMTP_Secure
                                     Threading.Thread.Sleep(1000)
                                     SmtpMail.Send(Message)
-                                    Message.Dispose()
 
                                     End Using
                                     End Using
