@@ -158,6 +158,14 @@ Module Rutinas
         End If
     End Function
 
+    ''' <summary>
+    ''' Reads a decimal written with "." or "," as its separator, in any culture: "12.5" and "12,5"
+    ''' both give 12.5.
+    ''' </summary>
+    Friend Function ADecimal(ByVal sValor As String) As Decimal
+        Return Decimal.Parse(sValor.Replace(".", ","), Globalization.NumberStyles.Float, New Globalization.NumberFormatInfo With {.NumberDecimalSeparator = ","})
+    End Function
+
     'Para no tener que utilizar CStr(DBNULL.Value) que da error
     Friend Function AStr(ByVal obj As Object) As String
         If IsNothing(obj) OrElse IsDBNull(obj) Then

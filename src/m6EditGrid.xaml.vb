@@ -1248,7 +1248,7 @@ Public Class m6EditGrid
                         Case "%"
                             ' "." is turned into "," and read with "," as the decimal separator
                             ' in any culture, so "12.5" and "12,5" both give 12.5.
-                            v = Decimal.Parse(sValor.Replace(".", ","), Globalization.NumberStyles.Float, New Globalization.NumberFormatInfo With {.NumberDecimalSeparator = ","})
+                            v = ADecimal(sValor)
                         Case "0"
                             v = CInt(sValor)
                         Case "9"
@@ -1256,7 +1256,7 @@ Public Class m6EditGrid
                         Case "D", "G"
                             v = CDate(sValor)
                         Case "N", "M"
-                            v = Decimal.Parse(sValor.Replace(".", ","), Globalization.NumberStyles.Float, New Globalization.NumberFormatInfo With {.NumberDecimalSeparator = ","})
+                            v = ADecimal(sValor)
                         Case Else
                             v = sValor
                     End Select

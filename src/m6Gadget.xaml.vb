@@ -185,17 +185,17 @@ Public Class m6Gadget
                     Else
                         ' Points become commas before parsing, so bounds are parsed as if written
                         ' with a decimal comma.
-                        If nValor <= ValorLímite(sColores(0).Split(":")(1)) Then
+                        If nValor <= ADecimal(sColores(0).Split(":")(1)) Then
                             ell.Fill = New SolidColorBrush(Colors.Red)
                         End If
                     End If
                 Else
                     If sColores(0).EndsWith(":") Then
-                        If nValor >= ValorLímite(sColores(0).Split(":")(0)) Then
+                        If nValor >= ADecimal(sColores(0).Split(":")(0)) Then
                             ell.Fill = New SolidColorBrush(Colors.Red)
                         End If
                     Else
-                        If nValor >= ValorLímite(sColores(0).Split(":")(0)) And nValor <= ValorLímite(sColores(0).Split(":")(1)) Then
+                        If nValor >= ADecimal(sColores(0).Split(":")(0)) And nValor <= ADecimal(sColores(0).Split(":")(1)) Then
                             ell.Fill = New SolidColorBrush(Colors.Red)
                         End If
                     End If
@@ -206,17 +206,17 @@ Public Class m6Gadget
                     If sColores(1).EndsWith(":") Then
                         ell.Fill = New SolidColorBrush(Colors.Orange)
                     Else
-                        If nValor <= ValorLímite(sColores(1).Split(":")(1)) Then
+                        If nValor <= ADecimal(sColores(1).Split(":")(1)) Then
                             ell.Fill = New SolidColorBrush(Colors.Orange)
                         End If
                     End If
                 Else
                     If sColores(1).EndsWith(":") Then
-                        If nValor >= ValorLímite(sColores(1).Split(":")(0)) Then
+                        If nValor >= ADecimal(sColores(1).Split(":")(0)) Then
                             ell.Fill = New SolidColorBrush(Colors.Orange)
                         End If
                     Else
-                        If nValor >= ValorLímite(sColores(1).Split(":")(0)) And nValor <= ValorLímite(sColores(1).Split(":")(1)) Then
+                        If nValor >= ADecimal(sColores(1).Split(":")(0)) And nValor <= ADecimal(sColores(1).Split(":")(1)) Then
                             ell.Fill = New SolidColorBrush(Colors.Orange)
                         End If
                     End If
@@ -230,17 +230,17 @@ Public Class m6Gadget
                     If sColores(3).EndsWith(":") Then
                         ell.Fill = New SolidColorBrush(Colors.Blue)
                     Else
-                        If nValor <= ValorLímite(sColores(3).Split(":")(1)) Then
+                        If nValor <= ADecimal(sColores(3).Split(":")(1)) Then
                             ell.Fill = New SolidColorBrush(Colors.Blue)
                         End If
                     End If
                 Else
                     If sColores(3).EndsWith(":") Then
-                        If nValor >= ValorLímite(sColores(3).Split(":")(0)) Then
+                        If nValor >= ADecimal(sColores(3).Split(":")(0)) Then
                             ell.Fill = New SolidColorBrush(Colors.Blue)
                         End If
                     Else
-                        If nValor >= ValorLímite(sColores(3).Split(":")(0)) And nValor <= ValorLímite(sColores(3).Split(":")(1)) Then
+                        If nValor >= ADecimal(sColores(3).Split(":")(0)) And nValor <= ADecimal(sColores(3).Split(":")(1)) Then
                             ell.Fill = New SolidColorBrush(Colors.Blue)
                         End If
                     End If
@@ -251,17 +251,17 @@ Public Class m6Gadget
                     If sColores(2).EndsWith(":") Then
                         ell.Fill = New SolidColorBrush(Colors.Green)
                     Else
-                        If nValor <= ValorLímite(sColores(2).Split(":")(1)) Then
+                        If nValor <= ADecimal(sColores(2).Split(":")(1)) Then
                             ell.Fill = New SolidColorBrush(Colors.Green)
                         End If
                     End If
                 Else
                     If sColores(2).EndsWith(":") Then
-                        If nValor >= ValorLímite(sColores(2).Split(":")(0)) Then
+                        If nValor >= ADecimal(sColores(2).Split(":")(0)) Then
                             ell.Fill = New SolidColorBrush(Colors.Green)
                         End If
                     Else
-                        If nValor >= ValorLímite(sColores(2).Split(":")(0)) And nValor <= ValorLímite(sColores(2).Split(":")(1)) Then
+                        If nValor >= ADecimal(sColores(2).Split(":")(0)) And nValor <= ADecimal(sColores(2).Split(":")(1)) Then
                             ell.Fill = New SolidColorBrush(Colors.Green)
                         End If
                     End If
@@ -275,9 +275,4 @@ Public Class m6Gadget
         End If
     End Sub
 
-    Private Shared Function ValorLímite(ByVal sLímite As String) As Decimal
-        Dim nfi As New Globalization.NumberFormatInfo()
-        nfi.NumberDecimalSeparator = ","
-        Return Decimal.Parse(sLímite.Replace(".", ","), Globalization.NumberStyles.Float, nfi)
-    End Function
 End Class
