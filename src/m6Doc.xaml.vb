@@ -118,7 +118,8 @@ Public Class m6Doc
             pic.ToolTip = value
             If vDoc <= 0 Then
                 pic.Cursor = Cursors.Arrow
-                _Imagen = Nothing
+                ' A list of several files keeps the bytes LeerDoc has just read for the new entry.
+                If vDoc = eDocumentos.Ninguno Then _Imagen = Nothing
             Else
                 pic.Cursor = Cursors.Hand
             End If
