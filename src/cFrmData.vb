@@ -1455,7 +1455,7 @@ Partial Friend Class cFrmData
                                     If IsDBNull(dr(sConnex & "$", DataRowVersion.Original)) Then
                                         mst = Nothing
                                     Else
-                                        Dim doc As m6Doc = CType(_frm.m6DataRW._m6cns.First(Function(f) f.Name = sTipo), m6Doc)
+                                        Dim doc As m6Doc = CType(_frm.m6DataRW._m6cns.First(Function(f) f.Name = sConnex.Replace("$", "ç").Replace(" ", "")), m6Doc)
                                         Dim b As Byte() = _m6.Conexión.ObtenerOutputImageSP(doc.aParams(m6Doc.eParámetros.LinkDBSel))
                                         mst = New System.IO.MemoryStream(b)
                                     End If
