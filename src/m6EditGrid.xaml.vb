@@ -192,9 +192,9 @@ Public Class m6EditGrid
         Get
             Dim dv As DataView = dtg.ItemsSource
             Dim ch As Boolean = False
-            ' The scan uses OriginalRows, which lists unchanged, modified and deleted rows.
-            ' Afterwards the filter is set to CurrentRows, whatever toggle filter was active.
-            dv.RowStateFilter = DataViewRowState.OriginalRows
+            ' The scan uses OriginalRows, which lists unchanged, modified and deleted rows, and
+            ' Added. Afterwards the filter is set to CurrentRows, whatever toggle filter was active.
+            dv.RowStateFilter = DataViewRowState.OriginalRows Or DataViewRowState.Added
             For Each dr As DataRowView In dv
                 If dr.Row.RowState <> DataRowState.Unchanged Then
                     ch = True
