@@ -739,7 +739,7 @@ Public Class m6EditGrid
                         Exit Sub
                     End If
                     e.IsValid = Not String.IsNullOrEmpty(dr(.FieldName))
-                    Exit Sub
+                    If Not e.IsValid Then Exit Sub
                 End If
             End With
         Next
