@@ -504,10 +504,10 @@ Public Class m6Doc
                 If _Right Or TipoDocRO() Or lRO Then
                     AbrirDoc(True)
                 Else
-                    ' Grabar compares the copy's write time with this value to decide whether it
-                    ' was saved.
-                    _Grab = IO.File.GetLastWriteTime(sFile)
                     AbrirDoc(False)
+                    ' Grabar compares the copy's write time with this value to decide whether it
+                    ' was saved. AbrirDoc rewrites the copy, so the time is read after it.
+                    _Grab = IO.File.GetLastWriteTime(sFile)
 
                     RaiseEvent m6Doc_Open(Me)
                 End If
