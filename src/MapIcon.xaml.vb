@@ -220,7 +220,7 @@ Public Class MapIcon
             Dim eEncoder As New PngBitmapEncoder
             eEncoder.Frames.Add(msImagen_value)
             eEncoder.Save(_Pic)
-            _Pic.Close()
+            _Pic.Position = 0
 
         End If
     End Sub
