@@ -175,7 +175,7 @@ Public Class MapIcon
         _Nombre = sNombre_value
         _Estado = cEstado_value
         _Pic = msImagen_value
-        If nColor_value >= 0 And nColor_value <= 3 Then
+        If nColor_value >= 0 And nColor_value <= 4 Then
             _Color = nColor_value
         End If
         InitializeComponent()
