@@ -348,7 +348,7 @@ Public Class MapIcon
     Public Function Size() As System.Windows.Size
         Dim nImage As New Controls.Image
         nImage.Source = BitmapFrame.Create(_Imagen)
-        Return New System.Windows.Size(nImage.Width, nImage.Height)
+        Return New System.Windows.Size(nImage.Source.Width, nImage.Source.Height)
     End Function
 
 End Class
