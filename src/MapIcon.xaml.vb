@@ -298,10 +298,16 @@ Public Class MapIcon
         End If
     End Sub
 
+    <System.Runtime.InteropServices.DllImport("gdi32", EntryPoint:="DeleteObject")>
+    Private Shared Function DeleteObject(ByVal hObject As IntPtr) As Boolean
+    End Function
+
     Private Shared Function BitmapToBitmapSource(ByVal bmp As Bitmap) As BitmapSource
         Dim hBitmap As IntPtr = bmp.GetHbitmap()
         Dim options As BitmapSizeOptions = BitmapSizeOptions.FromEmptyOptions()
         Dim bmpSource As BitmapSource = Interop.Imaging.CreateBitmapSourceFromHBitmap(hBitmap, IntPtr.Zero, Int32Rect.Empty, options)
+        ' The source holds its own copy of the pixels, so the GDI bitmap is released here.
+        DeleteObject(hBitmap)
         bmpSource.Freeze()
         Return bmpSource
     End Function
