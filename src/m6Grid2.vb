@@ -431,7 +431,7 @@ Partial Public Class m6Grid2
                 dtg.ItemsSource = Nothing : dtg.DetailDescriptor = Nothing
             End If
 
-            ' If an exception is raised earlier, these flags keep their rebuild values.
+            ' If an exception is raised earlier, _Mostrar keeps its rebuild value.
             _Mostrar = True
             _InMostrar = False
 
@@ -445,7 +445,8 @@ Partial Public Class m6Grid2
             _Tm.Start()
 
         Catch ex As Exception
-
+            _InMostrar = False
+            MsgBox(ex.Message)
         End Try
 
     End Sub
