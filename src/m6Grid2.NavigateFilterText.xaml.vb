@@ -305,7 +305,7 @@ Partial Public Class m6Grid2
 			If String.IsNullOrEmpty(dtg.FilterString) Then
 				dtg.FilterString = sFiltro_value
 			Else
-				dtg.FilterString += " AND " + sFiltro_value
+				dtg.FilterString = "(" + dtg.FilterString + ") AND (" + sFiltro_value + ")"
 			End If
 		End If
 		MakeFocus()

@@ -635,7 +635,7 @@ Public Class m6Grid2Card
         If String.IsNullOrEmpty(sFiltro_value) Then
             dtg.FilterString = ""
         Else
-            dtg.FilterString = If(String.IsNullOrEmpty(dtg.FilterString), sFiltro_value, dtg.FilterString & " AND " & sFiltro_value)
+            dtg.FilterString = If(String.IsNullOrEmpty(dtg.FilterString), sFiltro_value, "(" & dtg.FilterString & ") AND (" & sFiltro_value & ")")
         End If
         MakeFocus()
         ' The selected record is found again after filtering, if there was one. Otherwise the
