@@ -826,7 +826,7 @@ Public Class m6EditGrid
             If String.IsNullOrEmpty(dtg.FilterString) Then
                 dtg.FilterString = sFiltro_value
             Else
-                dtg.FilterString &= " AND " & sFiltro_value
+                dtg.FilterString = "(" & dtg.FilterString & ") AND (" & sFiltro_value & ")"
             End If
         End If
         MakeFocus()
