@@ -36,7 +36,7 @@ Partial Public Class m6Grid2
 			If _SearchAscDesc = "A"c Then
 				_SearchHandle = 0
 			Else
-				_SearchHandle = _Table.Rows.Count - 1
+				_SearchHandle = dtg.VisibleRowCount - 1
 			End If
 		End If
 

@@ -473,14 +473,13 @@ Partial Public Class m6Grid2
         If spSearch.Visibility <> Visibility.Visible Then Exit Sub
         For Each sortInfo As GridSortInfo In dtg.SortInfo
             ' Finds the sort column whose field name ends in "0" plus the search button's text.
-            ' Ascending starts the search at row 0. Descending starts at the last row of the whole
-            ' table, not the last visible row.
+            ' Ascending starts the search at row 0. Descending starts at the last visible row.
             If sortInfo.FieldName.EndsWith("0" & CStr(btSearch.Content)) Then
                 If sortInfo.SortOrder = ListSortDirection.Ascending Then
                     _SearchHandle = 0
                     _SearchAscDesc = "A"
                 Else
-                    _SearchHandle = _Table.Rows.Count - 1
+                    _SearchHandle = dtg.VisibleRowCount - 1
                     _SearchAscDesc = "D"
                 End If
                 Exit Sub
