@@ -96,6 +96,8 @@ Public Class m6DropElement
                 _Column.Panel.DropInColumn(_Column, deOrigen)
             End If
         End If
+        ' Handled, so the drop does not bubble on to the column, which would report it again.
+        e.Handled = True
     End Sub
     ' -----------------------------------------------------------------
     Private Sub m6DropElement_MouseDoubleClick(sender As Object, e As Input.MouseButtonEventArgs) Handles MyBase.MouseDoubleClick
