@@ -1079,8 +1079,9 @@ Public Class m6EditGrid
         End If
         ' Column widths are fitted on the timer tick, after the new columns have been laid out.
         _Tm.Start()
-        ' The Table setter removes this handler before a new table is shown, so each table carries
-        ' it once.
+        ' Cancel and Save show the same table again, so the handler is removed first and each
+        ' table carries it once.
+        RemoveHandler _Table.RowDeleted, AddressOf dtg_RowDeleted
         AddHandler _Table.RowDeleted, AddressOf dtg_RowDeleted
     End Sub
     Public Sub Netejar()
