@@ -240,7 +240,7 @@ Public Class m6EditGrid
     End Sub
 
     Private Sub btnCancel_Button1_Click(sender As Object) Handles btnCancel.Button1_Click
-        Mostrar()
+        If Not IsNothing(_Table) Then Mostrar()
     End Sub
 
     Private Sub btnDel_Button1_Click(sender As Object) Handles btnDel.Button1_Click
