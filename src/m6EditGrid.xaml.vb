@@ -250,9 +250,9 @@ Public Class m6EditGrid
         ' With the Deleted toggle on, the grid lists deleted rows, so the button restores the
         ' selected one instead of deleting it.
         If tbDel.IsChecked Then
-            dr.Row.RejectChanges()
+            dr?.Row.RejectChanges()
         Else
-            dr.Delete()
+            dr?.Delete()
         End If
         _Delete = False
     End Sub
