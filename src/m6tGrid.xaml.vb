@@ -858,7 +858,7 @@ Public Class m6TGrid
     End Sub
 
     Public Sub InvalidarColChanged()
-        _UltimColChanged.Row.RejectChanges()
+        If Not IsNothing(_UltimColChanged) Then _UltimColChanged.Row.RejectChanges()
 
     End Sub
 
