@@ -169,8 +169,8 @@ Public Class m6PortCom
 
     Private WriteOnly Property StopBits As Integer
         Set(ByVal value As Integer)
-            ' Values outside 0–3 leave the current stop bits unchanged.
-            If value >= 0 And value <= 3 Then
+            ' Values outside 1–3 leave the current stop bits unchanged. The port refuses None (0).
+            If value >= 1 And value <= 3 Then
                 Select Case value
                     Case 0
                         com.StopBits = IO.Ports.StopBits.None
