@@ -372,9 +372,9 @@ Friend Class cFrmBrowser
                 Dim s As String
                 ' Each row navigates the browser in turn, so the last valid row is what stays on
                 ' screen.
-                s = CStr(drD(0)).ToLower
-                Codi = (s & "/").Replace("http://", "").Replace("https://", "").Split("/"c)(0)
-                If s.StartsWith("http://") Or s.StartsWith("https://") Then
+                s = CStr(drD(0))
+                Codi = (s.ToLower & "/").Replace("http://", "").Replace("https://", "").Split("/"c)(0)
+                If s.ToLower.StartsWith("http://") Or s.ToLower.StartsWith("https://") Then
                     _frm.wb.Navigate(New Uri(s, UriKind.Absolute))
                 Else
                     ' Addresses without a scheme are opened as http.
