@@ -284,7 +284,7 @@ Friend Class cFrmBrowser
                                 ' This call has no Try, so a failure here stops the whole build.
                                 ' For FormD 12 the link is f_12.htm, and following it lets
                                 ' Navigated switch Form to 12.
-                                Espera(_Ruta & _Hlp, "", "", "<a href=" & _Ruta & "f_" & ctr.FormD & ".htm>" & _Label & "</a>")
+                                Espera(_Ruta & _Hlp, "", "", "<a href=""" & _Ruta & "f_" & ctr.FormD & ".htm"">" & _Label & "</a>")
                             Case Else
                                 _Hlp = "c_" & ctr.ID & ".htm"
                                 If System.IO.File.Exists(_Ruta & _Hlp) Or _Ruta.StartsWith("http:") Then
