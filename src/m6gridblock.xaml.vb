@@ -11,11 +11,11 @@ Public Class m6GridBlock
         DependencyProperty.RegisterAttached("Block", GetType(String), GetType(m6GridBlock),
       New FrameworkPropertyMetadata(AddressOf BlockChangedCallback))
 
-    Public Shared Sub SetBlock(ByVal element As DependencyObject, ByVal value As Integer)
+    Public Shared Sub SetBlock(ByVal element As DependencyObject, ByVal value As String)
         element.SetValue(BlockProperty, value)
     End Sub
 
-    Public Shared Function GetBlock(ByVal element As DependencyObject) As Integer
+    Public Shared Function GetBlock(ByVal element As DependencyObject) As String
         Return element.GetValue(BlockProperty)
     End Function
 
