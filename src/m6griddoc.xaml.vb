@@ -10,7 +10,7 @@ Public Class m6GridDoc
         DependencyProperty.RegisterAttached("Doc", GetType(String), GetType(m6GridDoc),
       New FrameworkPropertyMetadata(AddressOf DocChangedCallback))
 
-    Public Shared Sub SetDoc(ByVal element As DependencyObject, ByVal value As Integer)
+    Public Shared Sub SetDoc(ByVal element As DependencyObject, ByVal value As String)
         element.SetValue(DocProperty, value)
     End Sub
 
