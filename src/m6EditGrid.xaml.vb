@@ -294,6 +294,7 @@ Public Class m6EditGrid
     ''' accept the rows it stores while handling the event.
     ''' </summary>
     Private Sub btnSave_Button1_Click(sender As Object) Handles btnSave.Button1_Click
+        If IsNothing(_Table) Then Exit Sub
         Dim dv As DataView = dtg.ItemsSource
         ' Moving focus down and back up leaves and re-enters the focused row, which posts an edit
         ' still open in it before the row states are read.
