@@ -1091,9 +1091,9 @@ Partial Friend Class cFrmData
                                             _m6.Conexión.VariableSet(.LinkDB, sData.Split("·")(0))
                                             If Not String.IsNullOrEmpty(.Documento) Then
                                                 Dim b As Byte() = _m6.Conexión.ObtenerOutputImageSP(.aParams(m6Doc.eParámetros.LinkDBSel))
-                                                .Imagen = New MemoryStream(b)
+                                                .Imagen = If(IsNothing(b), Nothing, New MemoryStream(b))
                                             End If
-                                            .Save(sData.Split("·")(2))
+                                            If Not IsNothing(.Imagen) Then .Save(sData.Split("·")(2))
                                             lFocus = True
                                         Case "Update"
                                             _m6.Conexión.ActualizarBDD(.aParams(m6Doc.eParámetros.LinkDBUpd))
@@ -1107,9 +1107,9 @@ Partial Friend Class cFrmData
                                         Case "Abrir"
                                             If IsNothing(.Imagen) And Not String.IsNullOrEmpty(.Documento) Then
                                                 Dim b As Byte() = _m6.Conexión.ObtenerOutputImageSP(.aParams(m6Doc.eParámetros.LinkDBSel))
-                                                .Imagen = New MemoryStream(b)
+                                                .Imagen = If(IsNothing(b), Nothing, New MemoryStream(b))
                                             End If
-                                            .Abrir()
+                                            If Not IsNothing(.Imagen) Then .Abrir()
                                             lFocus = True
                                         Case "SHA1"
                                             Try
@@ -1457,7 +1457,7 @@ Partial Friend Class cFrmData
                                     Else
                                         Dim doc As m6Doc = CType(_frm.m6DataRW._m6cns.First(Function(f) f.Name = sConnex.Replace("$", "ç").Replace(" ", "")), m6Doc)
                                         Dim b As Byte() = _m6.Conexión.ObtenerOutputImageSP(doc.aParams(m6Doc.eParámetros.LinkDBSel))
-                                        mst = New System.IO.MemoryStream(b)
+                                        mst = If(IsNothing(b), Nothing, New System.IO.MemoryStream(b))
                                     End If
                                 Else
                                     If IsDBNull(dr(sConnex & "$", DataRowVersion.Original)) Then

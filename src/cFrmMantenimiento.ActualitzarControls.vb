@@ -383,9 +383,9 @@ Partial Friend Class cFrmMantenimiento
                                         _m6.Conexión.VariableSet(tx.LinkDB, Valor.Split(ChrW(183))(0), False)
                                         If Not String.IsNullOrEmpty(tx.Documento) Then
                                             Dim img As Byte() = _m6.Conexión.ObtenerOutputImageSP(tx(m6Doc.eParámetros.LinkDBSel))
-                                            tx.Imagen = New MemoryStream(img)
+                                            tx.Imagen = If(IsNothing(img), Nothing, New MemoryStream(img))
                                         End If
-                                        tx.Save(Valor.Split(ChrW(183))(2))
+                                        If Not IsNothing(tx.Imagen) Then tx.Save(Valor.Split(ChrW(183))(2))
                                         Moda = True
                                     Case "Update"
                                         ' For every pending document, the name goes to variable
@@ -422,9 +422,9 @@ Partial Friend Class cFrmMantenimiento
                                         ' already held in Imagen.
                                         If IsNothing(tx.Imagen) And Not String.IsNullOrEmpty(tx.Documento) Then
                                             Dim img As Byte() = _m6.Conexión.ObtenerOutputImageSP(tx(m6Doc.eParámetros.LinkDBSel))
-                                            tx.Imagen = New MemoryStream(img)
+                                            tx.Imagen = If(IsNothing(img), Nothing, New MemoryStream(img))
                                         End If
-                                        tx.Abrir(False)
+                                        If Not IsNothing(tx.Imagen) Then tx.Abrir(False)
                                         Moda = True
                                     Case "SHA1"
                                         ' Any failure while loading or hashing leaves _SHA1 as an
@@ -700,9 +700,9 @@ Partial Friend Class cFrmMantenimiento
                                         _m6.Conexión.VariableSet(tx.LinkDB, Valor.Split(ChrW(183))(0), False)
                                         If Not String.IsNullOrEmpty(tx.Documento) Then
                                             Dim img As Byte() = _m6.Conexión.ObtenerOutputImageSP(tx(m6Doc.eParámetros.LinkDBSel))
-                                            tx.Imagen = New MemoryStream(img)
+                                            tx.Imagen = If(IsNothing(img), Nothing, New MemoryStream(img))
                                         End If
-                                        tx.Save(Valor.Split(ChrW(183))(2))
+                                        If Not IsNothing(tx.Imagen) Then tx.Save(Valor.Split(ChrW(183))(2))
                                         Moda = True
                                     Case "Update"
                                         For Each document As Document In tx.Documents
@@ -727,9 +727,9 @@ Partial Friend Class cFrmMantenimiento
                                     Case "Abrir"
                                         If IsNothing(tx.Imagen) And Not String.IsNullOrEmpty(tx.Documento) Then
                                             Dim img As Byte() = _m6.Conexión.ObtenerOutputImageSP(tx(m6Doc.eParámetros.LinkDBSel))
-                                            tx.Imagen = New MemoryStream(img)
+                                            tx.Imagen = If(IsNothing(img), Nothing, New MemoryStream(img))
                                         End If
-                                        tx.Abrir(False)
+                                        If Not IsNothing(tx.Imagen) Then tx.Abrir(False)
                                         Moda = True
                                     Case "SHA1"
                                         Try

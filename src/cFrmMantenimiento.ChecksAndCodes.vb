@@ -402,7 +402,7 @@ Partial Friend Class cFrmMantenimiento
                                             ImageS = Nothing
                                         Else
                                             Dim bImage As Byte() = _m6.Conexión.ObtenerOutputImageSP(cDoc(m6Doc.eParámetros.LinkDBSel))
-                                            ImageS = New MemoryStream(bImage)
+                                            ImageS = If(IsNothing(bImage), Nothing, New MemoryStream(bImage))
                                         End If
                                     Else
                                         If IsDBNull(dr(.LinkDB & "$", DataRowVersion.Original)) Then
