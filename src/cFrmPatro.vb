@@ -3023,7 +3023,7 @@ Friend Class cFrmPatro
                 ElseIf TypeOf m6Cn Is m6Link Then
                     Dim m6Link As m6Link = m6Cn
                     If Not String.IsNullOrEmpty(m6Link.LinkDB) Then
-                        If _m6.LabelTable.Columns.Contains(m6Link.LinkDB) Then
+                        If Not IsNothing(m6Row) AndAlso _m6.LabelTable.Columns.Contains(m6Link.LinkDB) Then
                             If IsNumeric(m6Row.Item(m6Link.LinkDB)) Then
                                 Try
                                     Dim _Estado As Integer = CInt(m6Row.Item(m6Link.LinkDB))
@@ -3037,7 +3037,7 @@ Friend Class cFrmPatro
                 ElseIf TypeOf m6Cn Is m6Button Then
                     Dim m6Button As m6Button = m6Cn
                     If Not String.IsNullOrEmpty(m6Button.LinkDB) Then
-                        If _m6.LabelTable.Columns.Contains(m6Button.LinkDB) Then
+                        If Not IsNothing(m6Row) AndAlso _m6.LabelTable.Columns.Contains(m6Button.LinkDB) Then
                             If IsDBNull(m6Row.Item(m6Button.LinkDB)) Then
                                 m6Button.Imagen = Nothing
                             Else
