@@ -594,11 +594,11 @@ Public Class m6EditGrid
                             ' Picture columns never get a start value.
                             Case "Picture"
                             Case "Progress"
-                                dtg.SetCellValue(e.RowHandle, .LinkDB, CInt(v))
+                                If Not String.IsNullOrEmpty(v) Then dtg.SetCellValue(e.RowHandle, .LinkDB, CInt(v))
                             Case "Rate"
-                                dtg.SetCellValue(e.RowHandle, .LinkDB, CInt(v))
+                                If Not String.IsNullOrEmpty(v) Then dtg.SetCellValue(e.RowHandle, .LinkDB, CInt(v))
                             Case "Spin"
-                                dtg.SetCellValue(e.RowHandle, .LinkDB, CInt(v))
+                                If Not String.IsNullOrEmpty(v) Then dtg.SetCellValue(e.RowHandle, .LinkDB, CInt(v))
                             Case "Standard"
                                 ' Only empty, D/G and N/M masks get a value here; columns with
                                 ' other mask types start empty.
@@ -606,14 +606,14 @@ Public Class m6EditGrid
                                     Case ""
                                         dtg.SetCellValue(e.RowHandle, .LinkDB, v)
                                     Case "D", "G"
-                                        dtg.SetCellValue(e.RowHandle, .LinkDB, CDate(v))
+                                        If Not String.IsNullOrEmpty(v) Then dtg.SetCellValue(e.RowHandle, .LinkDB, CDate(v))
                                     Case "N", "M"
                                         ' Zero decimals in the mask stores an Integer; otherwise a
                                         ' Decimal is stored.
                                         If m.DecimalesMáscara = 0 Then
-                                            dtg.SetCellValue(e.RowHandle, .LinkDB, CInt(v))
+                                            If Not String.IsNullOrEmpty(v) Then dtg.SetCellValue(e.RowHandle, .LinkDB, CInt(v))
                                         Else
-                                            dtg.SetCellValue(e.RowHandle, .LinkDB, CDec(v))
+                                            If Not String.IsNullOrEmpty(v) Then dtg.SetCellValue(e.RowHandle, .LinkDB, CDec(v))
                                         End If
                                 End Select
                         End Select
